@@ -29,7 +29,7 @@ ByteError:
     ''' Like GetByteCheckSum, but it starts at index 1, so byte 0 is left out, and it keeps 7 bits.
     ''' Example: &amp;H70 and &amp;H20 at indexes 1 and 2 give &amp;H90 And &amp;H7F = &amp;H10.
     ''' </summary>
-    Function GetLegacyCheckSum(ByVal bByte() As Byte, ByVal iCount As Integer, ByVal iType As Integer) As Integer
+    Function GetLegacyCheckSum(ByVal bByte() As Byte, ByVal iCount As Integer, Optional ByVal iType As Integer = 0) As Integer
         'Function receives an array of Bytes and calculates the checksum of the string
         'it returns it as an integer (7 bit max)
         On Error GoTo ByteError
@@ -163,7 +163,7 @@ txError:
     ''' from 0 to 15, so a full UInt32 round-trips through rxReadInteger with tFull set. Example:
     ''' &amp;HFFFFFFFF ends with a fifth byte of 15.
     ''' </summary>
-    Sub txLoadFullInteger(ByVal ldata As UInt32, ByVal tFull As Boolean)
+    Sub txLoadFullInteger(ByVal ldata As UInt32, Optional ByVal tFull As Boolean = True)
         'this sub takes in an incoming unsigned integer and loads it into the tx buffer
         'the difference here is that tFull loads the full 32 bits instead of 28.  Needed
         'when we are loading a descriptor char in the 4th spot

@@ -1367,7 +1367,7 @@ LogError:
 
 		aChannel.FullNumber = lOutput
 		nLevel = aChannel.ChannelBaseIndex
-		sLogString = "Out [" & Format((aChannel.System + 1), "000") & "." & Format(aChannel.Type, "000") & "." & Format(aChannel.Index + 1, "0000") & "] "
+		sLogString = "Out [" & Format((aChannel.System + 1), "000") & "." & Format(aChannel.Type, "000") & "." & Format(aChannel.Channel + 1, "0000") & "] "
 		DisplayActivity(sLogString, gvsSwitcherLabel)
 
 		'NEW PRIORITY LEVEL???
@@ -1409,7 +1409,7 @@ LogError:
 
 				aChannel.FullNumber = lNewSource
 
-				sOldSource = "In [" & Format((aChannel.System + 1), "000") & "." & Format(aChannel.Type, "000") & "." & Format(aChannel.Index + 1, "0000") & "] "
+				sOldSource = "In [" & Format((aChannel.System + 1), "000") & "." & Format(aChannel.Type, "000") & "." & Format(aChannel.Channel + 1, "0000") & "] "
 
 				If sLogString = "" Then
 					sLogString = "    Sources Removed: "
@@ -1446,7 +1446,7 @@ LogError:
 
 				aChannel.FullNumber = lNewSource
 
-				sNewSource = "In [" & Format((aChannel.System + 1), "000") & "." & Format(aChannel.Type, "000") & "." & Format(aChannel.Index + 1, "0000") & "] "
+				sNewSource = "In [" & Format((aChannel.System + 1), "000") & "." & Format(aChannel.Type, "000") & "." & Format(aChannel.Channel + 1, "0000") & "] "
 
 				If sLogString = "" Then
 					sLogString = "    Sources Added: "
@@ -1487,7 +1487,7 @@ ChangeError:
 
 		aChannel.FullNumber = lOutput
 		nNewLevel = aChannel.ChannelBaseIndex
-		sLogString = "Out [" & Format((aChannel.System + 1), "000") & "." & Format(aChannel.Type, "000") & "." & Format(aChannel.Index + 1, "0000") & "] - " & gvaSystemAlphas(gvaLocalSystem.iSystemNumber).OutAlphas(nNewLevel).Label
+		sLogString = "Out [" & Format((aChannel.System + 1), "000") & "." & Format(aChannel.Type, "000") & "." & Format(aChannel.Channel + 1, "0000") & "] - " & gvaSystemAlphas(gvaLocalSystem.iSystemNumber).OutAlphas(nNewLevel).Label
 		DisplayActivity(sLogString, gvsSwitcherLabel)
 
 		'CURRENT PRIORITY LEVEL
@@ -1522,7 +1522,7 @@ ChangeError:
 				lTempSource = gvaCrosspoint.Out(nNewLevel).Crosspoint(nLevel, nSource).lSource
 				aChannel.FullNumber = lTempSource
 
-				sSource = "In [" & Format((aChannel.System + 1), "000") & "." & Format(aChannel.Type, "000") & "." & Format(aChannel.Index + 1, "0000") & "] "
+				sSource = "In [" & Format((aChannel.System + 1), "000") & "." & Format(aChannel.Type, "000") & "." & Format(aChannel.Channel + 1, "0000") & "] "
 
 				If nSource > 0 Then
 					sLogString = sLogString & ", " & sSource

@@ -526,9 +526,9 @@ ErrorHandler:
         End If
 
         cDest.FullNumber = gvaLegacyInData(uChange.iInput).lFullChannel
-        sSource = Format(cDest.System + 1, "000") & "." & Format(cDest.Type, "000") & "." & Format(cDest.CardinalNumber + 1, "0000")
+        sSource = Format(cDest.System + 1, "000") & "." & Format(cDest.Type, "000") & "." & Format(cDest.Channel + 1, "0000")
         cDest.FullNumber = gvaLegacyOutData(uChange.iOutput).lFullChannel
-        sDest = Format(cDest.System + 1, "000") & "." & Format(cDest.Type, "000") & "." & Format(cDest.CardinalNumber + 1, "0000")
+        sDest = Format(cDest.System + 1, "000") & "." & Format(cDest.Type, "000") & "." & Format(cDest.Channel + 1, "0000")
 
         Select Case iCmdType And &H1FF
             Case 4

@@ -1965,7 +1965,7 @@ CommandError:
 
             tempChan.FullNumber = tmpXpoint.Out(i).lChannel
             iSeq = CType(tempChan.ChannelBaseIndex, Short)
-            label = Format(tempChan.System + 1, "000") & "." & Format(tempChan.Type, "000") & "." & Format(tempChan.Address + 1, "0000")
+            label = Format(tempChan.System + 1, "000") & "." & Format(tempChan.Type, "000") & "." & Format(tempChan.Channel + 1, "0000")
 
             If iSeq > gvaCrosspoint.iOutputCount Then
                 ' New System has been added. Increase the size to hold all crosspoint information
@@ -2165,7 +2165,7 @@ CommandError:
                 tmpChan.FullNumber = lChanDataArray(i)
                 iChanIndex = tmpChan.ChannelBaseIndex
                 iTemp = tmpChan.Type
-                label = Format(tmpChan.System + 1, "000") & "." & Format(tmpChan.Address + 1, "0000")
+                label = Format(tmpChan.System + 1, "000") & "." & Format(tmpChan.Channel + 1, "0000")
 
                 Select Case iTemp
                     Case 8 ' Opto
@@ -2266,8 +2266,8 @@ CommandError:
 
             bIndex1 = bIndex1 + 2
 
-            info = "Channel " & Format(tmpChan.Type, "000") & "." & Format(tmpChan.System + 1, "000") & "." & Format(tmpChan.Address + 1, "0000")
-            info = info & ", Console " & Format(tOutput.System + 1, "000") & "." & Format(tOutput.Address + 1, "0000")
+            info = "Channel " & Format(tmpChan.Type, "000") & "." & Format(tmpChan.System + 1, "000") & "." & Format(tmpChan.Channel + 1, "0000")
+            info = info & ", Console " & Format(tOutput.System + 1, "000") & "." & Format(tOutput.Channel + 1, "0000")
 
             If iState = 0 Then
                 info = info & " Off"
@@ -2282,7 +2282,7 @@ CommandError:
             End If
 
             DiskWork.DisplayActivity(info, gvsSwitcherLabel, True)
-            ToLegacy.SendLegacyConsoleTally(tmpChan.FullNumber, CType(tOutput.Address, Short), iState)
+            ToLegacy.SendLegacyConsoleTally(tmpChan.FullNumber, CType(tOutput.Channel, Short), iState)
         Next
 
         Return
@@ -2506,13 +2506,13 @@ CommandError:
                 lFullChanNum = rxReadInteger(bData, bIndex, True)
                 tempChan.FullNumber = lFullChanNum
                 bIndex = bIndex + 5
-                info = Format(tempChan.Type, "000") & "." & Format(tempChan.System + 1, "000") & "." & Format(tempChan.Address + 1, "0000")
+                info = Format(tempChan.Type, "000") & "." & Format(tempChan.System + 1, "000") & "." & Format(tempChan.Channel + 1, "0000")
 
                 lFullChanNum2 = rxReadInteger(bData, bIndex, True)
                 tempX.FullNumber = lFullChanNum2
                 iType = CType(tempX.ChannelBaseIndex, Short)
                 bIndex = bIndex + 5
-                tmpStringX = Format(tempX.Type, "000") & "." & Format(tempX.System + 1, "000") & "." & Format(tempX.Address + 1, "0000")
+                tmpStringX = Format(tempX.Type, "000") & "." & Format(tempX.System + 1, "000") & "." & Format(tempX.Channel + 1, "0000")
 
 
                 iData = rxReadShort(bData, bIndex)
@@ -2730,7 +2730,7 @@ CommandError:
 
             If iChannels < 32 Then
 
-                label = Format(tChan.Type, "000") & "." & Format(tChan.System + 1, "000") & "." & Format(tChan.Address + 1, "0000")
+                label = Format(tChan.Type, "000") & "." & Format(tChan.System + 1, "000") & "." & Format(tChan.Channel + 1, "0000")
 
                 label = "Mute Location for Output " & label & "(" & bDeviceCount & ")"
 
@@ -3331,7 +3331,7 @@ CommandError:
         Dim iChannel As Short
 
         iSystem = TempAlphas.System
-        iChannel = CType(TempAlphas.Address, Short)
+        iChannel = CType(TempAlphas.Channel, Short)
         Select Case iType
             Case 10, 10 + 5
                 gvaSystemAlphas(iSystem).InAlphas(iChannel).Label = TempAlphas.Label
@@ -3409,7 +3409,7 @@ CommandError:
 
             gvaOutChanInfo(iChan).SilenceDetect.bStatus = CType(iType, Byte)
 
-            tempString = Format(tmpChan.System + 1, "000") & "." & Format(tmpChan.Type, "000") & "." & Format(tmpChan.Address + 1, "0000")
+            tempString = Format(tmpChan.System + 1, "000") & "." & Format(tmpChan.Type, "000") & "." & Format(tmpChan.Channel + 1, "0000")
 
             tempString = "Received Silence/Peak Detect - " & tempString
 
@@ -3501,11 +3501,11 @@ CommandError:
         For j = 0 To iChannels - 1
             iType = rxReadShort(bData, lLength)
             lLength += 2
-            tmpChan.Address = CType(iStartChannel + j, UShort)
+            tmpChan.Channel = CType(iStartChannel + j, UShort)
 
             iType = CShort(IIf(iType < 100, iType, iType - 16383))
 
-            tempString = Format(tmpChan.System + 1, "000") & "." & Format(tmpChan.Type, "000") & "." & Format(tmpChan.Address + 1, "0000")
+            tempString = Format(tmpChan.System + 1, "000") & "." & Format(tmpChan.Type, "000") & "." & Format(tmpChan.Channel + 1, "0000")
 
             tempString = "Received Level - " & tempString & "(" & iType & ")"
 

@@ -85,7 +85,7 @@ BufferOverFlow:
         ciInput.FullNumber = lInput
         sOutput = sOutput & NumbertoString(ciInput.System + 1, 3) & "."
         sOutput = sOutput & NumbertoString(ciInput.Type, 3) & "."
-        sOutput = sOutput & NumbertoString(ciInput.a + 1, 4)
+        sOutput = sOutput & NumbertoString(ciInput.Channel + 1, 4)
         txUSISwitcherLoadString(sOutput, Len(sOutput))
         SendtoUSISwitcher(gvbUSISwitcherTXBuffer)
         Exit Sub

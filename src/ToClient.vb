@@ -884,7 +884,7 @@ Public Sub SendClientGPIO(ByVal iType As Short, ByVal iIndex As Short)
   For iChan = 0 To iIOLimit - 1
     If iType < 15 Then
       xChannel.System = gvaLocalSystem.iSystemNumber
-      xChannel.Number = iChan
+      xChannel.Channel = iChan
       xChannel.Type = bTypeSize
       lLong = xChannel.FullNumber
       txClientLoadFullInteger(iIndex, lLong, True)

@@ -247,7 +247,7 @@ ErrorHandler:
                     txLegacyLoadShort(iIndex, iSource)
                     uWord.FullNumber = gvaCrosspoint.Out(i).Crosspoint(iPLevel, n).lDeviceID
                     ' Only the BitIndex part of the device ID is sent, not the full number.
-                    iSource = uWord.BitIndex
+                    iSource = uWord.Channel
 
                     txLegacyLoadShort(iIndex, iSource)
 
@@ -322,7 +322,7 @@ ErrorHandler:
                     iSource = &H400
                     txAllLegacyLoadShort(iSource)
                     uWord.FullNumber = gvaCrosspoint.Out(i).Crosspoint(iPLevel, n).lDeviceID
-                    iSource = uWord.BitIndex
+                    iSource = uWord.Channel
 
                     txAllLegacyLoadShort(iSource)
 

@@ -87,6 +87,41 @@ ErrHandler:
     End Sub
 
     ''' <summary>
+    ''' Sends command iType in the info request frame. Unlike a request, the value always goes out,
+    ''' and nothing is recorded as open, because no reply comes.
+    ''' </summary>
+    Public Sub SendGenericCommandtoSwitcher(ByVal iType As Short, ByVal iCount As Short, ByVal lValue As UInteger)
+
+        On Error GoTo ErrHandler
+
+        gvlTXCount = 0
+
+        txLoadByte(&HE7)
+        txLoadShort(gvaLocalSystem.iSystemNumber)
+        txLoadShort(&H3FFF)
+        txLoadShort(0)
+        txLoadShort(1)
+        'iTableType carries the command
+        txLoadShort(iType)
+        txLoadShort(0)
+        txLoadShort(iCount)
+        txLoadFullInteger(lValue)
+
+        txLoadInteger(gvlTXCount + 6)
+        txLoadShort(GetByteCheckSum(gvbTXBuffer, gvlTXCount, 0))
+        txLoadByte(&HFF)
+
+        SendtoSwitcher(gvbTXBuffer)
+        Call DisplayActivity("Sent Command " & iType, gvsSwitcherLabel, True)
+
+        Exit Sub
+
+ErrHandler:
+        Call ErrorMessage("Error Sending Command", "32KD Error")
+
+    End Sub
+
+    ''' <summary>
     ''' Sends a whole label table of type iType, with iMax entries.
     ''' </summary>
     Public Sub SendRIOAlphas(ByVal iType As Short)
@@ -968,7 +1003,7 @@ ErrHandler:
         'DEVICE INFO
         If iType And BIT11 Then
 
-            cx.a = aCrosspointData.iDeviceID
+            cx.Channel = aCrosspointData.iDeviceID
             cx.Type = 30
             ' CByte raises on a system number above 255, which aborts the take with an error
             ' message.
@@ -1150,7 +1185,7 @@ ErrHandler:
             If aGain.iChan1 <= &H40 Then
                 With cx
 
-                    .a = aGain.iChan1
+                    .Channel = aGain.iChan1
                     .System = CByte(gvaLocalSystem.iSystemNumber)   'local system, but no state field for gain changes.
                     .Type = 30
 
@@ -1225,7 +1260,7 @@ ErrHandler:
         txLoadShort(1)                                    'spare and spare
         txLoadShort(iType)
 
-        cx.a = iDeviceID
+        cx.Channel = iDeviceID
         cx.Type = 30
         cx.System = CByte(gvaLocalSystem.iSystemNumber)
         l = cx.FullNumber

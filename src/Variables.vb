@@ -1232,7 +1232,7 @@ Bad_1:
             End Set
         End Property
 
-        Public Property a() As UInt16
+        Public Property Channel() As UInt16
             Get
                 Return m_Channel
             End Get
@@ -2963,7 +2963,7 @@ Bad_List:
             ' Type byte 20 starts from the low 16 bits of the channel. Because type stays 20, the
             ' loop below still compares output entry 0 and returns 0 on a match.
             total = 0
-            start = CType(cchan.a, Short)
+            start = CType(cchan.Channel, Short)
 
         End If
 
