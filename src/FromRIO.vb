@@ -48,8 +48,8 @@ Module FromRIO
         ' Check if we have a complete message.
         If gvbSwitcherBuffer(k) <> 255 Then Return
 
-        Select Case gvbDecodeBuffer(0)
-            Case 129 ' Primary Switcher Command for non-routing info. Second Message Byte - Justinfo Command
+        Select Case gvbDecodeBuffer(0) - 129
+            Case 123 ' Primary Switcher Command for non-routing info. Second Message Byte - Justinfo Command
                 ProcessRIOAlphas()
             Case 119 ' 0x77 Primary Switcher Command for non-routing info. Second Message Byte - Justinfo Command
                 ProcessRIOLinks()
@@ -2103,8 +2103,7 @@ CommandError:
                 tmpChanGPIO(i).lSlave = lData
                 bIndex1 += 5
 
-                iData = rxReadShort(bData, bIndex1)
-                tmpChanGPIO(i).iControl = iData
+                tmpChanGPIO(i).iControl = rxReadShort(bData, bIndex1)
                 bIndex1 += 2
 
                 label = ""
@@ -2126,8 +2125,7 @@ CommandError:
                 lChanDataArray(i) = lData
                 bIndex1 = bIndex1 + 5
 
-                iData = rxReadShort(bData, bIndex1)
-                iDataArray(i) = iData
+                iDataArray(i) = rxReadShort(bData, bIndex1)
                 bIndex1 = bIndex1 + 2
             Next
         End If

@@ -383,19 +383,19 @@ BufferOverflow:
 
     Public WithEvents USISendSocket As New SocketWrench
 
-    Private Sub USISendSocket_OnConnect(sender As Object, e As EventArgs) Handles SwitcherSocket.OnConnect
+    Private Sub USISendSocket_OnConnect(sender As Object, e As EventArgs) Handles USISendSocket.OnConnect
         gvtUSISwitcherConnection = True
         DisplayActivity("USI Switcher Connection", gvsSwitcherIPAddr, True)
 
     End Sub
 
-    Private Sub USISendSocket_OnDisconnect(sender As Object, e As EventArgs) Handles SwitcherSocket.OnDisconnect
+    Private Sub USISendSocket_OnDisconnect(sender As Object, e As EventArgs) Handles USISendSocket.OnDisconnect
         USISendSocket.Disconnect()
         gvtUSISwitcherConnection = False
         DisplayActivity("USI Switcher Connection lost", gvsSwitcherIPAddr, True)
     End Sub
 
-    Private Sub USISendSocket_OnRead(sender As Object, e As EventArgs) Handles SwitcherSocket.OnRead
+    Private Sub USISendSocket_OnRead(sender As Object, e As EventArgs) Handles USISendSocket.OnRead
         Dim i, length, Index2 As Integer
         Dim rxdata(65536) As Byte
         On Error GoTo errtrap

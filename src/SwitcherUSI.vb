@@ -65,7 +65,7 @@ BufferOverFlow:
         'For given input, tie to the console specified
         Dim bOpCode As Byte
         Dim lInput As UInt32
-        Dim ciInput As Channel
+        Dim ciInput As New Channel
         Dim sErrorMsg As String
         Dim sDebug As String
         Dim sErrorTitle As String

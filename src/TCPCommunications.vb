@@ -213,7 +213,7 @@ ErrorHandler:
         If (iType = SUSP_PORT) Or (iType = CLOSE_ALL) Then
             If gvlClientIPPort > 0 Then
                 If SocketForm.listenSocket.Start(addr.ToString, CInt(gvlClientIPPort), MAX_CONNECTIONS) Then
-                    'Nothing yet
+                    gviConnected(gcCLIENT) = 1
                 Else '...Object failed to start.
                     'Return an error
                     sDebug = SocketForm.listenSocket.LastErrorString

@@ -964,7 +964,7 @@ ErrHandler:
         Dim b As Byte, s As Short
         Dim l As UInteger
         Dim sActivity As String
-        Dim cx As Channel
+        Dim cx As New Channel
         Dim sError As String
         sActivity = "Take Command"
         gvlTXCount = 0
@@ -1125,7 +1125,7 @@ ErrHandler:
         Dim lSource As UInteger, lDest As UInteger
         Dim l As UInteger
         Dim sActivity As String
-        Dim cx As Channel
+        Dim cx As New Channel
         sActivity = "Gain Command"
         s = aGain.iStage
 
@@ -1242,7 +1242,7 @@ ErrHandler:
         Dim b As Byte, s As Short
         Dim l As UInteger, lSource As UInteger
         Dim sActivity As String
-        Dim cx As Channel
+        Dim cx As New Channel
         sActivity = "Source Change Command"
 
 

@@ -157,6 +157,59 @@ Public Module Wire
     End Function
 End Module
 
+''' <summary>The switcher's side of the conversation: the replies the test plays.</summary>
+Public Module SwitcherReplies
+    ''' <summary>The requests SystemStartup sends, in order.</summary>
+    Public ReadOnly StartupOrder As Integer() = {140, 15, 25, 35, 45, 55, 81, 70, 105, 115, 130, 135, 11, 21, 190, 230, 1,
+        245, 246, 247, 240, 241, 242, 150, 210, 120, 125, 350, 155, 141, 142, 8, 235, 300, 310, 311}
+
+    ''' <summary>An alpha table (FC): count channels of one type on system 0, labelled prefix01, prefix02, ...</summary>
+    Public Function Alphas(code As Integer, type As Integer, prefix As String, count As Integer) As Byte()
+        Dim body As New List(Of Byte)(Sh(0).Concat(Sh(0)).Concat(Sh(code)).Concat(Sh(count)))
+        body.Add(8)
+        For i = 0 To count - 1
+            body.AddRange(Full(type, 0, i))
+            body.AddRange(Str(prefix & (i + 1).ToString("00"), 8))
+        Next
+        Return Frame(&HFC, body.ToArray())
+    End Function
+
+    ''' <summary>A table of sync/sub whose counts are all zero.</summary>
+    Private Function Empty(sync As Integer, [sub] As Integer) As Byte()
+        Return Frame(CByte(sync), Sh(0), Sh(0), Sh([sub]), New Byte(99) {})
+    End Function
+
+    ''' <summary>
+    ''' System 0 is a RioBravo "RIO1" with 16 inputs and 16 outputs; 16 source and 16 destination
+    ''' alphas (SRC01.., DST01..); the inhibit map covers the 16 outputs; every other table is empty.
+    ''' </summary>
+    Public Function StartupReply(code As Integer) As Byte()
+        Select Case code
+            Case 140 : Return Frame(&HDF, Sh(0), Sh(0), Sh(0), Sh(0), Sh(4), Str("RIO1", 4), Sh(3), Str("1.0", 3), Sh(0),
+                                    Sh(16), Sh(16), Sh(8), Sh(8), Sh(0), Sh(0), Sh(0), Sh(0))
+            Case 15 : Return Alphas(15, 0, "SRC", 16)
+            Case 25 : Return Alphas(25, 4, "DST", 16)
+            Case 35, 45, 55, 81, 70, 11, 21 : Return Alphas(code, 0, "", 0)
+            Case 8
+                Dim body As New List(Of Byte)(Sh(0).Concat(Sh(0)).Concat(Sh(0)).Concat(Sh(16)).Concat(Sh(0)).Concat(Sh(0)))
+                For i = 0 To 15
+                    body.AddRange(Full(4, 0, i))
+                    body.Add(0)
+                Next
+                Return Frame(&HF1, body.ToArray())
+            Case 300 : Return Frame(&HE3, Sh(0), Sh(0), Sh(2), Sh(0), Sh(0), Sh(1))
+            Case 310 : Return Frame(&HE3, Sh(0), Sh(0), Sh(2), Sh(0), Sh(0), Sh(2))
+            Case 311 : Return Frame(&HE3, Sh(0), Sh(0), Sh(2), Sh(0), Sh(0), Sh(15))
+        End Select
+        Dim syncSub = New Dictionary(Of Integer, Integer()) From {
+            {105, {&HF8, 5}}, {115, {&HF8, 15}}, {130, {&HD3, 0}}, {135, {&HD3, 1}}, {190, {&HE2, 0}}, {230, {&HDA, 0}},
+            {1, {&HFE, 0}}, {245, {&HFD, 10}}, {246, {&HFD, 11}}, {247, {&HFD, 12}}, {240, {&HFD, 15}}, {241, {&HFD, 16}},
+            {242, {&HFD, 17}}, {150, {&HE1, 0}}, {210, {&HFB, 0}}, {120, {&HF0, 0}}, {125, {&HF0, 10}}, {350, {&HE4, 0}},
+            {155, {&HD0, 0}}, {141, {&HDE, 0}}, {142, {&HDE, 1}}, {235, {&HE9, 0}}}(code)
+        Return Empty(syncSub(0), syncSub(1))
+    End Function
+End Module
+
 ''' <summary>Listens as the switcher; the newest connection is Current.</summary>
 Public Class SwitcherSim
     Private ReadOnly mListener As TcpListener
@@ -253,7 +306,24 @@ Public Class ProgramFixture
         mUiThread.SetApartmentState(ApartmentState.STA)
         mUiThread.Start()
         If Not shown.Wait(30000) Then Throw New TimeoutException("main form not shown")
+        StartupRequests = RunStartup()
+        StartupHistory = History()
     End Sub
+
+    ''' <summary>What the first start-up asked for, and the history it left.</summary>
+    Public StartupRequests, StartupHistory As IList
+
+    ''' <summary>Answers each start-up request in turn (a request sent while disconnected is answered anyway).</summary>
+    Public Function RunStartup() As List(Of Integer)
+        Dim seen As New List(Of Integer)
+        If Not WaitUntil(Function() Switcher.Current IsNot Nothing AndAlso Not Switcher.Current.Closed) Then Throw New TimeoutException("no switcher connection")
+        For Each code In StartupOrder
+            If Switcher.WaitRequest(code, 3) IsNot Nothing Then seen.Add(code)
+            Switcher.Current.Send(StartupReply(code))
+        Next
+        If Not WaitUntil(Function() FenleTra.Variables.gvtGotSysData) Then Throw New TimeoutException("start-up did not finish")
+        Return seen
+    End Function
 
     ''' <summary>Runs f on the program's own thread.</summary>
     Public Function Ui(Of T)(f As Func(Of T)) As T
@@ -271,6 +341,22 @@ Public Class ProgramFixture
 
     Public Function WaitHistory(part As String, Optional seconds As Integer = 10) As Boolean
         Return WaitUntil(Function() History().Any(Function(l) l.Contains(part)), seconds)
+    End Function
+
+    ''' <summary>A client on the client port, logged in as type (its type label shown).</summary>
+    Public Function LoggedInClient(type As Integer) As Peer
+        Dim c = Peer.Connect(ClientPort)
+        c.WaitFrame(&H81)
+        c.Send(Frame(&H81, Sh(&H3FFF), Sh(&H3FFF), Sh(type)))
+        WaitUntil(Function() Ui(Function() FenleTra.Variables.Clients.Any(Function(x) x.tConnected AndAlso x.Type = type)))
+        Return c
+    End Function
+
+    ''' <summary>A client on the legacy port, once the program has greeted it.</summary>
+    Public Function LegacyClient() As Peer
+        Dim c = Peer.Connect(LegacyPort)
+        c.WaitFrame(&HE5)
+        Return c
     End Function
 
     Public Sub ClearHistory()

@@ -13,7 +13,7 @@ Public Class StartTests
     <Fact>
     Public Sub Licensed_program_connects_to_the_switcher_and_listens_on_its_three_ports()
         Assert.True(WaitUntil(Function() P.Switcher.Connections > 0 AndAlso P.USISwitcher.Connections > 0))
-        Assert.True(P.WaitHistory("Switcher Connection"))
+        Assert.Contains(P.StartupHistory.Cast(Of String), Function(l) l.EndsWith("| Switcher Connection"))
         For Each port In {P.ClientPort, P.LegacyPort, P.USIPort}
             Using c = Peer.Connect(port)
             End Using
