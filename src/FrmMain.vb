@@ -173,7 +173,7 @@ Partial Public Class FrmMain
                     If LegacyClients(i).MissedPolls > gviAllowedClientMisses Then
                         DisplayActivity("Socket Closed (inactivity) ", LegacyClients(i).sIPAddress, True)
                         gvaIPClients(LegacyClients(i).iClientID).tConnected = False
-                        SocketForm.listenSocket.Disconnect(LegacyClients(i).iHandle)
+                        SocketForm.LegacyListenSocket.Disconnect(LegacyClients(i).iHandle)
                         LegacyClients(i).Disconnect()
                     End If
                 End If

@@ -601,7 +601,7 @@ ErrorHandler:
                 sTemp = "Connection Cancelled"
                 DisplayActivity(sTemp, LegacyClients(iIndex).sIPAddress, True)
                 iClientID = LegacyClients(iIndex).iClientID
-                Call SocketForm.listenSocket.Disconnect(LegacyClients(iIndex).iHandle)
+                Call SocketForm.LegacyListenSocket.Disconnect(LegacyClients(iIndex).iHandle)
                 DisplayActivity("Client disconnected from server - User", LegacyClients(iIndex).sIPAddress, True)
                 Call LegacyClients(iIndex).Disconnect()
                 gvaIPClients(iClientID).tConnected = False
@@ -665,7 +665,7 @@ ErrorHandler:
                     sTemp = "Client Disconnected - Password Failure"
                     DisplayActivity(sTemp, LegacyClients(iIndex).sIPAddress, True)
                     iClientID = LegacyClients(iIndex).iClientID
-                    Call SocketForm.listenSocket.Disconnect(LegacyClients(iIndex).iHandle)
+                    Call SocketForm.LegacyListenSocket.Disconnect(LegacyClients(iIndex).iHandle)
                     DisplayActivity("Client disconnected from server - User", LegacyClients(iIndex).sIPAddress, True)
                     Call LegacyClients(iIndex).Disconnect()
                     gvaIPClients(iClientID).tConnected = False

@@ -426,6 +426,7 @@ Wrerror:
                     iTemplateCount = IIf(iOptCount > 0, iOptCount - 1, 0)  'Number of buttons
                     ReDim gvaSPButtons(iIndex).Buttons(iTemplateCount)
                     For iCount = 0 To iOptCount - 1
+                        gvaSPButtons(iIndex).Buttons(iCount).Initialize()
                         FileGet(fs, iTemplateCount)               'Read the button type
                         gvaSPButtons(iIndex).Buttons(iCount).Type = iTemplateCount
 
