@@ -486,7 +486,7 @@ WriteIniFileError:
 
 						TL(6) = TempString1
 
-					Case "Record USI"
+					Case "Display USI"
 
 						TL(7) = TempString1
 
@@ -1283,7 +1283,7 @@ LogError:
 		If gvlMaxLog > 0 Then
 
 			If Dir(gvsLocalPath & "SystemInitLog.txt") <> "" Then
-				lFileLen = FileLen(gvsLocalPath & "SystemInitlog.txt")
+				lFileLen = FileLen(gvsLocalPath & "SystemInitLog.txt")
 			End If
 
 			If lFileLen >= (gvlMaxLog * 1024) Then

@@ -331,7 +331,7 @@ tmrDecode_Tick_err:
         On Error GoTo mnuViewSwitcherEventLog_Click_err
 
         ' gvsLocalPath is joined without a separator, so it must already end with one.
-        sFile = gvsLocalPath & "EventLog.txt"
+        sFile = gvsLocalPath & "Eventlog.txt"
         OpenLogFile(sFile)
 
         Exit Sub
@@ -349,7 +349,7 @@ mnuViewSwitcherEventLog_Click_err:
 
         On Error GoTo mnuViewSwitcherErrorLog_Click_err
 
-        sFile = gvsLocalPath & "SwitcherErrorLog.txt"
+        sFile = gvsLocalPath & "SwitcherErrorlog.txt"
         OpenLogFile(sFile)
 
         Exit Sub
@@ -367,7 +367,7 @@ mnuViewSwitcherErrorLog_Click_err:
 
         On Error GoTo mnuViewSwitcherSystemLog_Click_err
 
-        sFile = gvsLocalPath & "SystemLog.txt"
+        sFile = gvsLocalPath & "Systemlog.txt"
         OpenLogFile(sFile)
 
         Exit Sub
@@ -385,7 +385,7 @@ mnuViewSwitcherSystemLog_Click_err:
 
         On Error GoTo mnuViewErrorLog_Click_err
 
-        sFile = gvsLocalPath & "ErrorLog.txt"
+        sFile = gvsLocalPath & "Errorlog.txt"
         OpenLogFile(sFile)
 
         Exit Sub
@@ -398,21 +398,28 @@ mnuViewErrorLog_Click_err:
 
     Private Sub FrmMain_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
 
+        ' Minimised with "Minimize to System Tray" on: hide the window and show the tray icon
+        If Me.WindowState = FormWindowState.Minimized And gvtMinimizetoSysTray Then
+            Me.Hide()
+            NotifyIcon1.Visible = True
+        End If
+
     End Sub
 
     Private Sub NotifyIcon1_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles NotifyIcon1.DoubleClick
+
+        ' Show the window again, restored, and hide the tray icon
+        Me.Show()
+        Me.WindowState = FormWindowState.Normal
+        NotifyIcon1.Visible = False
 
     End Sub
 
     Public Sub AlwaysOnTop(ByVal F As System.Windows.Forms.Form, ByVal Enabled As Boolean)
         ' Toggle whether a window is always on top of all other windows
-        If Enabled Then
-            ' -1 is HWND_TOPMOST and -2 is HWND_NOTOPMOST. Flags 3 is SWP_NOSIZE (1) plus
-            ' SWP_NOMOVE (2), so position and size stay as they are.
-            SetWindowPos(F.Handle, New IntPtr(-1), 0, 0, 0, 0, 3)
-        Else
-            SetWindowPos(F.Handle, New IntPtr(-2), 0, 0, 0, 0, 3)
-        End If
+        ' TopMost does what SetWindowPos with HWND_TOPMOST/NOTOPMOST, SWP_NOSIZE and SWP_NOMOVE did;
+        ' user32 does not exist under Mono.
+        F.TopMost = Enabled
     End Sub
 
     Private Sub mnuEnable_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEnable.Click
@@ -444,6 +451,7 @@ mnuViewErrorLog_Click_err:
             CloseAllClientSockets(99)
             SocketForm.listenSocket.Stop()
             SocketForm.USISocket.Stop()
+            SocketForm.LegacyListenSocket.Stop()
             CloseSwitcherConnection()
             tmrPoll.Enabled = False
         Else
@@ -489,6 +497,13 @@ Enable_err:
 mnuViewSwitcherInitLog_Click_err:
         ErrorMessage("Error Opening System Init Log", "Menu Error")
         Exit Sub
+
+    End Sub
+
+    Private Sub mnuExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExit.Click
+
+        ' Close the main window, which ends the program
+        Me.Close()
 
     End Sub
 

@@ -176,6 +176,8 @@ Public Class FrmSetup
         gvtDisplayGain = chkDisplayGain.Checked
         gvtDisplayUSI = chkDisplayUSI.Checked
         gvtLogMsgFragments = chkLogFragments.Checked
+        ' The inverse of the Load line: index 0 to 9 is 1000 to 10000
+        gvlMaxLog = (cmbLogFile.SelectedIndex + 1) * 1000
 
         ' The old connection is closed before the new one opens with the values stored above.
         If tIPTest = True Then
