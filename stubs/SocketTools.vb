@@ -277,14 +277,16 @@ Namespace SocketTools
                 End Try
                 Dim ep = DirectCast(s.RemoteEndPoint, IPEndPoint)
                 Dim c As New Client With {.Sock = s, .Address = ep.Address.ToString(), .Port = ep.Port,
-                    .Id = Interlocked.Increment(mNextClientId), .Handle = Interlocked.Increment(mNextHandle)}
-                c.Name = "Client " & c.Id
+                    .Handle = Interlocked.Increment(mNextHandle)}
                 Raise(Sub()
                           If c.Closed OrElse mListener IsNot l Then
                               c.Closed = True
                               c.Sock.Close()
                               Return
                           End If
+                          ' Ids follow the order the program sees connections in, with no gaps.
+                          c.Id = Interlocked.Increment(mNextClientId)
+                          c.Name = "Client " & c.Id
                           mClients.Add(c)
                           InEvent(c, Sub() RaiseEvent OnAccept(Me, New AcceptEventArgs With {.ClientAddress = c.Address, .ClientPort = c.Port}))
                           InEvent(c, Sub() RaiseEvent OnConnect(Me, New ConnectEventArgs))

@@ -9,6 +9,7 @@ Public Class ClientTests
 
     <Fact>
     Public Sub Client_is_asked_its_type_logs_in_and_is_kept_while_it_answers_polls_but_dropped_when_silent()
+        P.ClearHistory()
         Using kept = Peer.Connect(P.ClientPort), silent = Peer.Connect(P.ClientPort)
             Assert.Equal(Frame(&H81, Sh(&H3FFF), Sh(&H3FFF), Sh(100)), kept.WaitFrame(&H81))
             kept.Send(Frame(&H81, Sh(&H3FFF), Sh(&H3FFF), Sh(125)))

@@ -18,6 +18,7 @@ Public Class DialogTests
 
     <Fact>
     Public Sub File_List_Clients_lists_each_client_and_disconnects_the_selected_then_all()
+        P.ClearHistory()
         Using client = Joined(P.ClientPort), legacy = Joined(P.LegacyPort)
             client.Send(Frame(&H81, {&H7F, &H7F, &H7F, &H7F}, Sh(120)))
             legacy.Send(LegacyFrame(&H81, &H7D))
@@ -46,7 +47,7 @@ Public Class DialogTests
         Try
             Dim setup = Open(Of FrmSetup)(P, P.Form.mnuSetup)
             Assert.True(P.Ui(Function() setup.chkOnTop.Checked AndAlso Not P.Form.TopMost))
-            Assert.Equal({"127.0.0.1", CStr(P.SwitcherPort), CStr(P.ClientPort), CStr(P.LegacyPort), CStr(P.USIPort), "1000", "2MB"},
+            Assert.Equal({"127.0.0.1", CStr(P.SwitcherPort), CStr(P.ClientPort), CStr(P.LegacyPort), CStr(P.USIPort), "200", "2MB"},
                          P.Ui(Function() {setup.txtSwitcherIP.Text, setup.txtSwitcherIPPort.Text, setup.txtClientIP.Text, setup.txtLegacyPort.Text,
                                           setup.txtUSI.Text, setup.txtMaxDisplay.Text, setup.cmbLogFile.Text}))
             Assert.True(P.Ui(Function() setup.chkLogFile.Checked AndAlso setup.chkDisplayGain.Checked AndAlso Not setup.chkDisplayUSI.Checked))
@@ -72,20 +73,15 @@ Public Class DialogTests
     Public Sub File_Setup_OK_with_an_invalid_port_or_address_shows_its_message_and_saves_nothing()
         Dim ini = File.ReadAllText(IniPath)
         Dim setup = Open(Of FrmSetup)(P, P.Form.mnuSetup)
-        Try
-            P.Ui(Sub()
-                     setup.txtMaxDisplay.Text = "200"
-                     setup.txtClientIP.Text = "70000"
-                     setup.txtSwitcherIP.Text = "10.1.2"
-                 End Sub)
-            Post(P, Sub() setup.cmdOk.PerformClick())
-            Assert.StartsWith("Invalid Client IP Port #", Answer(P))
-            Assert.StartsWith("Invalid Switcher IP Address", Answer(P))
-            Assert.Equal({CStr(P.ClientPort), "127.0.0.1"}, P.Ui(Function() {setup.txtClientIP.Text, setup.txtSwitcherIP.Text}))
-            Assert.True(P.Ui(Function() setup.Visible))
-        Finally
-            P.Ui(Sub() gviMaxListSize = 1000)
-        End Try
+        P.Ui(Sub()
+                 setup.txtClientIP.Text = "70000"
+                 setup.txtSwitcherIP.Text = "10.1.2"
+             End Sub)
+        Post(P, Sub() setup.cmdOk.PerformClick())
+        Assert.StartsWith("Invalid Client IP Port #", Answer(P))
+        Assert.StartsWith("Invalid Switcher IP Address", Answer(P))
+        Assert.Equal({CStr(P.ClientPort), "127.0.0.1"}, P.Ui(Function() {setup.txtClientIP.Text, setup.txtSwitcherIP.Text}))
+        Assert.True(P.Ui(Function() setup.Visible))
         Assert.Equal(ini, File.ReadAllText(IniPath))
     End Sub
 
@@ -96,7 +92,6 @@ Public Class DialogTests
         Try
             P.Ui(Sub()
                      setup.txtClientIP.Text = CStr(port)
-                     setup.txtMaxDisplay.Text = "200"
                      setup.cmbLogFile.SelectedIndex = 4
                      setup.chkDisplayUSI.Checked = True
                  End Sub)

@@ -261,7 +261,7 @@ Public Module Harness
         File.WriteAllText(path, String.Join(vbLf, {"CONFIGURATION", "Title:", "Switcher Type:RioBravo",
             "Switcher IP Address:127.0.0.1", "Switcher IP Port:" & switcherPort, "TCP/IP Port:" & clientPort,
             "Legacy Port:" & legacyPort, "Packet Size:16383", "USI IP Port:" & usiPort, "Stay On Top:No",
-            "Start in Task Bar:No", "Minimize to System Tray:No", "Max List Size:1000", "Maintain Log File:Yes",
+            "Start in Task Bar:No", "Minimize to System Tray:No", "Max List Size:200", "Maintain Log File:Yes",
             "Maximum Log File Size:2000", "Maintain Error Log:Yes", "Maintain Switcher Error Log:Yes",
             "Maintain System Log:Yes", "Display USI:No", "Log USI:No", "Display Gains:Yes", "Log Gains:No",
             "Detailed Status Logs:Yes", "Log Crosspoint Changes:No", "Log Crosspoint Details:No",

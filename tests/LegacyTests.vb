@@ -46,6 +46,7 @@ Public Class LegacyTests
     ''' </summary>
     <Fact>
     Public Sub Silent_legacy_client_is_dropped_and_its_socket_closed()
+        P.ClearHistory()
         Using c = LoggedIn(170)
             P.Ui(Sub()
                      Dim i = Array.FindIndex(LegacyClients, Function(x) x.tConnected AndAlso x.Type = 170)

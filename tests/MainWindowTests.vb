@@ -13,26 +13,18 @@ Public Class MainWindowTests
 
     <Fact>
     Public Sub History_keeps_the_newest_lines_per_Max_List_Size_and_Clear_empties_it()
-        Dim kept = P.Ui(Function() P.Form.lstCmdHistory.Items.Cast(Of ListViewItem)().ToArray())
-        Try
-            Dim lines = P.Ui(Function()
-                                 P.Form.lstCmdHistory.Items.Clear()
-                                 gviMaxListSize = 3
-                                 For i = 1 To 5
-                                     DisplayActivity("line " & i, "10.0.0." & i)
-                                 Next
-                                 gviMaxListSize = 1000
-                                 Return P.History()
-                             End Function)
-            Assert.Equal({"10.0.0.3 | line 3", "10.0.0.4 | line 4", "10.0.0.5 | line 5"}, lines)
-            P.Ui(Sub() P.Form.cmdClearList.PerformClick())
-            Assert.Empty(P.History())
-        Finally
-            P.Ui(Sub()
-                     P.Form.lstCmdHistory.Items.Clear()
-                     P.Form.lstCmdHistory.Items.AddRange(kept)
-                 End Sub)
-        End Try
+        Dim lines = P.Ui(Function()
+                             P.Form.lstCmdHistory.Items.Clear()
+                             gviMaxListSize = 3
+                             For i = 1 To 5
+                                 DisplayActivity("line " & i, "10.0.0." & i)
+                             Next
+                             gviMaxListSize = 200
+                             Return P.History()
+                         End Function)
+        Assert.Equal({"10.0.0.3 | line 3", "10.0.0.4 | line 4", "10.0.0.5 | line 5"}, lines)
+        P.Ui(Sub() P.Form.cmdClearList.PerformClick())
+        Assert.Empty(P.History())
     End Sub
 
     <Fact>

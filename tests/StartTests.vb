@@ -14,6 +14,7 @@ Public Class StartTests
     Public Sub Licensed_program_connects_to_the_switcher_and_listens_on_its_three_ports()
         Assert.True(WaitUntil(Function() P.Switcher.Connections > 0 AndAlso P.USISwitcher.Connections > 0))
         Assert.Contains(P.StartupHistory.Cast(Of String), Function(l) l.EndsWith("| Switcher Connection"))
+        P.ClearHistory()
         For Each port In {P.ClientPort, P.LegacyPort, P.USIPort}
             Using c = Peer.Connect(port)
             End Using

@@ -76,6 +76,7 @@ Public Class SwitcherTests
 
     <Fact>
     Public Sub Program_polls_the_switcher_and_reconnects_when_it_drops()
+        P.ClearHistory()
         Assert.NotNull(P.Switcher.Current.WaitFrame(&HF5))
         Dim before = P.Switcher.Connections
         P.Switcher.Current.Dispose()
