@@ -417,8 +417,8 @@ mnuViewErrorLog_Click_err:
 
     Public Sub AlwaysOnTop(ByVal F As System.Windows.Forms.Form, ByVal Enabled As Boolean)
         ' Toggle whether a window is always on top of all other windows
-        ' TopMost does what SetWindowPos with HWND_TOPMOST/NOTOPMOST, SWP_NOSIZE and SWP_NOMOVE did;
-        ' user32 does not exist under Mono.
+        ' TopMost does what SetWindowPos with HWND_TOPMOST/NOTOPMOST, SWP_NOSIZE and SWP_NOMOVE does
+        ' on Windows; under Mono user32's SetWindowPos is only a stub that changes nothing.
         F.TopMost = Enabled
     End Sub
 

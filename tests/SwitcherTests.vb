@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Windows.Forms
 
 ''' <summary>The switcher side: the test plays the switcher on 127.0.0.1.</summary>
 <Collection("Program")>
@@ -118,26 +117,17 @@ Public Class SwitcherTests
             P.Ui(Sub() special.cmdCancelReboot.PerformClick())
             Assert.NotNull(command(1314))
             ' Reboot: Cancel sends nothing, OK sends 1313 with its key.
-            AnswerMessageBox(Sub() special.cmdReboot.PerformClick(), "Cancel")
+            Post(P, Sub() special.cmdReboot.PerformClick())
+            Assert.StartsWith("WARNING - You are About To Reboot The Rio Bravo", Answer(P, "Cancel"))
             Assert.True(P.Switcher.Current.NoFrame(Function(f) f(0) = &HE7 AndAlso ReadSh(f, 9) = 1313))
-            AnswerMessageBox(Sub() special.cmdReboot.PerformClick(), "OK")
+            Post(P, Sub() special.cmdReboot.PerformClick())
+            Answer(P, "OK")
             Dim reboot = command(1313)
             Assert.Equal(0, ReadSh(reboot, 13))
             Assert.Equal(2821, ReadSh(reboot, 15))
         Finally
             P.Ui(Sub() special.Close())
         End Try
-    End Sub
-
-    ''' <summary>Runs click on the program's thread and presses button on the message box it shows.</summary>
-    Private Sub AnswerMessageBox(click As Action, button As String)
-        P.Form.BeginInvoke(click)
-        Dim box As Form = Nothing
-        Assert.True(WaitUntil(Function()
-                                  box = P.Ui(Function() Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm"))
-                                  Return box IsNot Nothing
-                              End Function))
-        P.Ui(Sub() box.Controls.OfType(Of Button)().First(Function(b) b.Text = button).PerformClick())
     End Sub
 
     <Fact>
