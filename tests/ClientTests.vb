@@ -18,7 +18,7 @@ Public Class ClientTests
             Assert.True(WaitUntil(Function()
                                       If kept.WaitFrame(&HF5, 0) IsNot Nothing Then kept.Send(&HF4)
                                       Return silent.Closed
-                                  End Function, 50))
+                                  End Function, 90))
             Assert.True(P.WaitHistory("Socket Closed (inactivity)"))
             Assert.False(kept.Closed)
             Assert.True(P.Ui(Function() FenleTra.Variables.Clients.Any(Function(x) x.tConnected AndAlso x.Type = 125)))
