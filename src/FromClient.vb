@@ -224,6 +224,7 @@ Local_Error:
 Decode_Overrun:
 
         ErrorMessage("Client Decode Buffer Overflow", "Socket Error")
+        Clients(iIndex).lDecodeCount = 0
         Exit Sub
 
     End Sub
@@ -338,6 +339,8 @@ Decode_Overrun:
             Clients(iIndex).tVerified = True
         ElseIf gvsPanelPassword = "" And Clients(iIndex).Type >= 130 Then
             Clients(iIndex).tVerified = True
+        ElseIf Clients(iIndex).Type >= 130 Then
+            Clients(iIndex).tVerified = False    'Panel types must send their password
         ElseIf Clients(iIndex).Type = 125 Then
             Clients(iIndex).tVerified = True
         ElseIf Clients(iIndex).Type = 150 Then

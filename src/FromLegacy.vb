@@ -134,6 +134,7 @@ ErrorHandler:
 DecodeOverflow:
         sError = "Legacy Decode Buffer Overflow"
         ErrorMessage(sError, "Socket Error")
+        LegacyClients(iIndex).lDecodeCount = 0
     End Sub
 
     Public Sub ProcessLegacyLoginType(ByVal iIndex As Short)
@@ -217,6 +218,8 @@ DecodeOverflow:
             LegacyClients(iIndex).tVerified = True
         ElseIf gvsPanelPassword = "" And LegacyClients(iIndex).Type >= 130 Then
             LegacyClients(iIndex).tVerified = True
+        ElseIf LegacyClients(iIndex).Type >= 130 Then
+            LegacyClients(iIndex).tVerified = False    'Panel types must send their password
         ElseIf LegacyClients(iIndex).Type = 125 Then
             LegacyClients(iIndex).tVerified = True
         ElseIf LegacyClients(iIndex).Type = 150 Then
@@ -629,7 +632,7 @@ ErrorHandler:
                 [Error] = True
             End If
         ElseIf LegacyClients(iIndex).Type = 140 Then
-            If sTemp = gvsMultiEXPassword Or sTemp = "GARRETRADefault" Then
+            If sTemp = gvsMultiEXPassword Then
                 LegacyClients(iIndex).tVerified = True
                 DisplayActivity("Correct Password", LegacyClients(iIndex).sIPAddress, True)
 
@@ -639,7 +642,7 @@ ErrorHandler:
 
                 SendPasswordResponse(False, iIndex)
             End If
-        ElseIf LegacyClients(iIndex).Type = 145 Then
+        ElseIf LegacyClients(iIndex).Type = 145 And LegacyClients(iIndex).tVerified Then
             'This is the change password command in MultiPanel EX
             If iRequest = 5 Then
                 gvsMultiEXPassword = sTemp
@@ -653,7 +656,6 @@ ErrorHandler:
             Else
                 [Error] = True
             End If
-            Exit Sub
         End If
 
 

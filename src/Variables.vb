@@ -380,6 +380,7 @@ Bad_1:
             lRecvCount = 0
             lDecCount = 0
             MissedPolls = 0
+            PasswordError = 0
             tNeedSysData = False
             tSystemRestore = False
             tAllowTimeout = True

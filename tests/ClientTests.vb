@@ -50,6 +50,18 @@ Public Class ClientTests
     End Sub
 
     <Fact>
+    Public Sub Panel_type_login_alone_is_not_verified_while_a_panel_password_is_set()
+        P.Ui(Sub() FenleTra.Variables.gvsPanelPassword = "pw")
+        Try
+            Using c = P.LoggedInClient(145)
+                Assert.False(P.Ui(Function() FenleTra.Variables.Clients.First(Function(x) x.tConnected AndAlso x.Type = 145).tVerified))
+            End Using
+        Finally
+            P.Ui(Sub() FenleTra.Variables.gvsPanelPassword = "")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Usi_client_is_told_its_login_succeeded()
         Using c = Peer.Connect(P.USIPort)
             Assert.True(WaitUntil(Function() c.Text() = "Login Successful" & vbCrLf))

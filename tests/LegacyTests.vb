@@ -130,6 +130,55 @@ Public Class LegacyTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A panel password set: an admin panel changes the MultiPanel EX password only once it has
+    ''' given the panel password (three wrong ones drop it), and the EX panel then needs the new one.
+    ''' </summary>
+    <Fact>
+    Public Sub MultiPanel_EX_password_changes_only_after_the_panel_password_and_then_is_the_only_one()
+        Dim password = Function(request As Byte, s As String) LegacyFrame(&H80, New Byte() {request, CByte(s.Length)}.Concat(Str(s, s.Length)).ToArray())
+        P.Ui(Sub() gvsPanelPassword = "pw")
+        Try
+            KeepingDatFile(
+                Sub()
+                    Dim before = P.Ui(Function() gvsMultiEXPassword)
+                    P.ClearHistory()
+                    Using admin = LoggedIn(145)
+                        For i = 1 To 3
+                            Dim failures = i
+                            admin.Send(password(5, "new1"))
+                            Assert.True(WaitUntil(Function() P.History().Where(Function(l) l.Contains("Incorrect Password")).Count() = failures))
+                        Next
+                        Assert.True(WaitUntil(Function() admin.Closed))
+                    End Using
+                    Assert.Equal(before, P.Ui(Function() gvsMultiEXPassword))
+                    Using admin = LoggedIn(145)
+                        admin.Send(password(0, "pw"))
+                        Assert.True(P.WaitHistory("Correct Password"))
+                        admin.Send(password(5, "new1"))
+                        Assert.True(WaitUntil(Function() P.Ui(Function() gvsMultiEXPassword) = "new1"))
+                    End Using
+                    Using ex = LoggedIn(140)
+                        ex.Send(password(0, "GARRETRADefault"))
+                        Assert.Equal(LegacyFrame(&H80, 20, 0), ex.WaitFrame(&H80))
+                        ex.Send(password(0, "new1"))
+                        Assert.Equal(LegacyFrame(&H80, 21, 0), ex.WaitFrame(&H80))
+                    End Using
+                End Sub)
+        Finally
+            P.Ui(Sub() gvsPanelPassword = "")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Switcher_levels_reach_legacy_clients_with_the_count_they_carry()
+        Using c = P.LegacyClient()
+            P.Switcher.Current.Send(Frame(&HF3, Sh(0), Sh(0), Sh(0), Sh(3), Sh(2), Sh(10), Sh(20)))
+            Dim levels = c.WaitFrame(&HC3)
+            Assert.Equal(LegacyFrame(&HC3, 0, 2, 0, levels(4), levels(5), 10, 0, 20, 0), levels)
+        End Using
+    End Sub
+
     ''' <summary>Runs body, then puts MultiPanelEX.dat back as it was and reads it again, as the start did.</summary>
     Private Sub KeepingDatFile(body As Action)
         Dim path = IO.Path.Combine(P.Folder, "MultiPanelEX.dat")
