@@ -457,6 +457,7 @@ Wrerror:
 
 rderror:
         ErrorMessage("Error Loading MultiPanelEX File", "File Error")
+        FileClose(fs)
 
     End Sub
     Public Sub SendLegacyPanelDisplayLists(ByVal iIndex As Short, ByRef iType As Short)

@@ -1313,7 +1313,7 @@ Public Sub SendClientInhibitMap(ByVal iIndex As Short)
   iLoopIndex = &H32
   iBig = &H38
   iSmall = &H401
-  For iChan = 0 To iNumOutputs Step iLoopIndex
+  For iChan = 0 To iNumOutputs - 1 Step iLoopIndex
     Clients(iIndex).lTXCount = 0
     bByte = &HF1
     txClientLoadByte(iIndex, bByte)

@@ -464,9 +464,8 @@ ErrorHandler:
 
         iLastOutput = gvaLocalSystem.iLocalOutputCount
 
-        ' With 70 outputs the blocks start at 0, 32 and 64 and hold 32, 32 and 6 entries. When the
-        ' count is an exact multiple of 32, the last pass sends a block with a count of zero.
-        For i = 0 To iLastOutput Step blockCount
+        ' With 70 outputs the blocks start at 0, 32 and 64 and hold 32, 32 and 6 entries.
+        For i = 0 To iLastOutput - 1 Step blockCount
             LegacyClients(iIndex).lTXCount = 0
 
             x = &HF8
@@ -708,6 +707,7 @@ ErrorHandler:
             iCount = gvaLocalSystem.iLocalRelayCount
         ElseIf iType = 10 Then
             iType = 30
+            iCount = gvaLocalSystem.iLocalOptoCount
         Else
             Exit Sub
         End If
@@ -1198,7 +1198,7 @@ ErrorHandler:
 
         txAllLegacyLoadShort(iValue)
 
-        For i = 0 To iCount
+        For i = 0 To iCount - 1
             iLevel = rxReadShort(bDecode, iStartPtr)
             iStartPtr += 2
             txAllLegacyLoadShort(iLevel)
