@@ -122,6 +122,7 @@ SwitcherError:
 DecodeBufferError:
         sMsg = "Decode Buffer Overflow"
         DiskWork.ErrorMessage(sMsg, "Socket Error")
+        gvlSwitcherRxBufOut = k
         gvlSwitcherDecodeCount = 0
 
     End Sub
@@ -193,10 +194,10 @@ DecodeBufferError:
                 iLabelLength = 32
             Case 81
                 sLabel = "All Console Alpha"
-                iRequestType = 80
+                iRequestType = 81
             Case 80
                 sLabel = "Console Alpha"
-                iRequestType = 81
+                iRequestType = 80
             Case 11
                 sLabel = "Local Source Alpha"
                 iRequestType = 11
@@ -367,7 +368,7 @@ DecodeBufferError:
                 BuildLegacyData(40)
 
             ElseIf iSeq = 50 Or iSeq = 50 + 5 Then
-                gviRelayCount = iCount
+                gviTriggerCount = iCount
 
                 For i1 = 0 To MaxSystems
                     gvaSystemAlphas(i1).TriggerAlphas = tSystemTempAlphas(i1).Alphas
@@ -1182,7 +1183,7 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(190, 0, 16383)
+            SendRIONumericInfoRequest(150, 0, 16383)
             Return
         End If
 
@@ -1339,7 +1340,7 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(190, 0, 16383)
+            SendRIONumericInfoRequest(140, 0, 16383)
             Return
         End If
 
@@ -1511,7 +1512,7 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(190, 0, 16383)
+            SendRIONumericInfoRequest(openInfoReq, 0, 16383)
             Return
         End If
 
@@ -1734,14 +1735,14 @@ CommandError:
             gvaLastError.sMessage = smessage
             lLength = lLength + iLength
 
-            timeStr = String.Format(CStr(Now()), "HH:MM:SS")
+            timeStr = Format(Now(), "HH:mm:ss")
 
             seconds = CInt(Val(Left(timeStr, 2)) * 60 * 60)
             seconds = CInt(seconds + (Val(Mid(timeStr, 4, 2)) * 60))
             seconds = CInt(seconds + Val(Right(timeStr, 2)))
             gvaLastError.Time = seconds
 
-            gvaLastError.sDate = String.Format(CStr(Now()), "mmm dd yyyy")
+            gvaLastError.sDate = Format(Now(), "MMM dd yyyy")
 
             If iMsgType >= 13000 And iMsgType < 14000 Then
                 DiskWork.LogInitMessage(iMsgType, gvaLastError.sMessage)
@@ -2150,13 +2151,13 @@ CommandError:
 
                 If bSeq = 15 Then
                     gvaOptoConfig(i) = tmpChanGPIO(i)
-                    gvaOptoConfig(i).sNote = "Note for Opto " & Format(i + 1, "0000")
+                    If gvaOptoConfig(i).sNote = "" Then gvaOptoConfig(i).sNote = "Note for Opto " & Format(i + 1, "0000")
                 ElseIf bSeq = 16 Then
                     gvaRelayConfig(i) = tmpChanGPIO(i)
-                    gvaRelayConfig(i).sNote = "Note for Relay " & Format(i + 1, "0000")
+                    If gvaRelayConfig(i).sNote = "" Then gvaRelayConfig(i).sNote = "Note for Relay " & Format(i + 1, "0000")
                 ElseIf bSeq = 17 Then
                     gvaTriggerConfig(i) = tmpChanGPIO(i)
-                    gvaTriggerConfig(i).sNote = "Note for Trigger " & Format(i + 1, "0000")
+                    If gvaTriggerConfig(i).sNote = "" Then gvaTriggerConfig(i).sNote = "Note for Trigger " & Format(i + 1, "0000")
                 End If
 
             Else
@@ -2899,7 +2900,7 @@ CommandError:
                 End If
 
 
-                tmpChan.FullNumber = lOutChan
+                tmpChan.FullNumber = If((ipVal And 1) = 1, lInChan, lOutChan)
 
                 iFlag = tmpChan.ChannelBaseIndex
 
@@ -3339,6 +3340,10 @@ CommandError:
                 gvaSystemAlphas(iSystem).RelayAlphas(iChannel).Label = TempAlphas.Label
             Case 30, 30 + 5
                 gvaSystemAlphas(iSystem).OptoAlphas(iChannel).Label = TempAlphas.Label
+            Case 50, 50 + 5
+                gvaSystemAlphas(iSystem).TriggerAlphas(iChannel).Label = TempAlphas.Label
+            Case 80, 80 + 1
+                gvaSystemAlphas(iSystem).ConsoleAlphas(iChannel).Label = TempAlphas.Label
         End Select
 
         Return

@@ -53,6 +53,7 @@ BufferOverFlow:
         sErrorMsg = "USI Decode Buffer Overflow"
         sErrorTitle = "Socket Error"
         DiskWork.ErrorMessage(sErrorMsg, sErrorTitle)
+        gvlUSISwitcherRxBufOut = iBufOut
         gvlUSISwitcherDecodeCount = 0 'Added 071106
 
     End Sub

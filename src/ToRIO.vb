@@ -141,31 +141,38 @@ ErrHandler:
         ' Type 80 leaves iMax at 0, so its table goes out with a count of 0 and no entries.
         If iType = 10 Then
             sName = "Source Alpha Table"
-            iMax = gvaLocalSystem.iSystemNumber
+            iMax = 444
             bAlphaLen = 8
+            aAlphas = gvaSystemAlphas(gvaLocalSystem.iSystemNumber).InAlphas
         ElseIf iType = 20 Then
             sName = "Destination Alpha Table"
             iMax = 468
             bAlphaLen = 8
+            aAlphas = gvaSystemAlphas(gvaLocalSystem.iSystemNumber).OutAlphas
         ElseIf iType = 30 Then
             sName = "Opto Alpha Table"
             iMax = 2080
             bAlphaLen = 8
+            aAlphas = gvaSystemAlphas(gvaLocalSystem.iSystemNumber).OptoAlphas
         ElseIf iType = 40 Then
             sName = "Relay Alpha Table"
             iMax = 2080
             bAlphaLen = 8
+            aAlphas = gvaSystemAlphas(gvaLocalSystem.iSystemNumber).RelayAlphas
         ElseIf iType = 70 Then
             sName = "Location Alpha Table"
             iMax = 32
+            aAlphas = gvsLocationAlphas
         ElseIf iType = 80 Then
             sName = "Console Alpha Table"
         ElseIf iType = 11 Then    'Remapped
             sName = "Local Source Alpha Table"
             iMax = 444
+            GetAllAllphas(aAlphas, 11S)
         ElseIf iType = 21 Then    'Remapped
             sName = "Local Destination Alpha Table"
             iMax = 468
+            GetAllAllphas(aAlphas, 21S)
         Else
             sName = "Unknown Alpha Table (" & iType & ")"
             iMax = 444      'Not valid -- just set to something for now!
@@ -193,10 +200,13 @@ ErrHandler:
         b = 8
         txLoadByte(b)
 
+        ' Every type gets an 8-character label here, matching the fixed length in the header.
+        bAlphaLen = 8
+
         ' Each entry is the label followed by its two-byte index. The single-label packet puts the
-        ' number before the label.
+        ' number before the label. Entries past the stored labels go out blank.
         For s = 0 To iMax - 1
-            sError = aAlphas(s).Label
+            sError = If(s < aAlphas.Count, aAlphas(s).Label, "")
             txLoadString(CStr(sError), bAlphaLen)
 
             ' Splits the entry index into two 7-bit bytes, low part first. For example, index 300
@@ -574,7 +584,7 @@ ErrHandler:
             txLoadByte(b)
 
             l = gvaOutChanInfo(iChannel).lLocation
-            txLoadShort(s)
+            txLoadFullInteger(l)
 
 
             s = gvaOutChanInfo(iChannel).iBusType

@@ -65,7 +65,7 @@ Module Variables
     Public gvsTitle As String
     Public gviPollStatus, gviPasswordError, gviPasswordTimeOut, gviPollTimer, gviMaxListSize As Short
     Public gviConnectionCount As Short
-    Public gviSwitcherIn, gviSwitcherOut, gviOptoCount, gviRelayCount As Short
+    Public gviSwitcherIn, gviSwitcherOut, gviOptoCount, gviRelayCount, gviTriggerCount As Short
     Public gviUserInputStart, gviMixBusInputStart, gviNetworkInputStart, gviDSPFXInputStart As Short
     Public gviUSEROutputStart, gviMixBusOutputStart, gviNetworkOutputStart, gviFixedOutputStart, gviDSPFXOutputStart As Short
     Public gviLegacyRequestFirst, gviLegacyRequestCount As Short

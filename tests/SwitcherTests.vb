@@ -71,6 +71,60 @@ Public Class SwitcherTests
         Assert.Contains("init one", Log("SystemInitLog.txt"))
         Assert.Contains("info two", Log("Systemlog.txt"))
         Assert.DoesNotContain("init one", Log("Systemlog.txt") & Log("SwitcherErrorlog.txt"))
+        ' The last message keeps its time of day in seconds.
+        Assert.InRange((CInt(Now.TimeOfDay.TotalSeconds) - P.Ui(Function() FenleTra.Variables.gvaLastError.Time) + 86400) Mod 86400, 0, 60)
+    End Sub
+
+    <Fact>
+    Public Sub Gpio_configuration_keeps_its_note_and_an_input_gain_tally_reaches_legacy_clients_on_its_input()
+        ' Opto 1's configuration, with its note.
+        P.Switcher.Current.Send(Frame(&HFD, Sh(0), Sh(0), Sh(15), Sh(0), Sh(1), Sh(8), Full(8, 0, 0), Full(4, 0, 0), Full(0, 0, 0), Sh(0), Str("DOOR", 8)))
+        Assert.True(P.WaitHistory("Received 1 Opto Configuration"))
+        Using c = P.LoggedInClient(120)
+            c.Send(Frame(&HE7, Sh(&H3FFF), Sh(&H3FFF), Sh(1), Sh(1), Sh(240), Sh(0), Sh(0)))
+            Assert.Contains("DOOR    ", System.Text.Encoding.ASCII.GetString(c.WaitFrame(&HFD)))
+        End Using
+        Using legacy = P.LegacyClient()
+            ' Input 3's trim gain (input bit set, stage 1) is 0.
+            P.Switcher.Current.Send(Frame(&HE3, Sh(0), Sh(0), Sh(1), Sh(1), Sh(1), Sh(1), Sh(0), Full(0, 0, 2)))
+            Assert.Equal(LegacyFrame(&HE3, 1, 1, 1, 0, 2, 0, 0, 0), legacy.WaitFrame(&HE3))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Trigger_alphas_are_stored_whole_or_one_at_a_time_and_leave_the_relay_count()
+        Dim relays = P.Ui(Function() FenleTra.Variables.gviRelayCount)
+        P.Switcher.Current.Send(Alphas(55, 18, "TRG", 16))
+        Assert.True(P.WaitHistory("Received 16 All Event Trigger Alphas"))
+        Assert.Equal(relays, P.Ui(Function() FenleTra.Variables.gviRelayCount))
+        P.Switcher.Current.Send(Frame(&HFC, Sh(0), Sh(0), Sh(50), Sh(1), {8}, Full(18, 0, 2), Str("NEWTRG", 8)))
+        Assert.True(P.WaitHistory("Received 1 Event Trigger Alpha"))
+        Using c = P.LoggedInClient(120)
+            c.Send(Frame(&HE7, Sh(&H3FFF), Sh(&H3FFF), Sh(1), Sh(1), Sh(50), Sh(0), Sh(0)))
+            Dim answer = System.Text.Encoding.ASCII.GetString(c.WaitFrame(&HFC))
+            Assert.Contains("TRG02", answer)
+            Assert.Contains("NEWTRG", answer)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Program_sends_the_source_alpha_table_and_destination_channel_info_to_the_switcher()
+        P.Switcher.Current.Send(StartupReply(15))
+        Assert.True(P.WaitHistory("Received 16 All Source Alphas"))
+        P.Switcher.Current.Skip()
+        P.Ui(Sub() FenleTra.ToRIO.SendRIOAlphas(10))
+        Dim table = P.Switcher.Current.WaitFrame(&HFC)
+        Assert.Equal({10, 444, 8}, {ReadSh(table, 5), ReadSh(table, 7), table(9)})
+        Assert.Equal(Str("SRC01", 8).Concat({0, 0}).Concat(Str("SRC02", 8)).Concat({1, 0}), table.Skip(10).Take(20))
+        ' Output 1's location, a full channel number, follows its notes and link byte.
+        Dim location = P.Ui(Function() FenleTra.Variables.gvaOutChanInfo(0).lLocation)
+        P.Ui(Sub() FenleTra.Variables.gvaOutChanInfo(0).lLocation = &H1000005UI)
+        Try
+            P.Ui(Sub() FenleTra.ToRIO.SendRIOSingleChannelInfo(1, 0))
+            Assert.Equal(Full(1, 0, 5), P.Switcher.Current.WaitFrame(&HD3).Skip(142).Take(5))
+        Finally
+            P.Ui(Sub() FenleTra.Variables.gvaOutChanInfo(0).lLocation = location)
+        End Try
     End Sub
 
     <Fact>
