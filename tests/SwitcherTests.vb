@@ -77,8 +77,8 @@ Public Class SwitcherTests
 
     <Fact>
     Public Sub Gpio_configuration_keeps_its_note_and_an_input_gain_tally_reaches_legacy_clients_on_its_input()
-        ' Opto 1's configuration, with its note.
-        P.Switcher.Current.Send(Frame(&HFD, Sh(0), Sh(0), Sh(15), Sh(0), Sh(1), Sh(8), Full(8, 0, 0), Full(4, 0, 0), Full(0, 0, 0), Sh(0), Str("DOOR", 8)))
+        ' Opto 1's configuration: control value 3 and a note.
+        P.Switcher.Current.Send(Frame(&HFD, Sh(0), Sh(0), Sh(15), Sh(0), Sh(1), Sh(8), Full(8, 0, 0), Full(4, 0, 0), Full(0, 0, 0), Sh(3), Str("DOOR", 8)))
         Assert.True(P.WaitHistory("Received 1 Opto Configuration"))
         Using c = P.LoggedInClient(120)
             c.Send(Frame(&HE7, Sh(&H3FFF), Sh(&H3FFF), Sh(1), Sh(1), Sh(240), Sh(0), Sh(0)))
