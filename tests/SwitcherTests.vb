@@ -108,7 +108,7 @@ Public Class SwitcherTests
     End Sub
 
     <Fact>
-    Public Sub Program_sends_the_source_alpha_table_and_destination_channel_info_to_the_switcher()
+    Public Sub Source_alpha_table_and_destination_channel_info_go_to_the_switcher_as_stored()
         P.Switcher.Current.Send(StartupReply(15))
         Assert.True(P.WaitHistory("Received 16 All Source Alphas"))
         P.Switcher.Current.Skip()
