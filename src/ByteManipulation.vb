@@ -140,15 +140,15 @@ txError:
         gvbTXBuffer(gvlTXCount) = bTempByte
         gvlTXCount = gvlTXCount + 1
 
-        bTempByte = CByte((ldata \ 2 ^ 7) And &H7F)
+        bTempByte = CByte((ldata >> 7) And &H7F)
         gvbTXBuffer(gvlTXCount) = bTempByte
         gvlTXCount = gvlTXCount + 1
 
-        bTempByte = CByte((ldata \ 2 ^ 14) And &H7F)
+        bTempByte = CByte((ldata >> 14) And &H7F)
         gvbTXBuffer(gvlTXCount) = bTempByte
         gvlTXCount = gvlTXCount + 1
 
-        bTempByte = CByte((ldata \ 2 ^ 21) And &H7F)
+        bTempByte = CByte((ldata >> 21) And &H7F)
         gvbTXBuffer(gvlTXCount) = bTempByte
         gvlTXCount = gvlTXCount + 1
         Exit Sub

@@ -343,6 +343,8 @@ WriteIniFileError:
 
 		TempString = "Error Writing tcpserve.ini file"
 
+		FileClose(C)
+
 	End Function
 
 	'*********************************************************************************************
@@ -684,7 +686,9 @@ ReadIniFileError:
 
 		TempString = "Error Reading tcpserve.ini file"
 
-		If Dir(gvsLocalPath & "tcpserve.ini") <> "" Then Kill(gvsLocalPath & "tcpserve.ini")
+		FileClose(i)
+
+		If Dir(gvsLocalPath & "GARRETRAServer.ini") <> "" Then Kill(gvsLocalPath & "GARRETRAServer.ini")
 
 	End Function
 
@@ -875,9 +879,10 @@ LogError:
 
 		TempString1 = "Log File Error"
 
-		ErrorMessage(TempString, TempString1)
-
 		FileClose(i)
+
+		' The failure is logged once; if logging that fails too, it is not logged again
+		If Left(sLogString, Len(TempString)) <> TempString Then ErrorMessage(TempString, TempString1)
 
 	End Sub
 
@@ -914,6 +919,8 @@ LogError:
 		Return True
 
 Error1: 
+
+		FileClose(iFile)
 
 		WriteString = False
 

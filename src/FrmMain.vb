@@ -460,8 +460,8 @@ mnuViewErrorLog_Click_err:
             If gvsTitle <> "" Then sAddition = sAddition & "- " & gvsTitle
             tmrPoll.Enabled = True
             EnableClientSockets(99)
+            OpenSwitcherConnection()
         End If
-        OpenSwitcherConnection()
 
         ' Show in form caption
         Me.Text = sAddition

@@ -26,6 +26,7 @@ Public Class FrmSetup
         Dim tClientTest As Boolean
         Dim tUSITest As Boolean
         Dim tInputBox As uTextbox
+        Dim lUSIPort, lClientPort, lLegacyPort, lSwitcherPort As Integer
 
         ' This text is replaced before it is shown.
         tMessage = "Error Saving Setup data"
@@ -49,8 +50,9 @@ Public Class FrmSetup
                 tOption = MsgBox(tMessage, MsgBoxStyle.OkCancel, "IP Port Change")
                 ' Cancel leaves the dialog open with nothing written to the file.
                 If tOption = MsgBoxResult.Cancel Then Exit Sub
-                gvlUSIIPPort = tPort
-                ' Marks the USI listener for a restart once all fields have passed.
+                lUSIPort = tPort
+                ' Marks the USI listener for a restart, and the port for storing, once all fields
+                ' have passed.
                 tUSITest = True
             End If
         End If
@@ -70,7 +72,7 @@ Public Class FrmSetup
                 tMessage = tMessage & "Please Confirm"
                 tOption = MsgBox(tMessage, MsgBoxStyle.OkCancel, "IP Port Change")
                 If tOption = MsgBoxResult.Cancel Then Exit Sub
-                gvlClientIPPort = tPort
+                lClientPort = tPort
                 tClientTest = True
             End If
         End If
@@ -90,7 +92,7 @@ Public Class FrmSetup
                 tMessage = tMessage & "Please Confirm"
                 tOption = MsgBox(tMessage, MsgBoxStyle.OkCancel, "IP Port Change")
                 If tOption = MsgBoxResult.Cancel Then Exit Sub
-                gvlLegacyIPPort = tPort
+                lLegacyPort = tPort
                 tLegacyTest = True
             End If
         End If
@@ -105,6 +107,7 @@ Public Class FrmSetup
             tPortTest = True
             MsgBox("Invalid Switcher IP Port #. Please reenter a number between 1 and 65535", , "Port Error")
         Else
+            lSwitcherPort = tPort
             If gvlSwitcherIPPort <> tPort Then
                 tMessage = "You have selected a new Switcher IP Port, " & vbNewLine
                 tMessage = tMessage & "Connection will be lost to any current switcher" & vbNewLine
@@ -112,7 +115,6 @@ Public Class FrmSetup
                 tOption = MsgBox(tMessage, MsgBoxStyle.OkCancel, "IP Address Change")
                 If tOption = MsgBoxResult.Cancel Then Exit Sub
                 tIPTest = True
-                gvlSwitcherIPPort = tPort
             End If
         End If
 
@@ -131,7 +133,6 @@ Public Class FrmSetup
                 tOption = MsgBox(tMessage, MsgBoxStyle.OkCancel, "IP Address Change")
                 If tOption = MsgBoxResult.Cancel Then Exit Sub
                 tIPTest = True
-                gvsSwitcherIPAddr = tIPAddress
             End If
         End If
 
@@ -143,15 +144,15 @@ Public Class FrmSetup
         If tPort < 0 Then
             txtMaxDisplay.Text = gviMaxListSize
             tPortTest = True
-        Else
-            gviMaxListSize = tPort
         End If
 
-        ' Any rejected field ends the save here, before the options, reconnects and file write.
+        ' Any rejected field ends the save here, before any value is stored, so the next Ok sees
+        ' and confirms the same changes again.
         If tPortTest = True Then
             Exit Sub
         End If
-        'New IP Port Settings have been saved
+        gviMaxListSize = tPort
+        'New IP Port Settings have been checked
 
         'Assign Direct variables
         gvsTitle = txtTitle.Text
@@ -177,10 +178,12 @@ Public Class FrmSetup
         gvtDisplayUSI = chkDisplayUSI.Checked
         gvtLogMsgFragments = chkLogFragments.Checked
         ' The inverse of the Load line: index 0 to 9 is 1000 to 10000
-        gvlMaxLog = (cmbLogFile.SelectedIndex + 1) * 1000
+        If cmbLogFile.SelectedIndex >= 0 Then gvlMaxLog = (cmbLogFile.SelectedIndex + 1) * 1000
 
-        ' The old connection is closed before the new one opens with the values stored above.
+        ' The old connection is closed before the new one opens with the values stored here.
         If tIPTest = True Then
+            gvsSwitcherIPAddr = tIPAddress
+            gvlSwitcherIPPort = lSwitcherPort
             CloseSwitcherConnection()
             OpenSwitcherConnection()
         End If
@@ -191,18 +194,21 @@ Public Class FrmSetup
             ' port.
             CloseAllClientSockets(1)
             SocketForm.listenSocket.Stop()
+            gvlClientIPPort = lClientPort
             EnableClientSockets(1)
         End If
 
         If tLegacyTest = True Then
             CloseAllClientSockets(2)
             SocketForm.LegacyListenSocket.Stop()
+            gvlLegacyIPPort = lLegacyPort
             EnableClientSockets(2)
         End If
 
         If tUSITest = True Then
             CloseAllClientSockets(3)
             SocketForm.USISocket.Stop()
+            gvlUSIIPPort = lUSIPort
             EnableClientSockets(3)
         End If
 
@@ -281,9 +287,8 @@ Public Class FrmSetup
             cmbLogFile.Items.Add(i & "MB")
         Next i
         ' Maps the stored size to a list index, for example 5000 / 1000 - 1 = 4, which is "5MB". A
-        ' stored value outside 1000 to 10000 gives an index outside 0 to 9. That raises an error,
-        ' and the title, check boxes and tooltips are left unloaded.
-        cmbLogFile.SelectedIndex = (gvlMaxLog / 1000) - 1
+        ' stored value outside 1000 to 10000 has no entry, so none is selected and Ok keeps it.
+        If gvlMaxLog >= 1000 And gvlMaxLog <= 10000 Then cmbLogFile.SelectedIndex = (gvlMaxLog / 1000) - 1
 
         'Display title
         txtTitle.Text = gvsTitle
@@ -412,7 +417,8 @@ PROC_ERR:
         ' Cleared on every key so that an earlier rejected key does not block this one.
         tInvalid = False
 
-        If ((e.KeyCode >= Keys.D0) And (e.KeyCode <= Keys.D9)) Then
+        ' With Shift the top row gives punctuation, not digits
+        If ((e.KeyCode >= Keys.D0) And (e.KeyCode <= Keys.D9)) And Not e.Shift Then
             'Numeric values are allowed, so exit sub
             Exit Sub
         End If

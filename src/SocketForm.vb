@@ -30,11 +30,11 @@ Module SocketForm
                 Index2 = gvlSwitcherRxBufIn + 1
                 For i = 0 To length - 1 Step 1
 
-                    If Index2 = gvlSwitcherRxBufOut Then ' buffer overflow
-                        GoTo Errtrap2
-                    End If
                     If Index2 > 750000 Then
                         Index2 = 0
+                    End If
+                    If Index2 = gvlSwitcherRxBufOut Then ' buffer overflow
+                        GoTo Errtrap2
                     End If
                     gvbSwitcherBuffer(Index2) = rxdata(i)
                     gvlSwitcherRxBufIn = Index2
@@ -82,7 +82,7 @@ Errtrap2:
         new2 = listenSocket.ClientId - 1
         If Not new2 < gviIPCount Then
             ReDim Preserve gvaIPClients(new2)
-            gviIPCount = gviIPCount + 1
+            gviIPCount = new2 + 1
         End If
         If gvaIPClients(new2).tConnected Then
             ErrorMessage("Client ID in use", "Socket Error")
@@ -153,11 +153,11 @@ HandleError:
         If length > 0 Then 'Data
             index3 = Clients(sourceindex).lRxBufIn + 1
             For i = 0 To length - 1 Step 1
-                If index3 = Clients(sourceindex).lRxBufOut Then ' buffer overflow
-                    GoTo BufferOverflow
-                End If
                 If index3 > 750000 Then
                     index3 = 0
+                End If
+                If index3 = Clients(sourceindex).lRxBufOut Then ' buffer overflow
+                    GoTo BufferOverflow
                 End If
                 Clients(sourceindex).bReceiverBuffer(index3) = rxData(i)
                 Clients(sourceindex).lRxBufIn = index3
@@ -186,8 +186,8 @@ BufferOverflow:
         USISocket.ClientName = "Client " & USISocket.ClientId.ToString
         clientNumber = USISocket.ClientId - 1
         If Not clientNumber < gviIPCount Then
-            ReDim Preserve gvaIPClients(gviIPCount)
-            gviIPCount = gviIPCount + 1
+            ReDim Preserve gvaIPClients(clientNumber)
+            gviIPCount = clientNumber + 1
         End If
         If gvaIPClients(clientNumber).tConnected Then
             ErrorMessage("Client ID in use", "USI Socket Error")
@@ -254,11 +254,11 @@ HandleError:
         If length > 0 Then 'Data
             index3 = USIClients(sourceIndex).lRxBufIn + 1
             For i = 0 To length - 1 Step 1
-                If index3 = USIClients(sourceIndex).lRxBufOut Then ' buffer overflow
-                    GoTo BufferOverflow
-                End If
                 If index3 > 750000 Then
                     index3 = 0
+                End If
+                If index3 = USIClients(sourceIndex).lRxBufOut Then ' buffer overflow
+                    GoTo BufferOverflow
                 End If
                 USIClients(sourceIndex).bReceiverBuffer(index3) = rxData(i)
                 USIClients(sourceIndex).lRxBufIn = index3
@@ -290,7 +290,7 @@ BufferOverflow:
         new2 = LegacyListenSocket.ClientId - 1
         If Not new2 < gviIPCount Then
             ReDim Preserve gvaIPClients(new2)
-            gviIPCount = gviIPCount + 1
+            gviIPCount = new2 + 1
         End If
         If gvaIPClients(new2).tConnected Then
             ErrorMessage("Client ID in use", "Socket Error")
@@ -359,11 +359,11 @@ HandleError:
         If length > 0 Then 'Data
             index3 = LegacyClients(sourceIndex).lRxBufIn + 1
             For i = 0 To length - 1 Step 1
-                If index3 = LegacyClients(sourceIndex).lRxBufOut Then ' buffer overflow
-                    GoTo BufferOverflow
-                End If
                 If index3 > 750000 Then
                     index3 = 0
+                End If
+                If index3 = LegacyClients(sourceIndex).lRxBufOut Then ' buffer overflow
+                    GoTo BufferOverflow
                 End If
                 LegacyClients(sourceIndex).bReceiverBuffer(index3) = rxData(i)
                 LegacyClients(sourceIndex).lRxBufIn = index3
@@ -405,11 +405,11 @@ BufferOverflow:
                 Index2 = gvlUSISwitcherRxBufIn + 1
                 For i = 0 To length - 1 Step 1
 
-                    If Index2 = gvlUSISwitcherRxBufOut Then ' buffer overflow
-                        GoTo Errtrap2
-                    End If
                     If Index2 > 50000 Then
                         Index2 = 0
+                    End If
+                    If Index2 = gvlUSISwitcherRxBufOut Then ' buffer overflow
+                        GoTo Errtrap2
                     End If
                     gvbUSISwitcherBuffer(Index2) = rxdata(i)
                     gvlUSISwitcherRxBufIn = Index2
@@ -426,7 +426,7 @@ BufferOverflow:
                     Case 10035 'Windows should do green light for read
                         Exit Do
                     Case Else
-                        ErrorMessage("Error Reading form Switcher" & SwitcherSocket.LastError, "Socket Error")
+                        ErrorMessage("Error Reading form Switcher" & USISendSocket.LastError, "Socket Error")
                         Exit Do
                 End Select
                 Exit Do

@@ -1156,7 +1156,9 @@ Bad_1:
 
             iArrayPoint = iPoint + 1
             ' The last part runs to the end of the text. Val stops at the first character that
-            ' cannot belong to a number, so trailing text is ignored.
+            ' cannot belong to a number, so trailing text is ignored. A value past 255 is refused
+            ' before the conversion, where many digits would overflow the Short.
+            If Math.Abs(Val(Mid(sEntered, iArrayPoint))) > 255 Then Exit Function
             iData = CType(Val(Mid(sEntered, iArrayPoint)), Short)
             If iData < 0 Or iData > 255 Then Exit Function
 
@@ -1164,8 +1166,8 @@ Bad_1:
 
         End Function
         ''' <summary>
-        ''' Returns -1 when the text is longer than five characters or its value is above lMax.
-        ''' Otherwise it returns the value from CInt.
+        ''' Returns -1 when the text is longer than five characters, is not a number or its value
+        ''' is above lMax. Otherwise it returns the value from CInt.
         ''' </summary>
         Public Function ValidateValue(ByVal lMax As Integer) As Integer
 
@@ -1176,6 +1178,7 @@ Bad_1:
             iLength = Len(TextBox.Text)
             If iLength > 5 Then Return -1
 
+            If Not IsNumeric(TextBox.Text) Then Return -1
             If Val(TextBox.Text) > lMax Then Return -1
             Return CInt(TextBox.Text)
 
@@ -1811,7 +1814,7 @@ Bad_1:
         gvsLocalPath = My.Application.Info.DirectoryPath
 
         iLen = Len(gvsLocalPath)
-        gvsLocalPath &= CType(IIf(Mid(My.Application.Info.DirectoryPath, iLen - 1, 1) = "\", "", "\"), String)
+        gvsLocalPath &= CType(IIf(Mid(My.Application.Info.DirectoryPath, iLen, 1) = "\", "", "\"), String)
 
         ReadIniFile()
 

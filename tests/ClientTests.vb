@@ -50,9 +50,17 @@ Public Class ClientTests
     End Sub
 
     <Fact>
-    Public Sub Usi_client_is_told_its_login_succeeded()
+    Public Sub Usi_client_is_told_its_login_succeeded_and_a_client_id_past_the_table_gets_its_entry()
         Using c = Peer.Connect(P.USIPort)
             Assert.True(WaitUntil(Function() c.Text() = "Login Successful" & vbCrLf))
         End Using
+        ' The stand-in's next client id is moved three past the table, as a library may hand out.
+        Dim nextId = GetType(SocketTools.InternetServer).GetField("mNextClientId", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        For Each port In {P.USIPort, P.ClientPort}
+            nextId.SetValue(Nothing, P.Ui(Function() CInt(gviIPCount)) + 3)
+            Using c = Joined(port)
+                Assert.True(P.Ui(Function() gvaIPClients(gviIPCount - 1).tConnected), "port " & port)
+            End Using
+        Next
     End Sub
 End Class

@@ -70,19 +70,38 @@ Public Class DialogTests
     End Sub
 
     <Fact>
-    Public Sub File_Setup_OK_with_an_invalid_port_or_address_shows_its_message_and_saves_nothing()
+    Public Sub File_Setup_OK_with_an_invalid_or_empty_field_shows_its_message_and_saves_nothing_until_OK_again()
         Dim ini = File.ReadAllText(IniPath)
+        Dim port = FreePort()
         Dim setup = Open(Of FrmSetup)(P, P.Form.mnuSetup)
-        P.Ui(Sub()
-                 setup.txtClientIP.Text = "70000"
-                 setup.txtSwitcherIP.Text = "10.1.2"
-             End Sub)
-        Post(P, Sub() setup.cmdOk.PerformClick())
-        Assert.StartsWith("Invalid Client IP Port #", Answer(P))
-        Assert.StartsWith("Invalid Switcher IP Address", Answer(P))
-        Assert.Equal({CStr(P.ClientPort), "127.0.0.1"}, P.Ui(Function() {setup.txtClientIP.Text, setup.txtSwitcherIP.Text}))
-        Assert.True(P.Ui(Function() setup.Visible))
-        Assert.Equal(ini, File.ReadAllText(IniPath))
+        Try
+            P.Ui(Sub()
+                     setup.txtUSI.Text = CStr(port)
+                     setup.txtClientIP.Text = "70000"
+                     setup.txtLegacyPort.Text = ""
+                     setup.txtSwitcherIP.Text = "10.1.2"
+                 End Sub)
+            Post(P, Sub() setup.cmdOk.PerformClick())
+            Assert.StartsWith("You have selected a new USI IP Port", Answer(P))
+            Assert.StartsWith("Invalid Client IP Port #", Answer(P))
+            Assert.StartsWith("Invalid Legacy IP Port #", Answer(P))
+            Assert.StartsWith("Invalid Switcher IP Address", Answer(P))
+            Assert.Equal({CStr(P.ClientPort), CStr(P.LegacyPort), "127.0.0.1"}, P.Ui(Function() {setup.txtClientIP.Text, setup.txtLegacyPort.Text, setup.txtSwitcherIP.Text}))
+            Assert.True(P.Ui(Function() setup.Visible AndAlso gvlUSIIPPort = P.USIPort))
+            Assert.Equal(ini, File.ReadAllText(IniPath))
+            ' The USI port confirmed before is asked again, and its listener moves
+            Post(P, Sub() setup.cmdOk.PerformClick())
+            Assert.StartsWith("You have selected a new USI IP Port", Answer(P))
+            Assert.True(CloseDialogs(P))
+            Joined(port).Dispose()
+        Finally
+            WriteIni(P.Folder, P.SwitcherPort, P.ClientPort, P.LegacyPort, P.USIPort)
+            P.Ui(Sub()
+                     ReadIniFile()
+                     SocketForm.USISocket.Stop()
+                     EnableClientSockets(3)
+                 End Sub)
+        End Try
     End Sub
 
     <Fact>

@@ -110,6 +110,18 @@ Public Class LogTests
     End Sub
 
     <Fact>
+    Public Sub Error_log_that_cannot_be_opened_loses_only_the_messages_of_that_time()
+        WriteEveryLog("before the lock")
+        Using lock As New FileStream(Log("Errorlog.txt"), FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            P.Ui(Sub() ErrorMessage("while locked", "Test"))
+        End Using
+        P.Ui(Sub() ErrorMessage("after the lock", "Test"))
+        Dim text = File.ReadAllText(Log("Errorlog.txt"))
+        Assert.Contains("after the lock", text)
+        Assert.DoesNotContain("while locked", text)
+    End Sub
+
+    <Fact>
     Public Sub A_log_past_its_size_limit_is_renamed_with_its_date_and_a_new_one_started()
         WriteEveryLog("before the limit")
         File.AppendAllText(Log("Eventlog.txt"), New String("x"c, 1024) & vbCrLf)

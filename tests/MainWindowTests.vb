@@ -28,7 +28,7 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
-    Public Sub File_Disable_closes_clients_and_stops_the_three_listeners_and_Enable_starts_them_again()
+    Public Sub File_Disable_closes_clients_the_three_listeners_and_the_switcher_and_Enable_starts_them_again()
         Dim ports = {P.ClientPort, P.LegacyPort, P.USIPort}
         Using client = Joined(P.ClientPort), legacy = Joined(P.LegacyPort)
             P.Ui(Sub() P.Form.mnuEnable.PerformClick())
@@ -38,10 +38,12 @@ Public Class MainWindowTests
                 For Each port In ports
                     Assert.Throws(Of SocketException)(Sub() Peer.Connect(port))
                 Next
+                Assert.False(WaitUntil(Function() P.Ui(Function() SocketForm.SwitcherSocket.IsConnected), 2), "switcher reconnected")
             Finally
                 P.Ui(Sub() P.Form.mnuEnable.PerformClick())
             End Try
         End Using
+        Assert.True(WaitUntil(Function() P.Ui(Function() SocketForm.SwitcherSocket.IsConnected)))
         Assert.Equal("GARRETRA RioBravo Server Module ", P.Ui(Function() P.Form.Text))
         For Each port In ports
             Joined(port).Dispose()
