@@ -688,7 +688,7 @@ ReadIniFileError:
 
 		FileClose(i)
 
-		If Dir(gvsLocalPath & "GARRETRAServer.ini") <> "" Then Kill(gvsLocalPath & "GARRETRAServer.ini")
+		If Dir(gvsLocalPath & "tcpserve.ini") <> "" Then Kill(gvsLocalPath & "tcpserve.ini")
 
 	End Function
 
