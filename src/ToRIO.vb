@@ -162,20 +162,24 @@ ErrHandler:
         ElseIf iType = 70 Then
             sName = "Location Alpha Table"
             iMax = 32
+            bAlphaLen = 8
             aAlphas = gvsLocationAlphas
         ElseIf iType = 80 Then
             sName = "Console Alpha Table"
         ElseIf iType = 11 Then    'Remapped
             sName = "Local Source Alpha Table"
             iMax = 444
+            bAlphaLen = 8
             GetAllAllphas(aAlphas, 11S)
         ElseIf iType = 21 Then    'Remapped
             sName = "Local Destination Alpha Table"
             iMax = 468
+            bAlphaLen = 8
             GetAllAllphas(aAlphas, 21S)
         Else
             sName = "Unknown Alpha Table (" & iType & ")"
             iMax = 444      'Not valid -- just set to something for now!
+            bAlphaLen = 8
         End If
 
         gvlTXCount = 0
@@ -199,9 +203,6 @@ ErrHandler:
         'bMaxAlphaLen 
         b = 8
         txLoadByte(b)
-
-        ' Every type gets an 8-character label here, matching the fixed length in the header.
-        bAlphaLen = 8
 
         ' Each entry is the label followed by its two-byte index. The single-label packet puts the
         ' number before the label. Entries past the stored labels go out blank.
