@@ -34,7 +34,6 @@ Module Constants
     ''' </summary>
     Public Const gcIPADDRESS_SWITCHER As String = "127.0.0.1" 'IP Address of Fore Switcher
     Public Const gcIPPORT_USI As Short = 1350 '(Windows XP version) Port for Server to listen for USI's on 
-    Public Const USI_PORT As Short = gcIPPORT_USI 'Switcher's USI port the server connects to
     Public Const TIMEOUT As Integer = 30 'Switcher connect timeout in seconds
 
     ''' <summary>
@@ -65,8 +64,6 @@ Module Constants
     Public Const gcMAXIPPORT As Integer = 65536
     Public Const gcUSIRECEIVEBUFFERSIZE As Integer = 50000
     Public Const gcUSIDECODEBUFFERSIZE As Integer = 50000
-    Public Const RX_BUF_SIZE As Integer = 50001 'USI switcher receive ring: indexes 0 to 50000
-    Public Const DECODE_BUF_SIZE As Integer = 50000
     Public Const gcIPPACKETSIZE As Short = 16383
 
 
@@ -92,11 +89,6 @@ Module Constants
     Public Const gcLEGACY As Short = 2
     Public Const gcUSI As Short = 3
     Public Const gcALL As Short = 99
-    'Client kinds as CloseAllClientSockets, EnableClientSockets and SendtoClients take them
-    Public Const SUSP_PORT As Short = gcCLIENT
-    Public Const LEGACY_PORT As Short = gcLEGACY
-    Public Const US_PORT As Short = gcUSI
-    Public Const CLOSE_ALL As Short = gcALL
     '-------------------------------------------------------------------------------
 
     Public Const gcRIOBRAVO As Short = 0
@@ -108,7 +100,6 @@ Module Constants
     ''' hold the same number as separate constants.
     ''' </summary>
     Public Const gcNOTDEFINED As Short = 16383
-    Public Const gciCHANNELSNOTSET As Integer = &H3FFF
     ''' <summary>
     ''' -49153 is &amp;HFFFF3FFF. Its low 16 bits equal gcNOTDEFINED (&amp;H3FFF) and every
     ''' higher bit is set.
@@ -169,9 +160,7 @@ Module Constants
     Public Const gcWITHGAIN As Short = 512
     Public Const gcWITHTRANSITION As Short = 1024
     Public Const gcWITHMULTIGAIN As Short = 2048
-    Public Const BIT9 As Short = 512
     Public Const BIT10 As Short = 1024
-    Public Const BIT11 As Short = 2048
 
 #End Region
 #Region "GPIO Configuration"
@@ -298,19 +287,8 @@ Module Constants
     Public Const gcMAXTEMPLATES As Integer = 64
     Public Const gcMAXGROUPITEMS As Integer = 16
 
-    'Server side table sizes
-    Public Const gciMAXSERVERSYSTEMS As Short = 32
-    Public Const gciMAXSERVERBUTTEMPLATES As Short = 64
-    Public Const gciMAXSERVERBUTTONS As Short = 64
-    Public Const gciMAXSERVERDISPLAYLIST As Short = 64
-    Public Const gciMAXTOPOLOGYDEVICES As Short = 64
-    Public Const gciMAXSERVERSYSTEMEVENTS As Short = 1000
-    'The local (enhanced) device: its system number and channel counts
+    'The local (enhanced) device's system number
     Public Const gciENHANCEDDEVICEADDRESS As Short = 0
-    Public Const gviENHANCEDDEVICELNGINPUTSTART As Short = gcMAXLOCALINPUTS
-    Public Const gviENHANCEDDEVICELNGOUTPUTSTART As Short = gcMAXLOCALOUTPUTS
-    Public Const gviENHANCEDDEVICEGPIOCOUNT As Short = gcMAXLOCALOPTOS
-    Public Const gciENHANCEDDEVICEGPIOCOUNT As Short = gcMAXLOCALOPTOS
 
 #End Region
 #Region "Control Panel Type Definitions"
@@ -370,7 +348,6 @@ Module Constants
 
     Public Const gcLOCATIONTYPE As Short = 20
     Public Const gcCONSOLETYPE As Short = 25
-    Public Const TP_CONSOLEII As Short = gcCONSOLETYPE 'Console type as USI commands name it
 
     Public Const gcDEVICEIDTYPE As Short = 30 'Device ID Information
     Public Const gcUNKNOWNTYPE As Short = 255
@@ -429,37 +406,14 @@ Module Constants
     Public Const gcOFFSOURCE_NUCL As Integer = (gcMAXUSERINPUTS_NUCL + gcMAXMIXBUSSES_NUCL + gcMAXNETWORKINPUTS_NUCL + gcMAXDSPFXINPUTS_NUCL)
 
     ''' <summary>
-    ''' Channel type codes as Channel.Type holds them, and the local block starts (RB).
+    ''' Channel type codes as Channel.Type holds them, beside the gc...TYPE codes above.
     ''' </summary>
     Public NotInheritable Class Chan
-        Public Const SRC_USERINPUT As Short = gcUSERINPUTTYPE
-        Public Const SRC_MIXBUSINPUT As Short = gcMIXBUSINPUTTYPE
-        Public Const SRC_NETWORKINPUT As Short = gcNETWORKINPUTTYPE
-        Public Const SRC_DSPFXINPUT As Short = gcDSPFXINPUTTYPE
-        Public Const DST_USEROUTPUT As Short = gcUSEROUTPUTTYPE
-        Public Const DST_MIXBUSOUTPUT As Short = gcMIXBUSOUTPUTTYPE
-        Public Const DST_NETWORKOUTPUT As Short = gcNETWORKOUTPUTTYPE
-        Public Const DST_FIXEDOUTPUT As Short = gcFIXEDOUTPUTTYPE
-        Public Const SRC_OPTO As Short = gcOPTOTYPE
-        Public Const SRC_RELAY As Short = gcRELAYTYPE
-        Public Const DST_DSPFXOUTPUT As Short = gcDSPFXOUTPUTTYPE
         Public Const DST_OPTO As Short = 12
         Public Const DST_RELAY As Short = 13
         Public Const DVC_OPTO As Short = 16
         Public Const DVC_RELAY As Short = 17
         Public Const DVC_TRIGGER As Short = 18
-
-        Public Const SRC_USERINPUT_LOCALSTARTINDEX As Short = gcUSERINPUTSTART_RB
-        Public Const SRC_MIXBUSINPUT_LOCALSTARTINDEX As Short = gcMIXBUSINPUTSTART_RB
-        Public Const SRC_NETWORKINPUT_LOCALSTARTINDEX As Short = gcNETWORKINPUTSTART_RB
-        Public Const SRC_DSPFXINPUT_LOCALSTARTINDEX As Short = gcDSPFXINPUTSTART_RB
-        Public Const DST_USEROUTPUT_LOCALSTARTINDEX As Short = gcUSEROUTPUTSTART_RB
-        Public Const DST_MIXBUSOUTPUT_LOCALSTARTINDEX As Short = gcMIXBUSOUTPUTSTART_RB
-        Public Const DST_NETWORKOUTPUT_LOCALSTARTINDEX As Short = gcNETWORKOUTPUTSTART_RB
-        Public Const DST_FIXEDOUTPUT_LOCALSTARTINDEX As Short = gcFIXEDOUTPUTSTART_RB
-        Public Const DST_DSPFXOUTPUT_LOCALSTARTINDEX As Short = gcDSPFXOUTPUTSTART_RB
-
-        Public Const DVC_LOC_METER_BUS_COUNT As Integer = gcMAXMETERS
     End Class
 
     '===================================================================================

@@ -23,10 +23,10 @@ Module SwitcherUSI
             ' Advance before reading, so gvlUSISwitcherRxBufOut always points at the last byte
             ' consumed, not the next one to read.
             iBufOut = iBufOut + 1 '...bump the output pointer
-            If iBufOut > (RX_BUF_SIZE - 1) Then iBufOut = 0 '...and wraparound if need be
-            ' Checked before the store, so the write below never goes past index DECODE_BUF_SIZE -
+            If iBufOut > gcUSIRECEIVEBUFFERSIZE Then iBufOut = 0 '...and wraparound if need be
+            ' Checked before the store, so the write below never goes past index gcUSIDECODEBUFFERSIZE -
             ' 1.
-            If gvlUSISwitcherDecodeCount = DECODE_BUF_SIZE Then GoTo BufferOverFlow
+            If gvlUSISwitcherDecodeCount = gcUSIDECODEBUFFERSIZE Then GoTo BufferOverFlow
             bSwitcherDecodeData = gvbUSISwitcherBuffer(iBufOut)
 
             'Fist thing to do is to detect the first byte of a message. First byte will have a 1 in HI bit
@@ -60,7 +60,7 @@ BufferOverFlow:
 
     ''' <summary>
     ''' Values held zero-based here are sent one-based: local system, console, and the input's
-    ''' System and a get +1. TP_CONSOLEII and the input's Type go out unchanged.
+    ''' System and a get +1. gcCONSOLETYPE and the input's Type go out unchanged.
     ''' </summary>
     Public Sub SendAdvancedUSIConsoleCommand(ByVal iInput As Short, ByVal iConsole As Short, ByVal iState As Short)
         'For given input, tie to the console specified
@@ -79,7 +79,7 @@ BufferOverFlow:
         txUSISwitcherLoadByte(bOpCode)
         sOutput = "25:" & NumbertoString(iState, 2) & ":" '25=Console II control. state is 0 for release of tie 1 for a new tie
         sOutput = sOutput & NumbertoString(gvaLocalSystem.iSystemNumber + 1, 3) & "."
-        sOutput = sOutput & NumbertoString(TP_CONSOLEII, 3) & "."
+        sOutput = sOutput & NumbertoString(gcCONSOLETYPE, 3) & "."
         sOutput = sOutput & NumbertoString(iConsole + 1, 4) & ":"
         ' The source is addressed by the full channel stored for this input, not by iInput itself.
         lInput = gvaLegacyInData(iInput).lFullChannel

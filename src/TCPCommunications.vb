@@ -76,7 +76,7 @@ ErrorHandler:
     End Sub
 
     ''' <summary>
-    ''' Same host as the main switcher but the fixed USI_PORT. Unlike OpenSwitcherConnection there
+    ''' Same host as the main switcher but the fixed gcIPPORT_USI. Unlike OpenSwitcherConnection there
     ''' is no demo-mode check and the label is not changed.
     ''' </summary>
     Public Sub OpenUSISwitcherConnection()
@@ -90,7 +90,7 @@ ErrorHandler:
         On Error GoTo ErrorHandler
 
         '*Handles Remote I/O'
-        If Not SocketForm.USISendSocket.Connect(gvsSwitcherIPAddr, USI_PORT, TIMEOUT) Then
+        If Not SocketForm.USISendSocket.Connect(gvsSwitcherIPAddr, gcIPPORT_USI, TIMEOUT) Then
             '...Return an error, cannot connect to host
             sDebug = SocketForm.USISendSocket.LastErrorString
             sErrorTitle = "Socket Error"
@@ -132,7 +132,7 @@ ErrorHandler:
     End Sub
 
     ''' <summary>
-    ''' iType picks which kind of client to drop: SUSP_PORT, US_PORT or LEGACY_PORT, or CLOSE_ALL
+    ''' iType picks which kind of client to drop: gcCLIENT, gcUSI or gcLEGACY, or gcALL
     ''' for all three. Each kind lives in its own array (Clients, USIClients, LegacyClients),
     ''' reached through gvaIPClients(i).iIndex. Closed entries stay in gvaIPClients with tConnected
     ''' False, and gviIPCount is not reduced.
@@ -154,7 +154,7 @@ ErrorHandler:
             If gvaIPClients(iCount).tConnected = True Then
                 iIndex = gvaIPClients(iCount).iIndex
                 'Is it right one to be closing for this type?
-                If (gvaIPClients(iCount).iType = SUSP_PORT) And ((iType = SUSP_PORT) Or (iType = CLOSE_ALL)) Then
+                If (gvaIPClients(iCount).iType = gcCLIENT) And ((iType = gcCLIENT) Or (iType = gcALL)) Then
                     '*Handles Remote I/O
                     SocketForm.listenSocket.Disconnect(Clients(iIndex).iHandle)
                     sDebug = "Client disconnected from server - User"
@@ -163,7 +163,7 @@ ErrorHandler:
                     Clients(iIndex).Disconnect() 'Clear the current socket
                     gvaIPClients(iCount).tConnected = False
                 End If
-                If (gvaIPClients(iCount).iType = US_PORT) And ((iType = US_PORT) Or (iType = CLOSE_ALL)) Then
+                If (gvaIPClients(iCount).iType = gcUSI) And ((iType = gcUSI) Or (iType = gcALL)) Then
                     '*Handles Remote I/O
                     SocketForm.USISocket.Disconnect(USIClients(iIndex).iHandle)
                     sDebug = "USI Client disconnected from server - User"
@@ -172,7 +172,7 @@ ErrorHandler:
                     USIClients(iIndex).Disconnect() 'Clear the current socket
                     gvaIPClients(iCount).tConnected = False
                 End If
-                If (gvaIPClients(iCount).iType = LEGACY_PORT) And ((iType = LEGACY_PORT) Or (iType = CLOSE_ALL)) Then
+                If (gvaIPClients(iCount).iType = gcLEGACY) And ((iType = gcLEGACY) Or (iType = gcALL)) Then
                     '*Handles Remote I/O
                     SocketForm.LegacyListenSocket.Disconnect(LegacyClients(iIndex).iHandle)
                     sDebug = "Legacy client disconnected from server - User"
@@ -195,7 +195,7 @@ ErrorHandler:
 
     ''' <summary>
     ''' Starts the listeners chosen by iType on every local interface (IPAddress.Any), each with
-    ''' MAX_CONNECTIONS. A port of 0 or less skips that listener. If the SUSP or USI listener fails
+    ''' MAX_CONNECTIONS. A port of 0 or less skips that listener. If the client or USI listener fails
     ''' to start, the ones after it are not started; a legacy failure is only reported.
     ''' </summary>
     Public Sub EnableClientSockets(ByVal iType As Short)
@@ -210,7 +210,7 @@ ErrorHandler:
         'Open the Socket to listen for clients on the state port 
         '*Handles Remote I/O
         Dim addr As System.Net.IPAddress = System.Net.IPAddress.Any
-        If (iType = SUSP_PORT) Or (iType = CLOSE_ALL) Then
+        If (iType = gcCLIENT) Or (iType = gcALL) Then
             If gvlClientIPPort > 0 Then
                 If SocketForm.listenSocket.Start(addr.ToString, CInt(gvlClientIPPort), MAX_CONNECTIONS) Then
                     gviConnected(gcCLIENT) = 1
@@ -226,7 +226,7 @@ ErrorHandler:
             End If
         End If
 
-        If (iType = US_PORT) Or (iType = CLOSE_ALL) Then
+        If (iType = gcUSI) Or (iType = gcALL) Then
             If gvlUSIIPPort > 0 Then
                 If SocketForm.USISocket.Start(addr.ToString, CInt(gvlUSIIPPort), MAX_CONNECTIONS) Then
                     'Nothing yet
@@ -242,7 +242,7 @@ ErrorHandler:
             End If
         End If
 
-        If (iType = LEGACY_PORT) Or (iType = CLOSE_ALL) Then
+        If (iType = gcLEGACY) Or (iType = gcALL) Then
             If gvlLegacyIPPort > 0 Then
                 If SocketForm.LegacyListenSocket.Start(addr.ToString, CInt(gvlLegacyIPPort), MAX_CONNECTIONS) Then
                     'Nothing yet
@@ -316,7 +316,7 @@ ErrorHandler:
 
 
     ''' <summary>
-    ''' CLOSE_ALL here means every client type. SUSP and legacy clients get only the first lTXCount
+    ''' gcALL here means every client type. Client and legacy clients get only the first lTXCount
     ''' bytes of bSend, taken from their own record; USI clients get the whole array.
     ''' </summary>
     Public Sub SendtoClients(ByVal bSend As Byte(), ByVal iType As Short)
@@ -334,13 +334,13 @@ ErrorHandler:
             If gvaIPClients(iCount).tConnected = True Then
                 iIndex = gvaIPClients(iCount).iIndex
                 ' ElseIf chain: each entry is matched against at most one client type.
-                If (gvaIPClients(iCount).iType = SUSP_PORT) And ((iType = SUSP_PORT) Or (iType = CLOSE_ALL)) Then
+                If (gvaIPClients(iCount).iType = gcCLIENT) And ((iType = gcCLIENT) Or (iType = gcALL)) Then
                     '*Handles Remote I/O
                     SocketForm.listenSocket.Write(Clients(iIndex).iHandle, bSend, Clients(iIndex).lTXCount)
-                ElseIf (gvaIPClients(iCount).iType = LEGACY_PORT) And ((iType = LEGACY_PORT) Or (iType = CLOSE_ALL)) Then
+                ElseIf (gvaIPClients(iCount).iType = gcLEGACY) And ((iType = gcLEGACY) Or (iType = gcALL)) Then
                     '*Handles Remote I/O
                     SocketForm.LegacyListenSocket.Write(LegacyClients(iIndex).iHandle, bSend, LegacyClients(iIndex).lTXCount)
-                ElseIf (gvaIPClients(iCount).iType = US_PORT) And ((iType = US_PORT) Or (iType = CLOSE_ALL)) Then
+                ElseIf (gvaIPClients(iCount).iType = gcUSI) And ((iType = gcUSI) Or (iType = gcALL)) Then
                     '*Handles Remote I/O*
                     'NOTE: USI messages have no leading count
                     SocketForm.USISocket.Write(USIClients(iIndex).iHandle, bSend)

@@ -1004,15 +1004,15 @@ ErrHandler:
         txLoadFullInteger(l)
 
         'iGain
-        If iType And BIT9 Then
-            ' Gain is present only when BIT9 of the take type is set, and the device block only
-            ' when BIT11 is set, so the packet length depends on both bits.
+        If iType And gcWITHGAIN Then
+            ' Gain is present only when gcWITHGAIN of the take type is set, and the device block only
+            ' when gcWITHMULTIGAIN is set, so the packet length depends on both bits.
             s = aCrosspointData.iGain
             txLoadShort(s)
         End If
 
         'DEVICE INFO
-        If iType And BIT11 Then
+        If iType And gcWITHMULTIGAIN Then
 
             cx.Channel = aCrosspointData.iDeviceID
             cx.Type = 30

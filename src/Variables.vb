@@ -1309,20 +1309,20 @@ Bad_1:
             Dim iReturn As Short
 
             Select Case m_Type
-                Case Chan.SRC_USERINPUT : iReturn = gviUserInputStart
-                Case Chan.SRC_MIXBUSINPUT : iReturn = gviMixBusInputStart
-                Case Chan.SRC_NETWORKINPUT : iReturn = gviNetworkInputStart
-                Case Chan.SRC_DSPFXINPUT : iReturn = gviDSPFXInputStart
+                Case gcUSERINPUTTYPE : iReturn = gviUserInputStart
+                Case gcMIXBUSINPUTTYPE : iReturn = gviMixBusInputStart
+                Case gcNETWORKINPUTTYPE : iReturn = gviNetworkInputStart
+                Case gcDSPFXINPUTTYPE : iReturn = gviDSPFXInputStart
 
-                Case Chan.DST_USEROUTPUT : iReturn = gviUSEROutputStart
-                Case Chan.DST_MIXBUSOUTPUT : iReturn = gviMixBusOutputStart
-                Case Chan.DST_NETWORKOUTPUT : iReturn = gviNetworkOutputStart
-                Case Chan.DST_FIXEDOUTPUT : iReturn = gviFixedOutputStart
+                Case gcUSEROUTPUTTYPE : iReturn = gviUSEROutputStart
+                Case gcMIXBUSOUTPUTTYPE : iReturn = gviMixBusOutputStart
+                Case gcNETWORKOUTPUTTYPE : iReturn = gviNetworkOutputStart
+                Case gcFIXEDOUTPUTTYPE : iReturn = gviFixedOutputStart
 
-                Case Chan.DST_DSPFXOUTPUT : iReturn = gviDSPFXOutputStart
+                Case gcDSPFXOUTPUTTYPE : iReturn = gviDSPFXOutputStart
 
-                Case Chan.SRC_OPTO : iReturn = 0
-                Case Chan.SRC_RELAY : iReturn = 0
+                Case gcOPTOTYPE : iReturn = 0
+                Case gcRELAYTYPE : iReturn = 0
 
                 Case Chan.DVC_OPTO : iReturn = 0
                 Case Chan.DVC_RELAY : iReturn = 0
@@ -1867,22 +1867,22 @@ Bad_1:
 
         ' System-specific high level info.
 
-        gviSwitcherIn = gviENHANCEDDEVICELNGINPUTSTART
-        gviSwitcherOut = gviENHANCEDDEVICELNGOUTPUTSTART
+        gviSwitcherIn = gcMAXLOCALINPUTS
+        gviSwitcherOut = gcMAXLOCALOUTPUTS
 
 
-        gviOptoCount = CType(gciENHANCEDDEVICEGPIOCOUNT, Short)
-        gviRelayCount = CType(gciENHANCEDDEVICEGPIOCOUNT, Short)
+        gviOptoCount = gcMAXLOCALOPTOS
+        gviRelayCount = gcMAXLOCALRELAYS
 
         ' Initialize the array of crosspoint status
         gvaCrosspoint.Init(gviSwitcherOut)
 
         ' Inhibit Maps
-        ReDim gvaInhibitMaps(gviENHANCEDDEVICELNGOUTPUTSTART)
+        ReDim gvaInhibitMaps(gcMAXLOCALOUTPUTS)
 
         Dim m As Integer
 
-        For m = 0 To gviENHANCEDDEVICELNGOUTPUTSTART - 1
+        For m = 0 To gcMAXLOCALOUTPUTS - 1
             gvaInhibitMaps(m).init()
 
         Next m
@@ -1915,26 +1915,26 @@ Bad_1:
         Next i
 
         For iIndex = 0 To 15
-            ' Each console gets a meter bus array of DVC_LOC_METER_BUS_COUNT + 1 entries.
-            gvaConsoles(iIndex).Init(Chan.DVC_LOC_METER_BUS_COUNT)
+            ' Each console gets a meter bus array of gcMAXMETERS + 1 entries.
+            gvaConsoles(iIndex).Init(gcMAXMETERS)
         Next
 
         ' Relay, Opto and Trigger Status Arrays
-        ReDim gviRelayState(gviENHANCEDDEVICEGPIOCOUNT)
-        ReDim gviOptoState(gviENHANCEDDEVICEGPIOCOUNT)
+        ReDim gviRelayState(gcMAXLOCALRELAYS)
+        ReDim gviOptoState(gcMAXLOCALOPTOS)
         ReDim gviTriggerState(1024)
 
         ' Relay, Opto and Trigger config Array
-        ReDim gvaRelayConfig(gviENHANCEDDEVICEGPIOCOUNT)
-        ReDim gvaOptoConfig(gviENHANCEDDEVICEGPIOCOUNT)
+        ReDim gvaRelayConfig(gcMAXLOCALRELAYS)
+        ReDim gvaOptoConfig(gcMAXLOCALOPTOS)
         ReDim gvaTriggerConfig(1024)
 
 
-        ReDim gvaInChanInfo(gviENHANCEDDEVICELNGINPUTSTART)
-        ReDim gvaOutChanInfo(gviENHANCEDDEVICELNGOUTPUTSTART)
+        ReDim gvaInChanInfo(gcMAXLOCALINPUTS)
+        ReDim gvaOutChanInfo(gcMAXLOCALOUTPUTS)
 
 
-        For i = 0 To gviENHANCEDDEVICELNGOUTPUTSTART - 1
+        For i = 0 To gcMAXLOCALOUTPUTS - 1
             gvaOutChanInfo(i).Mutes.Init()
 
         Next i
@@ -1942,20 +1942,20 @@ Bad_1:
 
         ' Both bounds use count minus one, so the grid holds exactly the template count by the
         ' button count.
-        ReDim gvaSwitcherButtons(gciMAXSERVERBUTTEMPLATES - 1, gciMAXSERVERBUTTONS - 1)
+        ReDim gvaSwitcherButtons(gcMAXTEMPLATES - 1, gcMAXBUTTONS - 1)
 
         Dim iButton As Integer
 
-        For i = 0 To gciMAXSERVERBUTTEMPLATES - 1
+        For i = 0 To gcMAXTEMPLATES - 1
 
-            For iButton = 0 To gciMAXSERVERBUTTONS - 1
+            For iButton = 0 To gcMAXBUTTONS - 1
 
-                ' Every button starts with mute types and both items set to gciCHANNELSNOTSET.
+                ' Every button starts with mute types and both items set to gcNOTDEFINED.
                 gvaSwitcherButtons(i, iButton).iPrimaryType = gcbsMUTE
                 gvaSwitcherButtons(i, iButton).iSecondaryType = gcbsMUTE
                 gvaSwitcherButtons(i, iButton).iTallyType = gcbsMUTE
-                gvaSwitcherButtons(i, iButton).lItem1 = gciCHANNELSNOTSET
-                gvaSwitcherButtons(i, iButton).lItem2 = gciCHANNELSNOTSET
+                gvaSwitcherButtons(i, iButton).lItem1 = gcNOTDEFINED
+                gvaSwitcherButtons(i, iButton).lItem2 = gcNOTDEFINED
                 gvaSwitcherButtons(i, iButton).GroupItems.Init()
 
             Next iButton
@@ -1963,17 +1963,17 @@ Bad_1:
 
         ' The bound is inclusive. gvaInDispList and gvaOutDispList are declared with 65 entries, 0
         ' to 64.
-        For i = 0 To gciMAXSERVERDISPLAYLIST
+        For i = 0 To gcMAXDISPLAYLISTS
             gvaInDispList(i).Init()
             gvaOutDispList(i).Init()
         Next i
 
 
-        For i = 0 To gciMAXTOPOLOGYDEVICES
+        For i = 0 To gcMAXDEVICEID
             gvaDeviceID(i).Init()
         Next
 
-        For i = 0 To gciMAXSERVERSYSTEMEVENTS
+        For i = 0 To gcMAXAUTOEVENTS
             gvaSystemAutoEvents(i).Init()
         Next i
 
@@ -1982,21 +1982,21 @@ Bad_1:
 
         ' These block starts feed Channel.GetChannelOffset. Channel indexes read before this point
         ' use 0 for every block.
-        gviUserInputStart = Chan.SRC_USERINPUT_LOCALSTARTINDEX
+        gviUserInputStart = gcUSERINPUTSTART_RB
 
 
-        gviMixBusInputStart = Chan.SRC_MIXBUSINPUT_LOCALSTARTINDEX
-        gviNetworkInputStart = Chan.SRC_NETWORKINPUT_LOCALSTARTINDEX
-        gviDSPFXInputStart = Chan.SRC_DSPFXINPUT_LOCALSTARTINDEX
+        gviMixBusInputStart = gcMIXBUSINPUTSTART_RB
+        gviNetworkInputStart = gcNETWORKINPUTSTART_RB
+        gviDSPFXInputStart = gcDSPFXINPUTSTART_RB
 
 
-        gviUSEROutputStart = Chan.DST_USEROUTPUT_LOCALSTARTINDEX
+        gviUSEROutputStart = gcUSEROUTPUTSTART_RB
 
-        gviMixBusOutputStart = Chan.DST_MIXBUSOUTPUT_LOCALSTARTINDEX
-        gviNetworkOutputStart = Chan.DST_NETWORKOUTPUT_LOCALSTARTINDEX
-        gviFixedOutputStart = Chan.DST_FIXEDOUTPUT_LOCALSTARTINDEX
+        gviMixBusOutputStart = gcMIXBUSOUTPUTSTART_RB
+        gviNetworkOutputStart = gcNETWORKOUTPUTSTART_RB
+        gviFixedOutputStart = gcFIXEDOUTPUTSTART_RB
 
-        gviDSPFXOutputStart = Chan.DST_DSPFXOUTPUT_LOCALSTARTINDEX
+        gviDSPFXOutputStart = gcDSPFXOUTPUTSTART_RB
 
         ' Stays True until step 2 of SystemStartup clears it.
         gvtLostConnect = True
@@ -2018,22 +2018,22 @@ Bad_Init_Vars:
         'called any time we receive an XX,a,b command
         'need to check value a
 
-        If iSystem > gciMAXSERVERSYSTEMS Then Exit Sub
+        If iSystem > gcMAXSYSTEMS Then Exit Sub
 
         Select Case iChannelType
 
-            Case Chan.SRC_USERINPUT : gvaSystems(iSystem).iUserInputCount = iCount
-            Case Chan.SRC_MIXBUSINPUT : gvaSystems(iSystem).iBusInputCount = iCount
-            Case Chan.SRC_NETWORKINPUT : gvaSystems(iSystem).iNetworkInputCount = iCount
-            Case Chan.SRC_DSPFXINPUT : gvaSystems(iSystem).iFxInputCount = iCount
+            Case gcUSERINPUTTYPE : gvaSystems(iSystem).iUserInputCount = iCount
+            Case gcMIXBUSINPUTTYPE : gvaSystems(iSystem).iBusInputCount = iCount
+            Case gcNETWORKINPUTTYPE : gvaSystems(iSystem).iNetworkInputCount = iCount
+            Case gcDSPFXINPUTTYPE : gvaSystems(iSystem).iFxInputCount = iCount
 
-            Case Chan.DST_USEROUTPUT : gvaSystems(iSystem).iUserOutputCount = iCount
-            Case Chan.DST_MIXBUSOUTPUT : gvaSystems(iSystem).iBusOutputCount = iCount
-            Case Chan.DST_NETWORKOUTPUT : gvaSystems(iSystem).iNetworkOutputCount = iCount
-            Case Chan.DST_FIXEDOUTPUT : gvaSystems(iSystem).iFixedOutputCount = iCount
+            Case gcUSEROUTPUTTYPE : gvaSystems(iSystem).iUserOutputCount = iCount
+            Case gcMIXBUSOUTPUTTYPE : gvaSystems(iSystem).iBusOutputCount = iCount
+            Case gcNETWORKOUTPUTTYPE : gvaSystems(iSystem).iNetworkOutputCount = iCount
+            Case gcFIXEDOUTPUTTYPE : gvaSystems(iSystem).iFixedOutputCount = iCount
             ' GPIO and trigger block counts are accepted but not stored.
-            Case Chan.SRC_OPTO
-            Case Chan.SRC_RELAY
+            Case gcOPTOTYPE
+            Case gcRELAYTYPE
 
             Case Chan.DST_OPTO
             Case Chan.DST_RELAY
@@ -2050,25 +2050,25 @@ Bad_Init_Vars:
 
     Public Sub RecordChannelBlockStart(ByVal iSystem As Short, ByVal iChannelType As Short, ByVal iStart As Short)
 
-        ' System numbers above gciMAXSERVERSYSTEMS are dropped without a message.
-        If iSystem > gciMAXSERVERSYSTEMS Then Exit Sub
+        ' System numbers above gcMAXSYSTEMS are dropped without a message.
+        If iSystem > gcMAXSYSTEMS Then Exit Sub
 
         Select Case iChannelType
 
-            Case Chan.SRC_USERINPUT : gvaSystems(iSystem).iUserInputStart = iStart
-            Case Chan.SRC_MIXBUSINPUT : gvaSystems(iSystem).iBusInputStart = iStart
-            Case Chan.SRC_NETWORKINPUT : gvaSystems(iSystem).iNetworkInputStart = iStart
-            Case Chan.SRC_DSPFXINPUT : gvaSystems(iSystem).iFxInputStart = iStart
+            Case gcUSERINPUTTYPE : gvaSystems(iSystem).iUserInputStart = iStart
+            Case gcMIXBUSINPUTTYPE : gvaSystems(iSystem).iBusInputStart = iStart
+            Case gcNETWORKINPUTTYPE : gvaSystems(iSystem).iNetworkInputStart = iStart
+            Case gcDSPFXINPUTTYPE : gvaSystems(iSystem).iFxInputStart = iStart
 
             ' The user output start goes into iOutputChannelStart. iUserOutputStart is not written
             ' by this routine.
-            Case Chan.DST_USEROUTPUT : gvaSystems(iSystem).iOutputChannelStart = iStart
-            Case Chan.DST_MIXBUSOUTPUT : gvaSystems(iSystem).iBusOutputStart = iStart
-            Case Chan.DST_NETWORKOUTPUT : gvaSystems(iSystem).iNetworkOutputStart = iStart
-            Case Chan.DST_FIXEDOUTPUT : gvaSystems(iSystem).iFixedOutputStart = iStart
+            Case gcUSEROUTPUTTYPE : gvaSystems(iSystem).iOutputChannelStart = iStart
+            Case gcMIXBUSOUTPUTTYPE : gvaSystems(iSystem).iBusOutputStart = iStart
+            Case gcNETWORKOUTPUTTYPE : gvaSystems(iSystem).iNetworkOutputStart = iStart
+            Case gcFIXEDOUTPUTTYPE : gvaSystems(iSystem).iFixedOutputStart = iStart
 
-            Case Chan.SRC_OPTO
-            Case Chan.SRC_RELAY
+            Case gcOPTOTYPE
+            Case gcRELAYTYPE
 
             Case Chan.DST_OPTO
             Case Chan.DST_RELAY
@@ -2087,7 +2087,7 @@ Bad_Init_Vars:
         'called any time we receive a XX,cc command where cc=count
         'need to check value c
 
-        If iSystem > gciMAXSERVERSYSTEMS Then Exit Sub
+        If iSystem > gcMAXSYSTEMS Then Exit Sub
 
         ' Local and all-systems codes share one field: 10 and 15 both set the input count, 20 and
         ' 25 the output count, and so on. Code 14 and any code not listed are accepted and
@@ -2599,7 +2599,7 @@ Bad_Init_Vars:
         Dim iCount As Short
 
         If iType = 15 Then
-            For i = 0 To gciMAXSERVERSYSTEMS - 1
+            For i = 0 To gcMAXSYSTEMS - 1
                 ' The count in gvaSystems decides how many entries are read. The matching list in
                 ' gvaSystemAlphas must hold at least that many, or the handler ends the build,
                 ' returns 0 and leaves the partial list in place.
@@ -2615,7 +2615,7 @@ Bad_Init_Vars:
             Next i
 
         ElseIf iType = 25 Then
-            For i = 0 To gciMAXSERVERSYSTEMS - 1
+            For i = 0 To gcMAXSYSTEMS - 1
                 iAlphaCount = gvaSystems(i).iOutputChannelCount
                 For iIndex = 0 To iAlphaCount - 1
                     aAlphas.Add(New uAlphas)
@@ -2626,7 +2626,7 @@ Bad_Init_Vars:
             Next i
 
         ElseIf iType = 35 Then
-            For i = 0 To gciMAXSERVERSYSTEMS - 1
+            For i = 0 To gcMAXSYSTEMS - 1
                 iAlphaCount = gvaSystems(i).iOptoCount
                 For iIndex = 0 To iAlphaCount - 1
                     aAlphas.Add(New uAlphas)
@@ -2637,7 +2637,7 @@ Bad_Init_Vars:
             Next i
 
         ElseIf iType = 45 Then
-            For i = 0 To gciMAXSERVERSYSTEMS - 1
+            For i = 0 To gcMAXSYSTEMS - 1
                 iAlphaCount = gvaSystems(i).iRelayCount
                 For iIndex = 0 To iAlphaCount - 1
                     aAlphas.Add(New uAlphas)
@@ -2648,7 +2648,7 @@ Bad_Init_Vars:
             Next i
 
         ElseIf iType = 55 Then
-            For i = 0 To gciMAXSERVERSYSTEMS - 1
+            For i = 0 To gcMAXSYSTEMS - 1
                 iAlphaCount = gvaSystems(i).iTriggerCount
                 For iIndex = 0 To iAlphaCount - 1
                     aAlphas.Add(New uAlphas)
@@ -2659,7 +2659,7 @@ Bad_Init_Vars:
             Next i
 
         ElseIf iType = 81 Then
-            For i = 0 To gciMAXSERVERSYSTEMS - 1
+            For i = 0 To gcMAXSYSTEMS - 1
                 iAlphaCount = gvaSystems(i).iConsoleAlphaCount
                 For iIndex = 0 To iAlphaCount - 1
                     aAlphas.Add(New uAlphas)
@@ -2699,7 +2699,7 @@ Bad_List:
 
     End Function
     ''' <summary>
-    ''' Sums one count over systems 0 to gciMAXSERVERSYSTEMS - 1. Its codes differ from the info
+    ''' Sums one count over systems 0 to gcMAXSYSTEMS - 1. Its codes differ from the info
     ''' request codes: 5 totals inputs, 15 outputs, 30 optos, 40 relays, 50 triggers, 80 console
     ''' alphas and 70 locations. Any other code returns 0.
     ''' </summary>
@@ -2711,7 +2711,7 @@ Bad_List:
         Dim iCount As Short
 
         If iType = 5 Then
-            For i = 0 To gciMAXSERVERSYSTEMS - 1
+            For i = 0 To gcMAXSYSTEMS - 1
                 ' The sum is kept in a Short. A total above 32767 raises an overflow, which the
                 ' handler reports, and the function then returns 0.
                 iCount = CType((iCount + gvaSystems(i).iInputChannelCount), Short)
@@ -2719,32 +2719,32 @@ Bad_List:
 
 
         ElseIf iType = 15 Then
-            For i = 0 To gciMAXSERVERSYSTEMS - 1
+            For i = 0 To gcMAXSYSTEMS - 1
                 iCount = CType((iCount + gvaSystems(i).iOutputChannelCount), Short)
             Next
 
         ElseIf iType = 40 Then
-            For i = 0 To gciMAXSERVERSYSTEMS - 1
+            For i = 0 To gcMAXSYSTEMS - 1
                 iCount = CType((iCount + gvaSystems(i).iRelayCount), Short)
             Next
 
         ElseIf iType = 30 Then
-            For i = 0 To gciMAXSERVERSYSTEMS - 1
+            For i = 0 To gcMAXSYSTEMS - 1
                 iCount = CType((iCount + gvaSystems(i).iOptoCount), Short)
             Next
 
         ElseIf iType = 50 Then
-            For i = 0 To gciMAXSERVERSYSTEMS - 1
+            For i = 0 To gcMAXSYSTEMS - 1
                 iCount = CType((iCount + gvaSystems(i).iTriggerCount), Short)
             Next
 
         ElseIf iType = 80 Then
-            For i = 0 To gciMAXSERVERSYSTEMS - 1
+            For i = 0 To gcMAXSYSTEMS - 1
                 iCount = CType((iCount + gvaSystems(i).iConsoleAlphaCount), Short)
             Next
 
         ElseIf iType = 70 Then
-            For i = 0 To gciMAXSERVERSYSTEMS - 1
+            For i = 0 To gcMAXSYSTEMS - 1
                 iCount = CType((iCount + gvaSystems(i).iLocationCount), Short)
             Next
 
@@ -2792,7 +2792,7 @@ Bad_List:
 
             'Do for remaining Systems
 
-            For iSys = 0 To gciMAXSERVERSYSTEMS - 1
+            For iSys = 0 To gcMAXSYSTEMS - 1
                 ' Skipping the local system keeps it from appearing a second time after the block
                 ' above.
                 If iSys <> gvaLocalSystem.iSystemNumber Then
@@ -2822,7 +2822,7 @@ Bad_List:
             Next
             'Do for remaining Systems
 
-            For iSys = 0 To gciMAXSERVERSYSTEMS - 1
+            For iSys = 0 To gcMAXSYSTEMS - 1
                 If iSys <> gvaLocalSystem.iSystemNumber Then
 
                     For iPoint = 0 To gvaSystems(iSys).iOutputChannelCount - 1
@@ -2849,7 +2849,7 @@ Bad_List:
             Next
             'Do for remaining Systems
 
-            For iSys = 0 To gciMAXSERVERSYSTEMS - 1
+            For iSys = 0 To gcMAXSYSTEMS - 1
                 If iSys <> gvaLocalSystem.iSystemNumber Then
 
                     For iPoint = 0 To gvaSystems(iSys).iRelayCount - 1
@@ -2873,7 +2873,7 @@ Bad_List:
             Next
             'Do for remaining Systems
 
-            For iSys = 0 To gciMAXSERVERSYSTEMS - 1
+            For iSys = 0 To gcMAXSYSTEMS - 1
                 If iSys <> gvaLocalSystem.iSystemNumber Then
 
                     For iPoint = 0 To gvaSystems(iSys).iOptoCount - 1
@@ -2895,7 +2895,7 @@ Bad_List:
             Next
             'Do for remaining Systems
 
-            For iSys = 0 To gciMAXSERVERSYSTEMS - 1
+            For iSys = 0 To gcMAXSYSTEMS - 1
                 If iSys <> gvaLocalSystem.iSystemNumber Then
 
                     For iPoint = 0 To gvaSystems(iSys).iTriggerCount - 1
@@ -2917,7 +2917,7 @@ Bad_List:
             Next
             'Do for remaining Systems
 
-            For iSys = 0 To gciMAXSERVERSYSTEMS - 1
+            For iSys = 0 To gcMAXSYSTEMS - 1
                 If iSys <> gvaLocalSystem.iSystemNumber Then
 
                     For iPoint = 0 To gvaSystems(iSys).iConsoleAlphaCount - 1

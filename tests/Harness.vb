@@ -296,7 +296,7 @@ Public Class ProgramFixture
             Throw New InvalidOperationException("run the tests with -noshadow: the program must read " & Folder)
         End If
         Switcher = New SwitcherSim(SwitcherPort)
-        USISwitcher = New SwitcherSim(FenleTra.Constants.USI_PORT)
+        USISwitcher = New SwitcherSim(FenleTra.Constants.gcIPPORT_USI)
         Dim shown As New ManualResetEventSlim()
         mUiThread = New Thread(Sub()
                                    Form = FenleTra.My.MyProject.Forms.FrmMain
