@@ -63,7 +63,7 @@ ByteError:
         Dim TuffString As String = "Invalid data in Message"
         Dim sErrorTitle As String = "Integer Conversion Error"
         Call ErrorMessage(TuffString, sErrorTitle)
-        BytesToInteger = CInt(&H3FFF)
+        BytesToInteger = &H3FFF
     End Function
 
     ''' <summary>

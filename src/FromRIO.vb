@@ -1333,7 +1333,7 @@ CommandError:
 
         i = rxReadShort(bData, 1)
         i = rxReadShort(bData, 3)
-        gvaLocalSystem.iSystemNumber = CType(i, Short)
+        gvaLocalSystem.iSystemNumber = i
 
         iType = rxReadShort(bData, 5)
 
@@ -1496,7 +1496,7 @@ CommandError:
 
         i = rxReadShort(bData, 1)
         i = rxReadShort(bData, 3)
-        gvaLocalSystem.iSystemNumber = CType(i, Short)
+        gvaLocalSystem.iSystemNumber = i
 
         iType = rxReadShort(bData, 5)
         lLength = 7
@@ -2528,7 +2528,7 @@ CommandError:
                     bIndex1 = CType((tempChan.ChannelBaseIndex Mod 8), Short)
                     iScreen = CType(2 ^ bIndex1, Short)
                     If iData = 0 Then
-                        iScreen = CType(Not iScreen, Short)
+                        iScreen = Not iScreen
                     End If
                     If gvaSystems(bSystemIndex).iType = 1 Then
                         If iData = 0 Then
@@ -2583,9 +2583,9 @@ CommandError:
 
         bData = gvbDecodeBuffer
 
-        j = CType(rxReadShort(bData, 1), Short)
-        j = CType(rxReadShort(bData, 3), Short)
-        iData = CType(rxReadShort(bData, 5), Short)
+        j = rxReadShort(bData, 1)
+        j = rxReadShort(bData, 3)
+        iData = rxReadShort(bData, 5)
 
         If iData = 0 Then
             info = "Source Display List"
@@ -2711,7 +2711,7 @@ CommandError:
 
         For i = 0 To iChannels - 1
 
-            lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+            lData = rxReadInteger(bData, lLength, True)
             lLength = lLength + 5
             tChan.FullNumber = lData
             iType = CType(tChan.ChannelBaseIndex, Short)
@@ -2720,7 +2720,7 @@ CommandError:
             lLength = lLength + 2
 
             For k As Integer = 0 To bDeviceCount - 1
-                lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+                lData = rxReadInteger(bData, lLength, True)
                 lLength = lLength + 5
                 gvaOutChanInfo(iType).Mutes.lDeviceID(k) = lData
 
@@ -2780,9 +2780,9 @@ CommandError:
 
         bData = gvbDecodeBuffer
 
-        iId = CType(rxReadShort(bData, 1), Short)
-        iId = CType(rxReadShort(bData, 3), Short)
-        iType = CType(rxReadShort(bData, 5), Short)
+        iId = rxReadShort(bData, 1)
+        iId = rxReadShort(bData, 3)
+        iType = rxReadShort(bData, 5)
 
 
         ' #### Start decoding ####
@@ -2790,12 +2790,12 @@ CommandError:
 
 
         If iType = 2 Then
-            iData = CType(rxReadShort(bData, lLength), Short)
+            iData = rxReadShort(bData, lLength)
             lLength = lLength + 2
-            iChannels = CType(rxReadShort(bData, lLength), Short)
+            iChannels = rxReadShort(bData, lLength)
             lLength = lLength + 2
 
-            iReset = CType(rxReadShort(bData, lLength), Short)
+            iReset = rxReadShort(bData, lLength)
             lLength += 2
 
             If iReset = 1 Then
@@ -2813,7 +2813,7 @@ CommandError:
         Else
 
             ' Get the gain tally count from the rest of the message
-            iChannels = CType(rxReadShort(bData, lLength), Short)
+            iChannels = rxReadShort(bData, lLength)
             lLength = lLength + 2
 
             info = "Gain Tally"
@@ -2874,7 +2874,7 @@ CommandError:
                 lLength = lLength + 2
 
 
-                iReset = CType(rxReadShort(bData, lLength), Short)
+                iReset = rxReadShort(bData, lLength)
                 lLength = lLength + 2
 
                 iTempArrayData = rxReadShort(bData, lLength)
@@ -2952,9 +2952,9 @@ CommandError:
 
         bData = gvbDecodeBuffer
 
-        j = CType(rxReadShort(bData, 1), Short)
-        j = CType(rxReadShort(bData, 3), Short)
-        iSeq = CType(rxReadShort(bData, 5), Short)
+        j = rxReadShort(bData, 1)
+        j = rxReadShort(bData, 3)
+        iSeq = rxReadShort(bData, 5)
         iType = 155
 
         ' Verify checksum
@@ -3086,9 +3086,9 @@ CommandError:
 
         iSeqNum = 235
 
-        i = CType(rxReadShort(bData, 1), Short)
-        i = CType(rxReadShort(bData, 3), Short)
-        iType = CType(rxReadShort(bData, 5), Short)
+        i = rxReadShort(bData, 1)
+        i = rxReadShort(bData, 3)
+        iType = rxReadShort(bData, 5)
 
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
@@ -3107,7 +3107,7 @@ CommandError:
         ' Get the mix minus info from the rest of the message
         lLength = 7
 
-        iChannels = CType(rxReadShort(bData, lLength), Short)
+        iChannels = rxReadShort(bData, lLength)
         lLength = lLength + 2
 
         gvaOpenInfoRequests.RemoveRequest(iSeqNum)
@@ -3150,9 +3150,9 @@ CommandError:
 
         iSeq = 250
 
-        i = CType(rxReadShort(bData, 1), Short)
-        i = CType(rxReadShort(bData, 3), Short)
-        iType = CType(rxReadShort(bData, 5), Short)
+        i = rxReadShort(bData, 1)
+        i = rxReadShort(bData, 3)
+        iType = rxReadShort(bData, 5)
 
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
@@ -3173,21 +3173,21 @@ CommandError:
 
         lLength = 7
 
-        iStartIndex = CType(rxReadShort(bData, lLength), Short)
+        iStartIndex = rxReadShort(bData, lLength)
         lLength = lLength + 2
-        iChannels = CType(rxReadShort(bData, lLength), Short)
+        iChannels = rxReadShort(bData, lLength)
         lLength = lLength + 2
 
         For i = iStartIndex To iStartIndex + iChannels - 1
 
-            bSeq = CType(rxReadShort(bData, lLength), Short)
+            bSeq = rxReadShort(bData, lLength)
             gvaSystemAutoEvents(i).iEventID = bSeq
             lLength = lLength + 2
-            bSeq = CType(rxReadShort(bData, lLength), Short)
+            bSeq = rxReadShort(bData, lLength)
             gvaSystemAutoEvents(i).iEventType = bSeq
             lLength = lLength + 2
 
-            iDataLength = CType(rxReadShort(bData, lLength), Short)
+            iDataLength = rxReadShort(bData, lLength)
             lLength += 2
 
             gvaSystemAutoEvents(i).sTitle = rxReadString(bData, lLength, iDataLength, info)
@@ -3197,27 +3197,27 @@ CommandError:
             gvaSystemAutoEvents(i).bDays = bVal
             lLength += 1
 
-            lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+            lData = rxReadInteger(bData, lLength, True)
             gvaSystemAutoEvents(i).lEventOptions = lData
             lLength += 5
 
-            lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+            lData = rxReadInteger(bData, lLength, True)
             gvaSystemAutoEvents(i).lChan_Main = lData
             lLength += 5
 
-            lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+            lData = rxReadInteger(bData, lLength, True)
             gvaSystemAutoEvents(i).lChan_Aux = lData
             lLength += 5
 
-            lData = CType(rxReadInteger(bData, lLength, False), UInteger)
+            lData = rxReadInteger(bData, lLength, False)
             gvaSystemAutoEvents(i).lTriggerTime = lData
             lLength += 4
 
-            lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+            lData = rxReadInteger(bData, lLength, True)
             gvaSystemAutoEvents(i).lTriggerOptions = lData
             lLength += 5
 
-            iCount = CType(rxReadShort(bData, lLength), Short)
+            iCount = rxReadShort(bData, lLength)
             gvaSystemAutoEvents(i).iConditionCount = iCount
             lLength += 2
 
@@ -3226,32 +3226,32 @@ CommandError:
             End If
 
             For j = 0 To iCount - 1
-                bSeq = CType(rxReadShort(bData, lLength), Short)
+                bSeq = rxReadShort(bData, lLength)
                 gvaSystemAutoEvents(i).aConditions(j).iType = bSeq
                 lLength += 2
 
-                lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+                lData = rxReadInteger(bData, lLength, True)
                 gvaSystemAutoEvents(i).aConditions(j).lConditionOptions = lData
                 lLength += 5
 
-                lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+                lData = rxReadInteger(bData, lLength, True)
                 gvaSystemAutoEvents(i).aConditions(j).lChan_Main = lData
                 lLength += 5
 
-                lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+                lData = rxReadInteger(bData, lLength, True)
                 gvaSystemAutoEvents(i).aConditions(j).lChan_Aux = lData
                 lLength += 5
 
-                lData = CType(rxReadInteger(bData, lLength, False), UInteger)
+                lData = rxReadInteger(bData, lLength, False)
                 gvaSystemAutoEvents(i).aConditions(j).lTime_Start = lData
                 lLength += 4
 
-                lData = CType(rxReadInteger(bData, lLength, False), UInteger)
+                lData = rxReadInteger(bData, lLength, False)
                 gvaSystemAutoEvents(i).aConditions(j).lTime_End = lData
                 lLength += 4
             Next
 
-            iCount = CType(rxReadShort(bData, lLength), Short)
+            iCount = rxReadShort(bData, lLength)
             gvaSystemAutoEvents(i).iActionCount = iCount
             lLength += 2
 
@@ -3260,39 +3260,39 @@ CommandError:
             End If
 
             For j = 0 To iCount - 1
-                bSeq = CType(rxReadShort(bData, lLength), Short)
+                bSeq = rxReadShort(bData, lLength)
                 gvaSystemAutoEvents(i).aActions(j).iType = bSeq
                 lLength += 2
 
-                lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+                lData = rxReadInteger(bData, lLength, True)
                 gvaSystemAutoEvents(i).aActions(j).lActionOptions = lData
                 lLength += 5
 
-                lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+                lData = rxReadInteger(bData, lLength, True)
                 gvaSystemAutoEvents(i).aActions(j).lChan_Main = lData
                 lLength += 5
 
-                lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+                lData = rxReadInteger(bData, lLength, True)
                 gvaSystemAutoEvents(i).aActions(j).lChan_Aux = lData
                 lLength += 5
 
-                lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+                lData = rxReadInteger(bData, lLength, True)
                 gvaSystemAutoEvents(i).aActions(j).lChan_DeciceID = lData
                 lLength += 5
 
-                lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+                lData = rxReadInteger(bData, lLength, True)
                 gvaSystemAutoEvents(i).aActions(j).lChan_Console = lData
                 lLength += 5
 
-                lData = CType(rxReadInteger(bData, lLength, False), UInteger)
+                lData = rxReadInteger(bData, lLength, False)
                 gvaSystemAutoEvents(i).aActions(j).lDelay = lData
                 lLength += 4
 
-                bSeq = CType(rxReadShort(bData, lLength), Short)
+                bSeq = rxReadShort(bData, lLength)
                 gvaSystemAutoEvents(i).aActions(j).iGain_Type = bSeq
                 lLength += 2
 
-                bSeq = CType(rxReadShort(bData, lLength), Short)
+                bSeq = rxReadShort(bData, lLength)
                 gvaSystemAutoEvents(i).aActions(j).iGain = bSeq
                 lLength += 2
 
@@ -3379,9 +3379,9 @@ CommandError:
 
         iSeq = 235
 
-        i = CType(rxReadShort(bData, 1), Short)
-        i = CType(rxReadShort(bData, 3), Short)
-        iType = CType(rxReadShort(bData, 5), Short)
+        i = rxReadShort(bData, 1)
+        i = rxReadShort(bData, 3)
+        iType = rxReadShort(bData, 5)
 
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
@@ -3399,11 +3399,11 @@ CommandError:
 
         ' Get the silence detect info from the rest of the message
         lLength = 7
-        iChannels = CType(rxReadShort(bData, lLength), Short)
+        iChannels = rxReadShort(bData, lLength)
         lLength += 2
 
         For i = 0 To iChannels - 1
-            lData = CType(rxReadInteger(bData, lLength, True), UInteger)
+            lData = rxReadInteger(bData, lLength, True)
             lLength += 5
             tmpChan.FullNumber = lData
             iType = rxReadShort(bData, lLength)
@@ -3472,9 +3472,9 @@ CommandError:
 
         iSeq = 400
 
-        i = CType(rxReadShort(bData, 1), Short)
-        i = CType(rxReadShort(bData, 3), Short)
-        iType = CType(rxReadShort(bData, 5), Short)
+        i = rxReadShort(bData, 1)
+        i = rxReadShort(bData, 3)
+        iType = rxReadShort(bData, 5)
 
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
@@ -3493,9 +3493,9 @@ CommandError:
         ' Get the meter levels from the rest of the message
         lLength = 7
 
-        iStartChannel = CType(rxReadShort(bData, lLength), Short)
+        iStartChannel = rxReadShort(bData, lLength)
         lLength = lLength + 2
-        iChannels = CType(rxReadShort(bData, lLength), Short)
+        iChannels = rxReadShort(bData, lLength)
         lLength += 2
 
         tmpChan.System = CType(i, Byte)

@@ -212,7 +212,7 @@ ErrorHandler:
         Dim addr As System.Net.IPAddress = System.Net.IPAddress.Any
         If (iType = gcCLIENT) Or (iType = gcALL) Then
             If gvlClientIPPort > 0 Then
-                If SocketForm.listenSocket.Start(addr.ToString, CInt(gvlClientIPPort), MAX_CONNECTIONS) Then
+                If SocketForm.listenSocket.Start(addr.ToString, gvlClientIPPort, MAX_CONNECTIONS) Then
                     gviConnected(gcCLIENT) = 1
                 Else '...Object failed to start.
                     'Return an error
@@ -228,7 +228,7 @@ ErrorHandler:
 
         If (iType = gcUSI) Or (iType = gcALL) Then
             If gvlUSIIPPort > 0 Then
-                If SocketForm.USISocket.Start(addr.ToString, CInt(gvlUSIIPPort), MAX_CONNECTIONS) Then
+                If SocketForm.USISocket.Start(addr.ToString, gvlUSIIPPort, MAX_CONNECTIONS) Then
                     'Nothing yet
                 Else '...Object failed to start.
                     'Return an error
@@ -244,7 +244,7 @@ ErrorHandler:
 
         If (iType = gcLEGACY) Or (iType = gcALL) Then
             If gvlLegacyIPPort > 0 Then
-                If SocketForm.LegacyListenSocket.Start(addr.ToString, CInt(gvlLegacyIPPort), MAX_CONNECTIONS) Then
+                If SocketForm.LegacyListenSocket.Start(addr.ToString, gvlLegacyIPPort, MAX_CONNECTIONS) Then
                     'Nothing yet
                 Else '...Object failed to start.
                     'Return an error

@@ -208,7 +208,7 @@ ErrHandler:
         ' number before the label. Entries past the stored labels go out blank.
         For s = 0 To iMax - 1
             sError = If(s < aAlphas.Count, aAlphas(s).Label, "")
-            txLoadString(CStr(sError), bAlphaLen)
+            txLoadString(sError, bAlphaLen)
 
             ' Splits the entry index into two 7-bit bytes, low part first. For example, index 300
             ' goes out as 44 then 2. Both bytes keep the top bit clear for indexes below 16384.
@@ -312,7 +312,7 @@ ErrHandler:
         txLoadFullInteger(l)
 
         sError = aAlpha.Label
-        txLoadString(CStr(sError), bAlphaLen)
+        txLoadString(sError, bAlphaLen)
 
 
         l = gvlTXCount + 6
@@ -471,7 +471,7 @@ ErrHandler:
         ' Notes are padded to exactly 128 characters. Notes longer than 128 make Space raise, so
         ' nothing is sent and the error is reported.
         sError = sError & Space(bValue - Len(sError))  'pad label to desired length
-        txLoadString(CStr(sError), bValue)             'Load up the value of the label
+        txLoadString(sError, bValue)             'Load up the value of the label
 
         'SOURCECHANNELS
         If iType = 0 Then
@@ -717,7 +717,7 @@ ErrHandler:
         ' A count of 0 sends the header with no entries.
         For s = bFirst To bFirst + bCount - 1
             sError = gvaSystemAlphas(gvaLocalSystem.iSystemNumber).ConsoleAlphas(s).Label
-            txLoadString(CStr(sError), bValue)
+            txLoadString(sError, bValue)
             s3 = gvaConsoles(s).iDimValue
             txLoadShort(s3)
             l = gvaConsoles(s).lLocation
@@ -834,7 +834,7 @@ ErrHandler:
 
             sError = gvaPorts(i).Address(j).sPanelAlpha
 
-            txLoadString(CStr(sError), bValue)
+            txLoadString(sError, bValue)
 
             l = gvaPorts(i).Address(j).lInChan
             txLoadFullInteger(l)

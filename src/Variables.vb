@@ -2714,38 +2714,38 @@ Bad_List:
             For i = 0 To gcMAXSYSTEMS - 1
                 ' The sum is kept in a Short. A total above 32767 raises an overflow, which the
                 ' handler reports, and the function then returns 0.
-                iCount = CType((iCount + gvaSystems(i).iInputChannelCount), Short)
+                iCount = iCount + gvaSystems(i).iInputChannelCount
             Next
 
 
         ElseIf iType = 15 Then
             For i = 0 To gcMAXSYSTEMS - 1
-                iCount = CType((iCount + gvaSystems(i).iOutputChannelCount), Short)
+                iCount = iCount + gvaSystems(i).iOutputChannelCount
             Next
 
         ElseIf iType = 40 Then
             For i = 0 To gcMAXSYSTEMS - 1
-                iCount = CType((iCount + gvaSystems(i).iRelayCount), Short)
+                iCount = iCount + gvaSystems(i).iRelayCount
             Next
 
         ElseIf iType = 30 Then
             For i = 0 To gcMAXSYSTEMS - 1
-                iCount = CType((iCount + gvaSystems(i).iOptoCount), Short)
+                iCount = iCount + gvaSystems(i).iOptoCount
             Next
 
         ElseIf iType = 50 Then
             For i = 0 To gcMAXSYSTEMS - 1
-                iCount = CType((iCount + gvaSystems(i).iTriggerCount), Short)
+                iCount = iCount + gvaSystems(i).iTriggerCount
             Next
 
         ElseIf iType = 80 Then
             For i = 0 To gcMAXSYSTEMS - 1
-                iCount = CType((iCount + gvaSystems(i).iConsoleAlphaCount), Short)
+                iCount = iCount + gvaSystems(i).iConsoleAlphaCount
             Next
 
         ElseIf iType = 70 Then
             For i = 0 To gcMAXSYSTEMS - 1
-                iCount = CType((iCount + gvaSystems(i).iLocationCount), Short)
+                iCount = iCount + gvaSystems(i).iLocationCount
             Next
 
         End If
