@@ -1,5 +1,4 @@
-Imports SocketTools.SocketTool
-Imports SocketTools.SocketTools
+Imports SocketTools
 Imports Silver
 Imports SASRReports
 Imports NS = System.Net.Sockets
