@@ -9,7 +9,7 @@ Module DiskWork
 		Dim i As Short
 		Dim LI As System.Windows.Forms.ListViewItem
 		Dim lFileLen As Integer
-		Dim len_Renamed As Short
+		Dim iLength As Short
 		Dim tWritten As Boolean
 
 		TempString = LogString
@@ -21,8 +21,8 @@ Module DiskWork
 
 		IPString = Now
 
-		len_Renamed = Len(IPString)
-		IPString = IPString & Space(25 - len_Renamed)
+		iLength = Len(IPString)
+		IPString = IPString & Space(25 - iLength)
 
 		If FrmMain.lstCmdHistory.Items.Count > (gviMaxListSize - 1) Then
 
@@ -85,8 +85,8 @@ Module DiskWork
 			Exit Function
 		End If
 
-		len_Renamed = Len(IPString)
-		IPString = IPString & Space(45 - len_Renamed)
+		iLength = Len(IPString)
+		IPString = IPString & Space(45 - iLength)
 
 		IPString = IPString & LogString
 
@@ -355,7 +355,7 @@ WriteIniFileError:
 		Dim iTmp As Short
 		Dim iNum As Integer
 		Dim TL() As String
-		Dim LogMode As String
+		Dim sSwitcherType As String
 		Dim Password, PanelPassword As String
 		Dim T As String
 		Dim TempString, TempString1 As String
@@ -370,7 +370,7 @@ WriteIniFileError:
 
 		PanelPassword = ""
 
-		LogMode = "32KD"
+		sSwitcherType = "32KD"
 
 		T = gvsLocalPath & "GARRETRAServer.ini"
 
@@ -408,7 +408,7 @@ WriteIniFileError:
 
 					Case "Switcher Type"
 
-						LogMode = TempString1
+						sSwitcherType = TempString1
 
 					Case "Switcher IP Address"
 
@@ -550,7 +550,7 @@ WriteIniFileError:
 
 			gvsTitle = ""
 
-			LogMode = "32KD"
+			sSwitcherType = "32KD"
 
 			gvsSwitcherIPAddr = "10.0.0.112"
 

@@ -23,8 +23,8 @@ Partial Public Class FrmMain
         InitVariables()
 
         ' Setup RioBravo Socket
-        Switcher.bReceiverBuffer = New Byte(16383) {}
-        ' New Byte(16383) gives an upper index of 16383, so the buffer holds 16384 bytes.
+        Switcher.bReceiverBuffer = New Byte(gcIPPACKETSIZE) {}
+        ' New Byte(gcIPPACKETSIZE) gives an upper index of 16383, so the buffer holds 16384 bytes.
         SocketForm.SwitcherSocket.Reset()
         ' Set the receiver to work in asynchronous (non-blocking) mode
         SocketForm.SwitcherSocket.Blocking = False
@@ -56,9 +56,9 @@ Partial Public Class FrmMain
         ' Same again for Legacy Connection Servers
         ReDim LegacyClients(0)
         If SocketForm.LegacyListenSocket.Initialize("YOUR-SOCKETTOOLS-LICENSE-KEY") = False Then
-            sCaption = SocketForm.LegacyListenSocket.LastErrorString
-            sMessage = "Socket Error"
-            ErrorMessage(sCaption, sMessage)
+            sMessage = SocketForm.LegacyListenSocket.LastErrorString
+            sCaption = "Socket Error"
+            ErrorMessage(sMessage, sCaption)
             Exit Sub
         End If
 
@@ -66,17 +66,17 @@ Partial Public Class FrmMain
         ReDim USIClients(0)
 
         If SocketForm.USISocket.Initialize("YOUR-SOCKETTOOLS-LICENSE-KEY") = False Then
-            sCaption = SocketForm.USISocket.LastErrorString
-            sMessage = "Socket Error"
-            ErrorMessage(sCaption, sMessage)
+            sMessage = SocketForm.USISocket.LastErrorString
+            sCaption = "Socket Error"
+            ErrorMessage(sMessage, sCaption)
             Exit Sub
         End If
 
         ' Enable Client Sockets 
-        EnableClientSockets(99)
+        EnableClientSockets(gcALL)
 
         ' Setup Switcher Send Socket
-        USISend.bReceiverBuffer = New Byte(16383) {}
+        USISend.bReceiverBuffer = New Byte(gcIPPACKETSIZE) {}
         SocketForm.USISendSocket.Reset()
         ' Set the receiver to work in asynchronous (non-blocking) mode
         SocketForm.USISendSocket.Blocking = False
@@ -87,9 +87,9 @@ Partial Public Class FrmMain
         ' Initialize the library -- this must be done before attempting
         ' to establish a connection
         If (SocketForm.USISendSocket.Initialize("YOUR-SOCKETTOOLS-LICENSE-KEY") = False) Then
-            sCaption = SocketForm.USISendSocket.LastErrorString
-            sMessage = "Socket Error"
-            ErrorMessage(sCaption, sMessage)
+            sMessage = SocketForm.USISendSocket.LastErrorString
+            sCaption = "Socket Error"
+            ErrorMessage(sMessage, sCaption)
             Exit Sub
         End If
 
@@ -124,9 +124,9 @@ Partial Public Class FrmMain
             Else
                 ' The loop includes bMax itself, so iRequests must hold at least bMax + 1 entries.
                 For i = 0 To gvaOpenInfoRequests.bMax
-                    If gvaOpenInfoRequests.iRequests(i) <> 16383 Then
+                    If gvaOpenInfoRequests.iRequests(i) <> gcNOTDEFINED Then
                         ' Send info request again
-                        SendRIONumericInfoRequest(gvaOpenInfoRequests.iRequests(i), 0, 16383)
+                        SendRIONumericInfoRequest(gvaOpenInfoRequests.iRequests(i), 0, gcNOTDEFINED)
                     End If
                 Next
             End If
@@ -216,7 +216,7 @@ Partial Public Class FrmMain
             ' They should have IDs > 199 in the OID list.
             For i = 0 To gviMaxLegacyClient - 1
                 If LegacyClients(i).OpenInfoRequests.bCount > 0 Then
-                    ServiceLegacyInfoRequest(CShort(i), 16383)
+                    ServiceLegacyInfoRequest(CShort(i), gcNOTDEFINED)
                 End If
             Next i
 
@@ -448,7 +448,7 @@ mnuViewErrorLog_Click_err:
         If gvtEnabled Then
             gvtEnabled = False
             sAddition = "GARRETRA RioBravo Server Module - Disconnected"
-            CloseAllClientSockets(99)
+            CloseAllClientSockets(gcALL)
             SocketForm.listenSocket.Stop()
             SocketForm.USISocket.Stop()
             SocketForm.LegacyListenSocket.Stop()
@@ -459,7 +459,7 @@ mnuViewErrorLog_Click_err:
             sAddition = "GARRETRA RioBravo Server Module "
             If gvsTitle <> "" Then sAddition = sAddition & "- " & gvsTitle
             tmrPoll.Enabled = True
-            EnableClientSockets(99)
+            EnableClientSockets(gcALL)
             OpenSwitcherConnection()
         End If
 

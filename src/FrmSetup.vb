@@ -16,41 +16,41 @@ Public Class FrmSetup
         'Save Setup Data to config.ini and exit
         'Test if required fields are present (IP Address and IP Ports)
 
-        Dim tIPAddress As String
-        Dim tMessage As String
-        Dim tPort As Integer
+        Dim sIPAddress As String
+        Dim sMessage As String
+        Dim lValue As Integer
         Dim tIPTest As Boolean
         Dim tPortTest As Boolean
-        Dim tOption As MsgBoxResult
+        Dim msgboxAns As MsgBoxResult
         Dim tLegacyTest As Boolean
         Dim tClientTest As Boolean
         Dim tUSITest As Boolean
-        Dim tInputBox As uTextbox
+        Dim aInputBox As uTextbox
         Dim lUSIPort, lClientPort, lLegacyPort, lSwitcherPort As Integer
 
         ' This text is replaced before it is shown.
-        tMessage = "Error Saving Setup data"
+        sMessage = "Error Saving Setup data"
 
         'Save the USI IP Port data -----------------------------------------------------------------------------------------
-        tInputBox.TextBox = txtUSI
+        aInputBox.TextBox = txtUSI
         ' A negative result means the input was rejected. The box is reset to the stored value,
         ' and the save stops only after all fields are checked, so every bad field is reported in
         ' one pass.
-        tPort = tInputBox.ValidateValue(65536)
-        If tPort < 0 Then
+        lValue = aInputBox.ValidateValue(gcMAXIPPORT)
+        If lValue < 0 Then
             txtUSI.Text = gvlUSIIPPort
             tPortTest = True
             MsgBox("Invalid USI IP Port #. Please reenter a number between 1 and 65535", , "Port Error")
         Else
             ' An unchanged port needs no confirmation and no reconnect.
-            If gvlUSIIPPort <> tPort Then
-                tMessage = "You have selected a new USI IP Port, " & vbNewLine
-                tMessage = tMessage & "Any existing USI connections will be closed" & vbNewLine
-                tMessage = tMessage & "Please Confirm"
-                tOption = MsgBox(tMessage, MsgBoxStyle.OkCancel, "IP Port Change")
+            If gvlUSIIPPort <> lValue Then
+                sMessage = "You have selected a new USI IP Port, " & vbNewLine
+                sMessage = sMessage & "Any existing USI connections will be closed" & vbNewLine
+                sMessage = sMessage & "Please Confirm"
+                msgboxAns = MsgBox(sMessage, MsgBoxStyle.OkCancel, "IP Port Change")
                 ' Cancel leaves the dialog open with nothing written to the file.
-                If tOption = MsgBoxResult.Cancel Then Exit Sub
-                lUSIPort = tPort
+                If msgboxAns = MsgBoxResult.Cancel Then Exit Sub
+                lUSIPort = lValue
                 ' Marks the USI listener for a restart, and the port for storing, once all fields
                 ' have passed.
                 tUSITest = True
@@ -58,90 +58,90 @@ Public Class FrmSetup
         End If
 
         'Save the Client IP Port data --------------------------------------------------------------------------------------
-        tInputBox.TextBox = txtClientIP
+        aInputBox.TextBox = txtClientIP
         ' Same pattern as the USI port. A change here restarts the client listener.
-        tPort = tInputBox.ValidateValue(65536)
-        If tPort < 0 Then
+        lValue = aInputBox.ValidateValue(gcMAXIPPORT)
+        If lValue < 0 Then
             txtClientIP.Text = gvlClientIPPort
             tPortTest = True
             MsgBox("Invalid Client IP Port #. Please reenter a number between 1 and 65535", , "Port Error")
         Else
-            If gvlClientIPPort <> tPort Then
-                tMessage = "You have selected a new client IP Port, " & vbNewLine
-                tMessage = tMessage & "Any existing client connections will be closed" & vbNewLine
-                tMessage = tMessage & "Please Confirm"
-                tOption = MsgBox(tMessage, MsgBoxStyle.OkCancel, "IP Port Change")
-                If tOption = MsgBoxResult.Cancel Then Exit Sub
-                lClientPort = tPort
+            If gvlClientIPPort <> lValue Then
+                sMessage = "You have selected a new client IP Port, " & vbNewLine
+                sMessage = sMessage & "Any existing client connections will be closed" & vbNewLine
+                sMessage = sMessage & "Please Confirm"
+                msgboxAns = MsgBox(sMessage, MsgBoxStyle.OkCancel, "IP Port Change")
+                If msgboxAns = MsgBoxResult.Cancel Then Exit Sub
+                lClientPort = lValue
                 tClientTest = True
             End If
         End If
 
         'Save the legacy IP Port data --------------------------------------------------------------------------------------
-        tInputBox.TextBox = txtLegacyPort
+        aInputBox.TextBox = txtLegacyPort
         ' Same pattern again. A change here restarts the legacy listener.
-        tPort = tInputBox.ValidateValue(65536)
-        If tPort < 0 Then
+        lValue = aInputBox.ValidateValue(gcMAXIPPORT)
+        If lValue < 0 Then
             txtLegacyPort.Text = gvlLegacyIPPort
             tPortTest = True
             MsgBox("Invalid Legacy IP Port #. Please reenter a number between 1 and 65535", , "Port Error")
         Else
-            If gvlLegacyIPPort <> tPort Then
-                tMessage = "You have selected a new legacy IP Port, " & vbNewLine
-                tMessage = tMessage & "Any existing legacy connections will be closed" & vbNewLine
-                tMessage = tMessage & "Please Confirm"
-                tOption = MsgBox(tMessage, MsgBoxStyle.OkCancel, "IP Port Change")
-                If tOption = MsgBoxResult.Cancel Then Exit Sub
-                lLegacyPort = tPort
+            If gvlLegacyIPPort <> lValue Then
+                sMessage = "You have selected a new legacy IP Port, " & vbNewLine
+                sMessage = sMessage & "Any existing legacy connections will be closed" & vbNewLine
+                sMessage = sMessage & "Please Confirm"
+                msgboxAns = MsgBox(sMessage, MsgBoxStyle.OkCancel, "IP Port Change")
+                If msgboxAns = MsgBoxResult.Cancel Then Exit Sub
+                lLegacyPort = lValue
                 tLegacyTest = True
             End If
         End If
 
         'Save the switcher IP Port number ----------------------------------------------------------------------------------
-        tInputBox.TextBox = txtSwitcherIPPort
+        aInputBox.TextBox = txtSwitcherIPPort
         ' The switcher port and address share one flag, so changing both reconnects the switcher
         ' only once.
-        tPort = tInputBox.ValidateValue(65536)
-        If tPort < 0 Then
+        lValue = aInputBox.ValidateValue(gcMAXIPPORT)
+        If lValue < 0 Then
             txtSwitcherIPPort.Text = gvlSwitcherIPPort
             tPortTest = True
             MsgBox("Invalid Switcher IP Port #. Please reenter a number between 1 and 65535", , "Port Error")
         Else
-            lSwitcherPort = tPort
-            If gvlSwitcherIPPort <> tPort Then
-                tMessage = "You have selected a new Switcher IP Port, " & vbNewLine
-                tMessage = tMessage & "Connection will be lost to any current switcher" & vbNewLine
-                tMessage = tMessage & "Please Confirm"
-                tOption = MsgBox(tMessage, MsgBoxStyle.OkCancel, "IP Address Change")
-                If tOption = MsgBoxResult.Cancel Then Exit Sub
+            lSwitcherPort = lValue
+            If gvlSwitcherIPPort <> lValue Then
+                sMessage = "You have selected a new Switcher IP Port, " & vbNewLine
+                sMessage = sMessage & "Connection will be lost to any current switcher" & vbNewLine
+                sMessage = sMessage & "Please Confirm"
+                msgboxAns = MsgBox(sMessage, MsgBoxStyle.OkCancel, "IP Address Change")
+                If msgboxAns = MsgBoxResult.Cancel Then Exit Sub
                 tIPTest = True
             End If
         End If
 
         'Save the Switcher IP Address --------------------------------------------------------------------------------------
-        tInputBox.TextBox = txtSwitcherIP
-        tIPAddress = tInputBox.ValidateIPAddress()
-        If tIPAddress = "0.0.0.0" Then
+        aInputBox.TextBox = txtSwitcherIP
+        sIPAddress = aInputBox.ValidateIPAddress()
+        If sIPAddress = "0.0.0.0" Then
             txtSwitcherIP.Text = gvsSwitcherIPAddr
             tPortTest = True
             MsgBox("Invalid Switcher IP Address. Please reenter a valid IP address", , "Port Error")
         Else
-            If gvsSwitcherIPAddr <> tIPAddress Then
-                tMessage = "You have selected a new Switcher IP Address, " & vbNewLine
-                tMessage = tMessage & "Connection will be lost to any current switcher" & vbNewLine
-                tMessage = tMessage & "Please Confirm"
-                tOption = MsgBox(tMessage, MsgBoxStyle.OkCancel, "IP Address Change")
-                If tOption = MsgBoxResult.Cancel Then Exit Sub
+            If gvsSwitcherIPAddr <> sIPAddress Then
+                sMessage = "You have selected a new Switcher IP Address, " & vbNewLine
+                sMessage = sMessage & "Connection will be lost to any current switcher" & vbNewLine
+                sMessage = sMessage & "Please Confirm"
+                msgboxAns = MsgBox(sMessage, MsgBoxStyle.OkCancel, "IP Address Change")
+                If msgboxAns = MsgBoxResult.Cancel Then Exit Sub
                 tIPTest = True
             End If
         End If
 
         'Save the maximum list size ----------------------------------------------------------------------------------------
-        tInputBox.TextBox = txtMaxDisplay
+        aInputBox.TextBox = txtMaxDisplay
         ' No message is shown here, unlike the port fields. The box is only reset to the stored
         ' value.
-        tPort = tInputBox.ValidateValue(200)
-        If tPort < 0 Then
+        lValue = aInputBox.ValidateValue(200)
+        If lValue < 0 Then
             txtMaxDisplay.Text = gviMaxListSize
             tPortTest = True
         End If
@@ -151,12 +151,12 @@ Public Class FrmSetup
         If tPortTest = True Then
             Exit Sub
         End If
-        gviMaxListSize = tPort
+        gviMaxListSize = lValue
         'New IP Port Settings have been checked
 
         'Assign Direct variables
         gvsTitle = txtTitle.Text
-        tPort = cmbSwitcher.SelectedIndex
+        lValue = cmbSwitcher.SelectedIndex
         ' The combo list holds a single type, so the type is always stored as 0 whatever the
         ' selection.
         gviSwitcherType = 0
@@ -182,7 +182,7 @@ Public Class FrmSetup
 
         ' The old connection is closed before the new one opens with the values stored here.
         If tIPTest = True Then
-            gvsSwitcherIPAddr = tIPAddress
+            gvsSwitcherIPAddr = sIPAddress
             gvlSwitcherIPPort = lSwitcherPort
             CloseSwitcherConnection()
             OpenSwitcherConnection()
@@ -362,12 +362,12 @@ Public Class FrmSetup
 
 ' Reports the load failure and leaves the form open with whatever was filled before the error.
 PROC_ERR:
-        Dim tMessage As String
-        Dim tTitle As String
-        tMessage = "Error Loading Form"
-        tTitle = "Setup Error"
+        Dim sMessage As String
+        Dim sTitle As String
+        sMessage = "Error Loading Form"
+        sTitle = "Setup Error"
 
-        ErrorMessage(tMessage, tTitle)
+        ErrorMessage(sMessage, sTitle)
         Exit Sub
 
     End Sub

@@ -235,15 +235,15 @@ Decode_Overrun:
 
         On Error GoTo Local_Error
 
-        Dim sMsgName As String
+        Dim sTypeLabel As String
 
         'our info
         Dim iClient As Short
 
-        Dim iOffset As Short
+        Dim iMessageLength As Short
         Dim lengthToEnd As Short
 
-        Dim jCommand As Short
+        Dim iCommand As Short
 
         Const ClientInfoReqStr As String = "Login Type"
 
@@ -251,22 +251,22 @@ Decode_Overrun:
 
         'Initialize The DecodeBuffer and pointer
         XferBuf = Clients(iIndex).bDecodeBuffer
-        iOffset = Clients(iIndex).lDecodeCount
+        iMessageLength = Clients(iIndex).lDecodeCount
 
         lengthToEnd = ByteManipulation.rxReadShort(XferBuf, 1)
-        jCommand = ByteManipulation.rxReadShort(XferBuf, 3)
+        iCommand = ByteManipulation.rxReadShort(XferBuf, 3)
 
         'Retrieve The Type of Client it is
         iClient = ByteManipulation.rxReadShort(XferBuf, (1 + 2 + 2))
 
-        If ByteManipulation.GetByteCheckSum(XferBuf, CShort(iOffset), 3) <> ByteManipulation.rxReadShort(XferBuf, (iOffset - 3)) Then
+        If ByteManipulation.GetByteCheckSum(XferBuf, iMessageLength, 3) <> ByteManipulation.rxReadShort(XferBuf, (iMessageLength - 3)) Then
             LogError("Client Check Sum Error " + ClientInfoReqStr + _
-            "(" + CStr(iOffset) + ")")
+            "(" + CStr(iMessageLength) + ")")
             Exit Sub
         End If
 
         'Check Message Length
-        If ((iOffset - 1) <> ByteManipulation.rxReadInteger(XferBuf, iOffset - 7, False)) Then
+        If ((iMessageLength - 1) <> ByteManipulation.rxReadInteger(XferBuf, iMessageLength - 7, False)) Then
 
             LogError("Client Message Length Error " + ClientInfoReqStr)
             Exit Sub
@@ -276,63 +276,63 @@ Decode_Overrun:
 
         Select Case iClient
             Case 120
-                sMsgName = "RCS Connection"
+                sTypeLabel = "RCS Connection"
 
             Case 115
-                sMsgName = "UDP Server Connection"
+                sTypeLabel = "UDP Server Connection"
 
             Case 132
-                sMsgName = "ANC-8 SoftPanel Connection"
+                sTypeLabel = "ANC-8 SoftPanel Connection"
 
             Case 131
-                sMsgName = "AXC-8 SoftPanel Connection"
+                sTypeLabel = "AXC-8 SoftPanel Connection"
 
             Case 134
-                sMsgName = "Mini SoftPanel Connection"
+                sTypeLabel = "Mini SoftPanel Connection"
 
             Case 133
-                sMsgName = "Multi SoftPanel Connection"
+                sTypeLabel = "Multi SoftPanel Connection"
 
             Case 136
-                sMsgName = "IM SoftPanel Connection"
+                sTypeLabel = "IM SoftPanel Connection"
 
             Case 125
-                sMsgName = "Automation Connection"
+                sTypeLabel = "Automation Connection"
 
             Case 150
-                sMsgName = "Console Connection"
+                sTypeLabel = "Console Connection"
 
             Case 135
-                sMsgName = "Intercom SoftPanel Connection"
+                sTypeLabel = "Intercom SoftPanel Connection"
 
             Case 138
-                sMsgName = "Output Level Control Connection"
+                sTypeLabel = "Output Level Control Connection"
 
             Case 137
-                sMsgName = "Turret SoftPanel Connection"
+                sTypeLabel = "Turret SoftPanel Connection"
 
             Case 140
-                sMsgName = "MultiPanel EX Connection"
+                sTypeLabel = "MultiPanel EX Connection"
 
             Case 145
-                sMsgName = "Admin Panel Connection"
+                sTypeLabel = "Admin Panel Connection"
 
             Case 160
-                sMsgName = "Output Status Connection"
+                sTypeLabel = "Output Status Connection"
 
             Case 170
-                sMsgName = "Memory Recall Connection"
+                sTypeLabel = "Memory Recall Connection"
 
             Case Else
 
-                sMsgName = "Unknown Connection Request"
+                sTypeLabel = "Unknown Connection Request"
 
         End Select
 
         'Set the Clients info
-        Clients(iIndex).sTypeLabel = sMsgName
+        Clients(iIndex).sTypeLabel = sTypeLabel
 
-        DisplayActivity(sMsgName, Clients(iIndex).sIPAddress, True)
+        DisplayActivity(sTypeLabel, Clients(iIndex).sIPAddress, True)
 
 
         If gvsPassword = "" And Clients(iIndex).Type = 120 Then
@@ -382,7 +382,7 @@ Local_Error:
         Dim iCount As Integer       'Number of requests
         Dim lBufPointer As Integer
 
-        Dim iOffset As Short
+        Dim iMessageLength As Short
         Dim lengthToEnd As Short
         '----------------------------------------------------------------------
         Dim iReqType As Short
@@ -390,28 +390,28 @@ Local_Error:
         Dim iSwitcherIndex As Short
         Dim iReqSequenceNum As Short
 
-        Dim iTemp3 As Integer
+        Dim iCountFlag As Integer
 
         Const ClientInfoReqStr As String = "Info Request"
-        Dim jCommand As Short
+        Dim iCommand As Short
 
         Dim XferBuf() As Byte
 
         'Initialize The DecodeBuffer and pointer
         XferBuf = Clients(iIndex).bDecodeBuffer
-        iOffset = Clients(iIndex).lDecodeCount
+        iMessageLength = Clients(iIndex).lDecodeCount
 
         lengthToEnd = ByteManipulation.rxReadShort(XferBuf, 1)
-        jCommand = ByteManipulation.rxReadShort(XferBuf, 3)
+        iCommand = ByteManipulation.rxReadShort(XferBuf, 3)
 
-        If ByteManipulation.GetByteCheckSum(XferBuf, CShort(iOffset), 3) <> ByteManipulation.rxReadShort(XferBuf, (iOffset - 3)) Then
+        If ByteManipulation.GetByteCheckSum(XferBuf, iMessageLength, 3) <> ByteManipulation.rxReadShort(XferBuf, (iMessageLength - 3)) Then
             LogError("Client Check Sum Error " + ClientInfoReqStr + _
-            "(" + CStr(iOffset) + ")")
+            "(" + CStr(iMessageLength) + ")")
             Exit Sub
         End If
 
         ' Check Message Length
-        If ((iOffset - 1) <> ByteManipulation.rxReadInteger(XferBuf, iOffset - 7, False)) Then
+        If ((iMessageLength - 1) <> ByteManipulation.rxReadInteger(XferBuf, iMessageLength - 7, False)) Then
 
             LogError("Client Message Length Error " + ClientInfoReqStr)
             Exit Sub
@@ -431,9 +431,9 @@ Local_Error:
 
             iSwitcherIndex = ByteManipulation.rxReadShort(XferBuf, lBufPointer)
             lBufPointer = lBufPointer + 2
-            iTemp3 = ByteManipulation.rxReadShort(XferBuf, lBufPointer)
+            iCountFlag = ByteManipulation.rxReadShort(XferBuf, lBufPointer)
             lBufPointer = lBufPointer + 2
-            If iTemp3 > 0 Then
+            If iCountFlag > 0 Then
                 iReqTypeCnt = ByteManipulation.rxReadShort(XferBuf, lBufPointer)
                 lBufPointer = lBufPointer + 2
 
@@ -701,7 +701,7 @@ Local_Error:
         On Error GoTo Local_Error
 
         Dim sMessageName As String
-        Dim iOffset As Short
+        Dim iMessageLength As Short
 
         Dim XferBuf() As Byte
 
@@ -709,12 +709,12 @@ Local_Error:
 
         sMessageName = "Received GPIO State"
         XferBuf = Clients(iIndex).bDecodeBuffer
-        iOffset = Clients(iIndex).lDecodeCount
+        iMessageLength = Clients(iIndex).lDecodeCount
 
 
         ' forward the client original request
 
-        Clients(iIndex).ForwardClientDecodeBuffer(XferBuf, iOffset)
+        Clients(iIndex).ForwardClientDecodeBuffer(XferBuf, iMessageLength)
         lengthToEnd = ByteManipulation.rxReadShort(XferBuf, 1)
         lengthToEnd = ByteManipulation.rxReadShort(XferBuf, (1 + 2))
 
@@ -735,7 +735,7 @@ Local_Error:
         On Error GoTo Local_Error
 
         Dim sMessageName As String
-        Dim iOffset As Short
+        Dim iMessageLength As Short
 
         Dim XferBuf() As Byte
 
@@ -744,12 +744,12 @@ Local_Error:
 
         sMessageName = "Received Crosspoint Command"
         XferBuf = Clients(iIndex).bDecodeBuffer
-        iOffset = Clients(iIndex).lDecodeCount
+        iMessageLength = Clients(iIndex).lDecodeCount
 
 
         ' forward the client original request
 
-        Clients(iIndex).ForwardClientDecodeBuffer(XferBuf, iOffset)
+        Clients(iIndex).ForwardClientDecodeBuffer(XferBuf, iMessageLength)
         lengthToEnd = ByteManipulation.rxReadShort(XferBuf, 1)
         lengthToEnd = ByteManipulation.rxReadShort(XferBuf, (1 + 2))
 
@@ -768,7 +768,7 @@ Local_Error:
         On Error GoTo Local_Error
 
         Dim sMessageName As String
-        Dim iOffset As Short
+        Dim iMessageLength As Short
 
         Dim XferBuf() As Byte
 
@@ -779,12 +779,12 @@ Local_Error:
 
         sMessageName = "Received Gain Command"
         XferBuf = Clients(iIndex).bDecodeBuffer
-        iOffset = Clients(iIndex).lDecodeCount
+        iMessageLength = Clients(iIndex).lDecodeCount
 
 
         ' forward the client original request
 
-        Clients(iIndex).ForwardClientDecodeBuffer(XferBuf, iOffset)
+        Clients(iIndex).ForwardClientDecodeBuffer(XferBuf, iMessageLength)
 
         lengthToEnd = ByteManipulation.rxReadShort(XferBuf, 1)
         lengthToEnd = ByteManipulation.rxReadShort(XferBuf, (1 + 2))

@@ -574,7 +574,7 @@ ErrorHandler:
         Dim sTemp As String
         Dim iChar As Byte
         Dim sTitle As String
-        Dim [Error] As Boolean
+        Dim tBadPassword As Boolean
         Dim iMessageLength As Short
         Dim iLoop As Integer
         Dim iLoop1 As Integer
@@ -629,7 +629,7 @@ ErrorHandler:
                 LegacyClients(iIndex).tVerified = True
                 DisplayActivity("Correct Password", LegacyClients(iIndex).sIPAddress, True)
             Else
-                [Error] = True
+                tBadPassword = True
             End If
         ElseIf LegacyClients(iIndex).Type = 140 Then
             If sTemp = gvsMultiEXPassword Then
@@ -638,7 +638,7 @@ ErrorHandler:
 
                 SendPasswordResponse(True, iIndex)
             Else
-                [Error] = True
+                tBadPassword = True
 
                 SendPasswordResponse(False, iIndex)
             End If
@@ -654,12 +654,12 @@ ErrorHandler:
                 LegacyClients(iIndex).tVerified = True
                 DisplayActivity("Correct Password", LegacyClients(iIndex).sIPAddress, True)
             Else
-                [Error] = True
+                tBadPassword = True
             End If
         End If
 
 
-        If [Error] = True Then
+        If tBadPassword = True Then
             DisplayActivity("Incorrect Password", LegacyClients(iIndex).sIPAddress, True)
             LegacyClients(iIndex).PasswordError = LegacyClients(iIndex).PasswordError + 1
             If LegacyClients(iIndex).PasswordError >= gviPasswordError Then

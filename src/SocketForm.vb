@@ -21,24 +21,24 @@ Module SocketForm
     End Sub
 
     Private Sub SwitcherSocket_OnRead(sender As Object, e As EventArgs) Handles SwitcherSocket.OnRead
-        Dim i, length, Index2 As Integer
-        Dim rxdata(65536) As Byte
-        On Error GoTo errtrap
+        Dim i, length, writeIndex As Integer
+        Dim rxdata(gcMAXPACKETREAD_SIZE) As Byte
+        On Error GoTo HandleError
         Do
-            length = SwitcherSocket.Read(rxdata, 65536)
+            length = SwitcherSocket.Read(rxdata, gcMAXPACKETREAD_SIZE)
             If length > 0 Then 'Data
-                Index2 = gvlSwitcherRxBufIn + 1
-                For i = 0 To length - 1 Step 1
+                writeIndex = gvlSwitcherRxBufIn + 1
+                For i = 0 To length - 1
 
-                    If Index2 > 750000 Then
-                        Index2 = 0
+                    If writeIndex > gcRECEIVEBUFFERSIZE Then
+                        writeIndex = 0
                     End If
-                    If Index2 = gvlSwitcherRxBufOut Then ' buffer overflow
-                        GoTo Errtrap2
+                    If writeIndex = gvlSwitcherRxBufOut Then ' buffer overflow
+                        GoTo BufferOverflow
                     End If
-                    gvbSwitcherBuffer(Index2) = rxdata(i)
-                    gvlSwitcherRxBufIn = Index2
-                    Index2 = Index2 + 1
+                    gvbSwitcherBuffer(writeIndex) = rxdata(i)
+                    gvlSwitcherRxBufIn = writeIndex
+                    writeIndex = writeIndex + 1
 
                 Next
             ElseIf length = 0 Then 'No Data
@@ -62,10 +62,10 @@ Module SocketForm
         frmMain.shRxRio.FillColor = Color.Lime
         frmMain.tmrLed.Start()
         Exit Sub
-errtrap:
+HandleError:
         ErrorMessage("Error Receiving Switcher Data", "Socket Error")
         Exit Sub
-Errtrap2:
+BufferOverflow:
         ErrorMessage("Switcher buffer overflow", "Socket Error")
     End Sub
     Public WithEvents listenSocket As New InternetServer
@@ -75,43 +75,43 @@ Errtrap2:
 
    
     Private Sub listenSocket_OnConnect(ByVal sender As Object, ByVal e As InternetServer.ConnectEventArgs) Handles listenSocket.OnConnect
-        Dim newIndex, new2, i As Integer
-        Dim j As Integer
+        Dim newIndex, clientNumber, i As Integer
+        Dim clientCount As Integer
         On Error GoTo HandleError
         listenSocket.ClientName = "Client " & listenSocket.ClientId.ToString
-        new2 = listenSocket.ClientId - 1
-        If Not new2 < gviIPCount Then
-            ReDim Preserve gvaIPClients(new2)
-            gviIPCount = new2 + 1
+        clientNumber = listenSocket.ClientId - 1
+        If Not clientNumber < gviIPCount Then
+            ReDim Preserve gvaIPClients(clientNumber)
+            gviIPCount = clientNumber + 1
         End If
-        If gvaIPClients(new2).tConnected Then
+        If gvaIPClients(clientNumber).tConnected Then
             ErrorMessage("Client ID in use", "Socket Error")
         End If
-        gvaIPClients(new2).iType = 1
-        gvaIPClients(new2).tConnected = True
-        newIndex = 16383
+        gvaIPClients(clientNumber).iType = gcCLIENT
+        gvaIPClients(clientNumber).tConnected = True
+        newIndex = gcNOTDEFINED
         For i = 0 To gviMaxClient - 1
             If Not Clients(i).tConnected Then
                 newIndex = i
                 Exit For
             End If
         Next
-        If newIndex = 16383 Then 'No empty slots found sSize up slot array by one for new slot
+        If newIndex = gcNOTDEFINED Then 'No empty slots found sSize up slot array by one for new slot
             ReDim Preserve Clients(gviMaxClient)
             newIndex = gviMaxClient
             gviMaxClient = gviMaxClient + 1
         End If
-        gvaIPClients(new2).iIndex = newIndex
+        gvaIPClients(clientNumber).iIndex = newIndex
         Clients(newIndex).InitClient()
         Clients(newIndex).sIPAddress = listenSocket.ClientAddress
-        j = listenSocket.ClientCount
+        clientCount = listenSocket.ClientCount
 
         Clients(newIndex).iIndex = newIndex
-        Clients(newIndex).iClientID = new2
+        Clients(newIndex).iClientID = clientNumber
         Clients(newIndex).iHandle = listenSocket.ClientHandle(listenSocket.ClientHandle.Count - 1)
         Clients(newIndex).tConnected = True
-        ReDim Clients(newIndex).bReceiverBuffer(750000)
-        ReDim Clients(newIndex).bDecodeBuffer(750000)
+        ReDim Clients(newIndex).bReceiverBuffer(gcRECEIVEBUFFERSIZE)
+        ReDim Clients(newIndex).bDecodeBuffer(gcDECODEBUFFERSIZE)
         DisplayActivity(listenSocket.ClientName & " connected to server ", Clients(newIndex).sIPAddress, True)
         gviClientCount = gviClientCount + 1
         Call ToClient.SendTypeRequest(newIndex)
@@ -124,12 +124,12 @@ HandleError:
 
 
     Private Sub listenSocket_OnDisconnect(ByVal sender As Object, ByVal e As InternetServer.DisconnectEventArgs) Handles listenSocket.OnDisconnect
-        Dim newIndex As Integer
+        Dim clientIndex As Integer
         On Error GoTo HandleError
-        newIndex = gvaIPClients(listenSocket.ClientId - 1).iIndex
+        clientIndex = gvaIPClients(listenSocket.ClientId - 1).iIndex
         gvaIPClients(listenSocket.ClientId - 1).tConnected = False
-        Clients(newIndex).Disconnect()
-        DisplayActivity(listenSocket.ClientName & " disconnected from server ", Clients(newIndex).sIPAddress, True)
+        Clients(clientIndex).Disconnect()
+        DisplayActivity(listenSocket.ClientName & " disconnected from server ", Clients(clientIndex).sIPAddress, True)
         gviClientCount = gviClientCount - 1
         Exit Sub
 HandleError:
@@ -145,23 +145,23 @@ HandleError:
     
     Private Sub listenSocket_OnRead(ByVal sender As Object, ByVal e As InternetServer.ReadEventArgs) Handles listenSocket.OnRead
         Dim i As Integer
-        Dim index3, length, sourceindex As Integer
-        Dim rxData(65536) As Byte
+        Dim writeIndex, length, sourceindex As Integer
+        Dim rxData(gcMAXPACKETREAD_SIZE) As Byte
         On Error GoTo HandleError
         sourceindex = gvaIPClients(listenSocket.ClientId - 1).iIndex
         length = listenSocket.Read(rxData)
         If length > 0 Then 'Data
-            index3 = Clients(sourceindex).lRxBufIn + 1
-            For i = 0 To length - 1 Step 1
-                If index3 > 750000 Then
-                    index3 = 0
+            writeIndex = Clients(sourceindex).lRxBufIn + 1
+            For i = 0 To length - 1
+                If writeIndex > gcRECEIVEBUFFERSIZE Then
+                    writeIndex = 0
                 End If
-                If index3 = Clients(sourceindex).lRxBufOut Then ' buffer overflow
+                If writeIndex = Clients(sourceindex).lRxBufOut Then ' buffer overflow
                     GoTo BufferOverflow
                 End If
-                Clients(sourceindex).bReceiverBuffer(index3) = rxData(i)
-                Clients(sourceindex).lRxBufIn = index3
-                index3 = index3 + 1
+                Clients(sourceindex).bReceiverBuffer(writeIndex) = rxData(i)
+                Clients(sourceindex).lRxBufIn = writeIndex
+                writeIndex = writeIndex + 1
                 Clients(sourceindex).lRecvCount = Clients(sourceindex).lRecvCount + 1
             Next
         End If
@@ -181,7 +181,7 @@ BufferOverflow:
 
     Private Sub USISocket_OnConnect(ByVal sender As Object, ByVal e As InternetServer.ConnectEventArgs) Handles USISocket.OnConnect
         Dim newIndex, clientNumber, i As Integer
-        Dim j As Integer
+        Dim clientCount As Integer
         On Error GoTo HandleError
         USISocket.ClientName = "Client " & USISocket.ClientId.ToString
         clientNumber = USISocket.ClientId - 1
@@ -192,16 +192,16 @@ BufferOverflow:
         If gvaIPClients(clientNumber).tConnected Then
             ErrorMessage("Client ID in use", "USI Socket Error")
         End If
-        gvaIPClients(clientNumber).iType = 3 ' USI Client
+        gvaIPClients(clientNumber).iType = gcUSI ' USI Client
         gvaIPClients(clientNumber).tConnected = True
-        newIndex = 16383
+        newIndex = gcNOTDEFINED
         For i = 0 To gviMaxUSIClient - 1
             If Not USIClients(i).tConnected Then
                 newIndex = i
                 Exit For
             End If
         Next
-        If newIndex = 16383 Then 'No empty slots found sSize up slot array by one for new slot
+        If newIndex = gcNOTDEFINED Then 'No empty slots found sSize up slot array by one for new slot
             ReDim Preserve USIClients(gviMaxUSIClient)
             newIndex = gviMaxUSIClient
             gviMaxUSIClient = gviMaxUSIClient + 1
@@ -209,13 +209,13 @@ BufferOverflow:
         gvaIPClients(clientNumber).iIndex = newIndex
         USIClients(newIndex).InitClient()
         USIClients(newIndex).sIPAddress = USISocket.ClientAddress
-        j = USISocket.ClientCount
+        clientCount = USISocket.ClientCount
 
         USIClients(newIndex).iIndex = newIndex
         USIClients(newIndex).iHandle = USISocket.ClientHandle(USISocket.ClientHandle.Count - 1)
         USIClients(newIndex).tConnected = True
-        ReDim USIClients(newIndex).bReceiverBuffer(750000)
-        ReDim USIClients(newIndex).bDecodeBuffer(750000)
+        ReDim USIClients(newIndex).bReceiverBuffer(gcRECEIVEBUFFERSIZE)
+        ReDim USIClients(newIndex).bDecodeBuffer(gcDECODEBUFFERSIZE)
         DisplayActivity(USISocket.ClientName & " USI connection ", USIClients(newIndex).sIPAddress, True)
         DisplayActivity(" Handle Count: " & USISocket.ClientHandle.Count, USIClients(newIndex).sIPAddress, True)
         USISocket.Write(USIClients(newIndex).iHandle, "Login Successful" & vbCrLf)
@@ -227,12 +227,12 @@ HandleError:
 
     End Sub
     Private Sub USISocket_OnDisconnect(ByVal sender As Object, ByVal e As InternetServer.DisconnectEventArgs) Handles USISocket.OnDisconnect
-        Dim newIndex As Integer
+        Dim clientIndex As Integer
         On Error GoTo HandleError
-        newIndex = gvaIPClients(USISocket.ClientId - 1).iIndex
+        clientIndex = gvaIPClients(USISocket.ClientId - 1).iIndex
         gvaIPClients(USISocket.ClientId - 1).tConnected = False
-        USIClients(newIndex).Disconnect()
-        DisplayActivity(USISocket.ClientName & " disconnected from server ", USIClients(newIndex).sIPAddress, True)
+        USIClients(clientIndex).Disconnect()
+        DisplayActivity(USISocket.ClientName & " disconnected from server ", USIClients(clientIndex).sIPAddress, True)
         gviUSIClientCount = gviUSIClientCount - 1
         Exit Sub
 HandleError:
@@ -246,23 +246,23 @@ HandleError:
 
     Private Sub USISocket_OnRead(ByVal sender As Object, ByVal e As InternetServer.ReadEventArgs) Handles USISocket.OnRead
         Dim i As Integer
-        Dim length, sourceIndex, index3 As Integer
-        Dim rxData(65536) As Byte
+        Dim length, sourceIndex, writeIndex As Integer
+        Dim rxData(gcMAXPACKETREAD_SIZE) As Byte
         On Error GoTo HandleError
         sourceIndex = gvaIPClients(USISocket.ClientId - 1).iIndex
         length = USISocket.Read(rxData)
         If length > 0 Then 'Data
-            index3 = USIClients(sourceIndex).lRxBufIn + 1
-            For i = 0 To length - 1 Step 1
-                If index3 > 750000 Then
-                    index3 = 0
+            writeIndex = USIClients(sourceIndex).lRxBufIn + 1
+            For i = 0 To length - 1
+                If writeIndex > gcRECEIVEBUFFERSIZE Then
+                    writeIndex = 0
                 End If
-                If index3 = USIClients(sourceIndex).lRxBufOut Then ' buffer overflow
+                If writeIndex = USIClients(sourceIndex).lRxBufOut Then ' buffer overflow
                     GoTo BufferOverflow
                 End If
-                USIClients(sourceIndex).bReceiverBuffer(index3) = rxData(i)
-                USIClients(sourceIndex).lRxBufIn = index3
-                index3 = index3 + 1
+                USIClients(sourceIndex).bReceiverBuffer(writeIndex) = rxData(i)
+                USIClients(sourceIndex).lRxBufIn = writeIndex
+                writeIndex = writeIndex + 1
                 USIClients(sourceIndex).lRecvCount = USIClients(sourceIndex).lRecvCount + 1
             Next
         End If
@@ -283,42 +283,42 @@ BufferOverflow:
 
 
     Private Sub LegacyListenSocket_OnConnect(ByVal sender As Object, ByVal e As InternetServer.ConnectEventArgs) Handles LegacyListenSocket.OnConnect
-        Dim newIndex, new2, i As Integer
-        Dim j As Integer
+        Dim newIndex, clientNumber, i As Integer
+        Dim clientCount As Integer
         On Error GoTo HandleError
         LegacyListenSocket.ClientName = "Client " & LegacyListenSocket.ClientId.ToString
-        new2 = LegacyListenSocket.ClientId - 1
-        If Not new2 < gviIPCount Then
-            ReDim Preserve gvaIPClients(new2)
-            gviIPCount = new2 + 1
+        clientNumber = LegacyListenSocket.ClientId - 1
+        If Not clientNumber < gviIPCount Then
+            ReDim Preserve gvaIPClients(clientNumber)
+            gviIPCount = clientNumber + 1
         End If
-        If gvaIPClients(new2).tConnected Then
+        If gvaIPClients(clientNumber).tConnected Then
             ErrorMessage("Client ID in use", "Socket Error")
         End If
-        gvaIPClients(new2).iType = 2
-        gvaIPClients(new2).tConnected = True
-        newIndex = 16383
+        gvaIPClients(clientNumber).iType = gcLEGACY
+        gvaIPClients(clientNumber).tConnected = True
+        newIndex = gcNOTDEFINED
         For i = 0 To gviMaxLegacyClient - 1
             If Not LegacyClients(i).tConnected Then
                 newIndex = i
                 Exit For
             End If
         Next
-        If newIndex = 16383 Then 'No empty slots found sSize up slot array by one for new slot
+        If newIndex = gcNOTDEFINED Then 'No empty slots found sSize up slot array by one for new slot
             ReDim Preserve LegacyClients(gviMaxLegacyClient)
             newIndex = gviMaxLegacyClient
             gviMaxLegacyClient = gviMaxLegacyClient + 1
         End If
-        gvaIPClients(new2).iIndex = newIndex
+        gvaIPClients(clientNumber).iIndex = newIndex
         LegacyClients(newIndex).InitClient()
         LegacyClients(newIndex).sIPAddress = LegacyListenSocket.ClientAddress
-        j = LegacyListenSocket.ClientCount
+        clientCount = LegacyListenSocket.ClientCount
         LegacyClients(newIndex).iIndex = newIndex
-        LegacyClients(newIndex).iClientID = new2
+        LegacyClients(newIndex).iClientID = clientNumber
         LegacyClients(newIndex).iHandle = LegacyListenSocket.ClientHandle(LegacyListenSocket.ClientHandle.Count - 1)
         LegacyClients(newIndex).tConnected = True
-        ReDim LegacyClients(newIndex).bReceiverBuffer(750000)
-        ReDim LegacyClients(newIndex).bDecodeBuffer(750000)
+        ReDim LegacyClients(newIndex).bReceiverBuffer(gcRECEIVEBUFFERSIZE)
+        ReDim LegacyClients(newIndex).bDecodeBuffer(gcDECODEBUFFERSIZE)
         DisplayActivity(LegacyListenSocket.ClientName & " connected to server ", LegacyClients(newIndex).sIPAddress, True)
         gviClientCount = gviClientCount + 1
         Call ToLegacy.SendLegacyTypeRequest(newIndex)
@@ -332,12 +332,12 @@ HandleError:
 
 
     Private Sub LegacyListenSocket_OnDisconnect(ByVal sender As Object, ByVal e As InternetServer.DisconnectEventArgs) Handles LegacyListenSocket.OnDisconnect
-        Dim newIndex As Integer
+        Dim clientIndex As Integer
         On Error GoTo HandleError
-        newIndex = gvaIPClients(LegacyListenSocket.ClientId - 1).iIndex
+        clientIndex = gvaIPClients(LegacyListenSocket.ClientId - 1).iIndex
         gvaIPClients(LegacyListenSocket.ClientId - 1).tConnected = False
-        LegacyClients(newIndex).Disconnect()
-        DisplayActivity(LegacyListenSocket.ClientName & " disconnected from server ", LegacyClients(newIndex).sIPAddress, True)
+        LegacyClients(clientIndex).Disconnect()
+        DisplayActivity(LegacyListenSocket.ClientName & " disconnected from server ", LegacyClients(clientIndex).sIPAddress, True)
         gviClientCount = gviClientCount - 1
         Exit Sub
 HandleError:
@@ -351,23 +351,23 @@ HandleError:
     
     Private Sub LegacyListenSocket_OnRead(ByVal sender As Object, ByVal e As InternetServer.ReadEventArgs) Handles LegacyListenSocket.OnRead
         Dim i As Integer
-        Dim index3, length, sourceIndex As Integer
-        Dim rxData(65536) As Byte
+        Dim writeIndex, length, sourceIndex As Integer
+        Dim rxData(gcMAXPACKETREAD_SIZE) As Byte
         On Error GoTo HandleError
         sourceIndex = gvaIPClients(LegacyListenSocket.ClientId - 1).iIndex
         length = LegacyListenSocket.Read(rxData)
         If length > 0 Then 'Data
-            index3 = LegacyClients(sourceIndex).lRxBufIn + 1
-            For i = 0 To length - 1 Step 1
-                If index3 > 750000 Then
-                    index3 = 0
+            writeIndex = LegacyClients(sourceIndex).lRxBufIn + 1
+            For i = 0 To length - 1
+                If writeIndex > gcRECEIVEBUFFERSIZE Then
+                    writeIndex = 0
                 End If
-                If index3 = LegacyClients(sourceIndex).lRxBufOut Then ' buffer overflow
+                If writeIndex = LegacyClients(sourceIndex).lRxBufOut Then ' buffer overflow
                     GoTo BufferOverflow
                 End If
-                LegacyClients(sourceIndex).bReceiverBuffer(index3) = rxData(i)
-                LegacyClients(sourceIndex).lRxBufIn = index3
-                index3 = index3 + 1
+                LegacyClients(sourceIndex).bReceiverBuffer(writeIndex) = rxData(i)
+                LegacyClients(sourceIndex).lRxBufIn = writeIndex
+                writeIndex = writeIndex + 1
                 LegacyClients(sourceIndex).lRecvCount = LegacyClients(sourceIndex).lRecvCount + 1
             Next
         End If
@@ -396,24 +396,24 @@ BufferOverflow:
     End Sub
 
     Private Sub USISendSocket_OnRead(sender As Object, e As EventArgs) Handles USISendSocket.OnRead
-        Dim i, length, Index2 As Integer
-        Dim rxdata(65536) As Byte
-        On Error GoTo errtrap
+        Dim i, length, writeIndex As Integer
+        Dim rxdata(gcMAXPACKETREAD_SIZE) As Byte
+        On Error GoTo HandleError
         Do
-            length = USISendSocket.Read(rxdata, 65536)
+            length = USISendSocket.Read(rxdata, gcMAXPACKETREAD_SIZE)
             If length > 0 Then 'Data
-                Index2 = gvlUSISwitcherRxBufIn + 1
-                For i = 0 To length - 1 Step 1
+                writeIndex = gvlUSISwitcherRxBufIn + 1
+                For i = 0 To length - 1
 
-                    If Index2 > 50000 Then
-                        Index2 = 0
+                    If writeIndex > gcUSIRECEIVEBUFFERSIZE Then
+                        writeIndex = 0
                     End If
-                    If Index2 = gvlUSISwitcherRxBufOut Then ' buffer overflow
-                        GoTo Errtrap2
+                    If writeIndex = gvlUSISwitcherRxBufOut Then ' buffer overflow
+                        GoTo BufferOverflow
                     End If
-                    gvbUSISwitcherBuffer(Index2) = rxdata(i)
-                    gvlUSISwitcherRxBufIn = Index2
-                    Index2 = Index2 + 1
+                    gvbUSISwitcherBuffer(writeIndex) = rxdata(i)
+                    gvlUSISwitcherRxBufIn = writeIndex
+                    writeIndex = writeIndex + 1
 
                 Next
             ElseIf length = 0 Then 'No Data
@@ -434,10 +434,10 @@ BufferOverflow:
         Loop
         gvtUSISwitcherReceive = True
         Exit Sub
-errtrap:
+HandleError:
         ErrorMessage("Error Receiving Switcher USI Data", "Socket Error")
         Exit Sub
-Errtrap2:
+BufferOverflow:
         ErrorMessage("USI Switcher buffer overflow", "Socket Error")
     End Sub
 End Module

@@ -14,8 +14,8 @@ Public Class FrmListClients
         Me.Dispose()
     End Sub
     Private Sub FrmListClients_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim lIP As Int16
-        Dim iLabel As Int16
+        Dim iIP As Int16
+        Dim iClient As Int16
         Dim sName As String
         Dim cbxName As String
         Dim lblName As String
@@ -24,10 +24,10 @@ Public Class FrmListClients
         Dim lblType As Label
         ' An error stops building rows and skips the resizing, leaving only the rows made so far.
         On Error GoTo ErrHandler
-        For lIP = 0 To gviIPCount - 1
-            If gvaIPClients(lIP).tConnected Then
+        For iIP = 0 To gviIPCount - 1
+            If gvaIPClients(iIP).tConnected Then
                 lblName = "lblIP" & iCount
-                iLabel = gvaIPClients(lIP).iIndex
+                iClient = gvaIPClients(iIP).iIndex
                 lbl = New Label
                 Me.grpList.Controls.Add(lbl)
                 lbl.Name = lblName
@@ -40,7 +40,7 @@ Public Class FrmListClients
                 cbx.Name = cbxName
                 ' Tag holds the index into gvaIPClients, not the client's own index; BtnSelected
                 ' reads it back to find the client.
-                cbx.Tag = lIP
+                cbx.Tag = iIP
                 cbx.Left = 143
                 cbx.Top = lbl.Top - 4
                 cbx.Width = 20
@@ -54,21 +54,21 @@ Public Class FrmListClients
                 lblType.Left = 160
                 lblType.Top = lbl.Top
                 ' Type 1 uses Clients, type 2 LegacyClients, and any other value USIClients.
-                If gvaIPClients(lIP).iType = 1 Then
-                    lbl.Text = Clients(iLabel).sIPAddress
-                    lblType.Text = Clients(iLabel).sTypeLabel
+                If gvaIPClients(iIP).iType = gcCLIENT Then
+                    lbl.Text = Clients(iClient).sIPAddress
+                    lblType.Text = Clients(iClient).sTypeLabel
                 Else
-                    If gvaIPClients(lIP).iType = 2 Then
-                        lbl.Text = LegacyClients(iLabel).sIPAddress
-                        lblType.Text = LegacyClients(iLabel).sTypeLabel
+                    If gvaIPClients(iIP).iType = gcLEGACY Then
+                        lbl.Text = LegacyClients(iClient).sIPAddress
+                        lblType.Text = LegacyClients(iClient).sTypeLabel
                     Else
-                        lbl.Text = USIClients(iLabel).sIPAddress
+                        lbl.Text = USIClients(iClient).sIPAddress
                         lblType.Text = "USI"
                     End If
                 End If
                 iCount += 1
             End If
-        Next lIP
+        Next iIP
         ' With 3 rows the group is 130 high, the form 250, Close at 170 and the Disconnect group
         ' at 150.
         Me.grpList.Height = iCount * 30 + 40
@@ -98,14 +98,14 @@ ErrHandler:
                 iIP = Me.grpList.Controls(cbxName).Tag
                 iClient = gvaIPClients(iIP).iIndex
                 'Find associated client index and disconnect
-                If gvaIPClients(iIP).iType = 1 Then
+                If gvaIPClients(iIP).iType = gcCLIENT Then
                     SocketForm.listenSocket.Disconnect(Clients(iClient).iHandle)
                     DisplayActivity("Client disconnected from server - User", Clients(iClient).sIPAddress, True)
                     Clients(iClient).Disconnect()
                     ' Cleared so the next opening of this list leaves the client out.
                     gvaIPClients(iIP).tConnected = False
                 Else
-                    If gvaIPClients(iIP).iType = 2 Then
+                    If gvaIPClients(iIP).iType = gcLEGACY Then
                         SocketForm.LegacyListenSocket.Disconnect(LegacyClients(iClient).iHandle)
                         DisplayActivity("Legacy Client disconnected from server - User", LegacyClients(iClient).sIPAddress, True)
                         LegacyClients(iClient).Disconnect()
@@ -130,7 +130,7 @@ ErrHandler:
 
     Private Sub btnAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAll.Click
         On Error GoTo ErrHandler
-        CloseAllClientSockets(99)
+        CloseAllClientSockets(gcALL)
         Me.Close()
         Exit Sub
 
