@@ -130,18 +130,18 @@ DecodeBufferError:
     Public Sub ProcessRIOAlphas()
 
         Dim iRequestType As Short
-        Dim bTextOnly As Boolean
+        Dim tRestorePending As Boolean
 
         ' Initialize a list of alphas for each system. The RIO returns alphas per system.
         Const MaxSystems = 31
-        Dim tSystemTempAlphas As New List(Of uSystemTempAlpha)
+        Dim aSystemTempAlphas As New List(Of uSystemTempAlpha)
         Dim tmpAlpha As New uAlphas
 
         On Error GoTo CommandError
 
         Dim i As Short
         For i = 0 To MaxSystems
-            tSystemTempAlphas.Add(New uSystemTempAlpha)
+            aSystemTempAlphas.Add(New uSystemTempAlpha)
         Next
 
         Dim bIndex As Short
@@ -238,7 +238,7 @@ DecodeBufferError:
                     End If
                 End If
                 If .tSystemRestore = True Then
-                    bTextOnly = True
+                    tRestorePending = True
                 End If
             End With
         Next
@@ -290,9 +290,9 @@ DecodeBufferError:
                 ' Add This block to the running total of channel per system 
                 RecordChannelBlockStart(iSystemNumber, iType, lChannelCount)
             End If
-            tSystemTempAlphas(iSystemNumber).Alphas.Add(New uAlphas)
-            tSystemTempAlphas(iSystemNumber).Alphas(lChannelCount).FullNumber = tmpAlpha.FullNumber
-            tSystemTempAlphas(iSystemNumber).Alphas(lChannelCount).Label = tmpAlpha.Label
+            aSystemTempAlphas(iSystemNumber).Alphas.Add(New uAlphas)
+            aSystemTempAlphas(iSystemNumber).Alphas(lChannelCount).FullNumber = tmpAlpha.FullNumber
+            aSystemTempAlphas(iSystemNumber).Alphas(lChannelCount).Label = tmpAlpha.Label
         Next
 
         If gvlErrorCount > 1 Then
@@ -320,7 +320,7 @@ DecodeBufferError:
                 End If
 
                 For i1 = 0 To MaxSystems
-                    gvaSystemAlphas(i1).InAlphas = tSystemTempAlphas(i1).Alphas
+                    gvaSystemAlphas(i1).InAlphas = aSystemTempAlphas(i1).Alphas
                     gvaSystems(i1).Resize(gvaSystems(i1).iOutputChannelCount, gvaSystems(i1).iInputChannelCount)
                 Next
 
@@ -342,7 +342,7 @@ DecodeBufferError:
                 End If
 
                 For i1 = 0 To MaxSystems
-                    gvaSystemAlphas(i1).OutAlphas = tSystemTempAlphas(i1).Alphas
+                    gvaSystemAlphas(i1).OutAlphas = aSystemTempAlphas(i1).Alphas
                     gvaSystems(i1).Resize(gvaSystems(i1).iOutputChannelCount, gvaSystems(i1).iInputChannelCount)
                 Next
 
@@ -352,7 +352,7 @@ DecodeBufferError:
 
                 gviOptoCount = iCount
                 For i1 = 0 To MaxSystems
-                    gvaSystemAlphas(i1).OptoAlphas = tSystemTempAlphas(i1).Alphas
+                    gvaSystemAlphas(i1).OptoAlphas = aSystemTempAlphas(i1).Alphas
                 Next
                 BuildLegacyData(30)
 
@@ -362,7 +362,7 @@ DecodeBufferError:
                 End If
 
                 For i1 = 0 To MaxSystems
-                    gvaSystemAlphas(i1).RelayAlphas = tSystemTempAlphas(i1).Alphas
+                    gvaSystemAlphas(i1).RelayAlphas = aSystemTempAlphas(i1).Alphas
                 Next
 
                 BuildLegacyData(40)
@@ -371,25 +371,25 @@ DecodeBufferError:
                 gviTriggerCount = iCount
 
                 For i1 = 0 To MaxSystems
-                    gvaSystemAlphas(i1).TriggerAlphas = tSystemTempAlphas(i1).Alphas
+                    gvaSystemAlphas(i1).TriggerAlphas = aSystemTempAlphas(i1).Alphas
                 Next
 
                 BuildLegacyData(50)
 
             ElseIf iSeq = 70 Then
-                gvsLocationAlphas = tSystemTempAlphas(gvaLocalSystem.iSystemNumber).Alphas
+                gvsLocationAlphas = aSystemTempAlphas(gvaLocalSystem.iSystemNumber).Alphas
             ElseIf iSeq = 80 Or iSeq = 80 + 1 Then
                 For i1 = 0 To MaxSystems
-                    gvaSystemAlphas(i1).ConsoleAlphas = tSystemTempAlphas(i1).Alphas
+                    gvaSystemAlphas(i1).ConsoleAlphas = aSystemTempAlphas(i1).Alphas
                 Next
                 BuildLegacyData(70)
             ElseIf iSeq = 11 Then
                 For bIndex = 0 To iCount - 1
-                    gvaInChanInfo(bIndex).sLocalAlpha = tSystemTempAlphas(gvaLocalSystem.iSystemNumber).Alphas(bIndex).Label
+                    gvaInChanInfo(bIndex).sLocalAlpha = aSystemTempAlphas(gvaLocalSystem.iSystemNumber).Alphas(bIndex).Label
                 Next
             ElseIf iSeq = 21 Then
                 For i = 0 To iCount - 1
-                    gvaOutChanInfo(i).sLocalAlpha = tSystemTempAlphas(gvaLocalSystem.iSystemNumber).Alphas(i).Label
+                    gvaOutChanInfo(i).sLocalAlpha = aSystemTempAlphas(gvaLocalSystem.iSystemNumber).Alphas(i).Label
                 Next
             End If
 
@@ -405,7 +405,7 @@ DecodeBufferError:
 
         gvaOpenInfoRequests.RemoveRequest(iSeq)
 
-        If bTextOnly = True Then
+        If tRestorePending = True Then
             For i1 = 0 To gviMaxClient - 1
                 If Clients(i1).tSystemRestore = True Then
                     Clients(i1).OpenInfoRequests.RemoveRequest(iRequestType)
@@ -1713,7 +1713,7 @@ CommandError:
 
 
         Dim iMsgType As Short
-        Dim smessage As String
+        Dim sErrorText As String
 
         lLength = 7
 
@@ -1730,9 +1730,9 @@ CommandError:
             iLength = rxReadShort(bData, lLength)
             lLength = lLength + 2
 
-            smessage = ""
-            smessage = rxReadString(bData, lLength, iLength, info)
-            gvaLastError.sMessage = smessage
+            sErrorText = ""
+            sErrorText = rxReadString(bData, lLength, iLength, info)
+            gvaLastError.sMessage = sErrorText
             lLength = lLength + iLength
 
             timeStr = Format(Now(), "HH:mm:ss")
@@ -1767,19 +1767,19 @@ CommandError:
         Dim tmpOut As uOutputs
         Dim tmpXpoint As New uXPoint
         Dim bData() As Byte
-        Dim bChannels As Short
+        Dim iOutputCount As Short
         Dim i, j As Short
-        Dim bSeq As Short
-        Dim bSourceChangeCount As Short
+        Dim iFirstLevel As Short
+        Dim iLevelCount As Short
         Dim iSeq As Short
         Dim iData As Short
-        Dim iSourceInfo As Short
+        Dim iSourceCount As Short
         Dim lData As UInteger
         Dim tempChan As New Channel
 
         On Error GoTo CommandError
 
-        Dim bIndex1 As Integer
+        Dim lPos As Integer
         Dim label As String
         Dim info As String = "Crosspoint Map"
 
@@ -1804,24 +1804,24 @@ CommandError:
             Return
         End If
 
-        bIndex1 = 7
+        lPos = 7
 
         ' Get the crosspoint info from the rest of the message
-        bChannels = rxReadShort(bData, bIndex1)
-        bIndex1 = bIndex1 + 2
+        iOutputCount = rxReadShort(bData, lPos)
+        lPos = lPos + 2
 
-        tmpXpoint.Init(bChannels)
+        tmpXpoint.Init(iOutputCount)
 
         ' Extract full number, level and source information for each output channel
-        For i = 0 To bChannels - 1
+        For i = 0 To iOutputCount - 1
 
-            lData = rxReadInteger(bData, bIndex1, True)
+            lData = rxReadInteger(bData, lPos, True)
             tempChan.FullNumber = lData
 
             iSeq = CType(tempChan.ChannelBaseIndex, Short)
             tmpXpoint.Out(i).lChannel = lData
 
-            bIndex1 += 5
+            lPos += 5
 
             For j = 0 To 1
                 For k As Integer = 0 To 64
@@ -1830,131 +1830,131 @@ CommandError:
                 Next
             Next
 
-            bSeq = bData(bIndex1)
-            bIndex1 = bIndex1 + 1
-            bSourceChangeCount = bData(bIndex1)
-            bIndex1 = bIndex1 + 1
-            tmpXpoint.Out(i).iPlevelChangeFirst = bSeq
-            tmpXpoint.Out(i).iPlevelChangeCount = bSourceChangeCount
+            iFirstLevel = bData(lPos)
+            lPos = lPos + 1
+            iLevelCount = bData(lPos)
+            lPos = lPos + 1
+            tmpXpoint.Out(i).iPlevelChangeFirst = iFirstLevel
+            tmpXpoint.Out(i).iPlevelChangeCount = iLevelCount
 
-            For j = bSeq To bSeq + bSourceChangeCount - 1
+            For j = iFirstLevel To iFirstLevel + iLevelCount - 1
 
-                iSourceInfo = rxReadShort(bData, bIndex1)
-                bIndex1 = bIndex1 + 2
-                tmpXpoint.Out(i).bSumCount(j) = CType(iSourceInfo, Byte)
-                For k As Integer = 0 To iSourceInfo - 1
+                iSourceCount = rxReadShort(bData, lPos)
+                lPos = lPos + 2
+                tmpXpoint.Out(i).bSumCount(j) = CType(iSourceCount, Byte)
+                For k As Integer = 0 To iSourceCount - 1
 
-                    lData = rxReadInteger(bData, bIndex1, True)
+                    lData = rxReadInteger(bData, lPos, True)
                     tmpXpoint.Out(i).Crosspoint(j, k).lSource = lData
 
-                    bIndex1 = bIndex1 + 5
+                    lPos = lPos + 5
 
-                    lData = rxReadInteger(bData, bIndex1, True)
+                    lData = rxReadInteger(bData, lPos, True)
                     tmpXpoint.Out(i).Crosspoint(j, k).lDeviceID = lData
 
-                    bIndex1 = bIndex1 + 5
+                    lPos = lPos + 5
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).iAuxID = iSeq
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).iGain = iSeq
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.iOrigin = iSeq
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.iSysID = CType(iSeq, UShort)
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.iFrame = CType(iSeq, UShort)
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.iSlot = CType(iSeq, UShort)
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.iPort = CType(iSeq, UShort)
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.iAddress = CType(iSeq, UShort)
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.iButton = CType(iSeq, UShort)
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
-                    lData = rxReadInteger(bData, bIndex1, True)
+                    lData = rxReadInteger(bData, lPos, True)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.lIPAddress = lData
 
-                    bIndex1 = bIndex1 + 5
+                    lPos = lPos + 5
 
 
-                    lData = rxReadInteger(bData, bIndex1, True)
+                    lData = rxReadInteger(bData, lPos, True)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.lIPPort = lData
 
-                    bIndex1 = bIndex1 + 5
+                    lPos = lPos + 5
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.Time.iYear = iSeq
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.Time.iMonth = iSeq
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.Time.iDay = iSeq
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.Time.iHour = iSeq
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.Time.iMinute = iSeq
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
-                    iSeq = rxReadShort(bData, bIndex1)
+                    iSeq = rxReadShort(bData, lPos)
                     tmpXpoint.Out(i).Crosspoint(j, k).AuditInfo.Time.iSecond = iSeq
 
-                    bIndex1 = bIndex1 + 2
+                    lPos = lPos + 2
 
 
                 Next
@@ -1962,7 +1962,7 @@ CommandError:
         Next
 
         ' Display the crosspoint info in the log file
-        For i = 0 To bChannels - 1
+        For i = 0 To iOutputCount - 1
 
             tempChan.FullNumber = tmpXpoint.Out(i).lChannel
             iSeq = CType(tempChan.ChannelBaseIndex, Short)
@@ -1977,7 +1977,7 @@ CommandError:
             gvaCrosspoint.Out(iSeq) = tmpXpoint.Out(i)
             label = "Output " & label & " - Source Count: " & tmpXpoint.Out(i).bSumCount(tmpXpoint.Out(i).iPlevelChangeFirst)
 
-            If bChannels <= 32 Then
+            If iOutputCount <= 32 Then
                 If gvtLogXpointDetails Then
                     DiskWork.DisplayCrosspointDetails(tempChan.FullNumber)
                 ElseIf gvtLogXpointChanges Then
@@ -1994,9 +1994,9 @@ CommandError:
 
         gvaOpenInfoRequests.RemoveRequest(1)
 
-        info = "Received " & bChannels & " " & info
-        If bChannels > 0 Then
-            If bChannels > 1 Then info = info & "s"
+        info = "Received " & iOutputCount & " " & info
+        If iOutputCount > 0 Then
+            If iOutputCount > 1 Then info = info & "s"
         End If
         DiskWork.DisplayActivity(info, gvsSwitcherLabel, True)
 
@@ -2016,16 +2016,16 @@ CommandError:
         On Error GoTo CommandError
 
         Dim bData() As Byte
-        Dim bIndex1 As Integer
+        Dim lPos As Integer
         Dim bSeq As Short
         Dim iChannels, i, j As Short
         Dim iData, iDataArray(0) As Short
         Dim lChanDataArray(0) As UInteger
         Dim lData As UInteger
         Dim iChanIndex As Short
-        Dim iTemp As Short
+        Dim iChanType As Short
         Dim info, label As String
-        Dim icmd As Short
+        Dim iNoteLength As Short
         Dim tmpChanGPIO(0) As uGPIOConfig
 
         bData = gvbDecodeBuffer
@@ -2077,57 +2077,57 @@ CommandError:
             Clients(j).ForwardSwitcherDecodeBuffer()
         Next
 
-        bIndex1 = 7
+        lPos = 7
 
         ' Get the gpio info from the rest of the message
         If bSeq > 12 Then
-            iData = rxReadShort(bData, bIndex1)
-            bIndex1 = bIndex1 + 2
-            iChannels = rxReadShort(bData, bIndex1)
-            bIndex1 = bIndex1 + 2
+            iData = rxReadShort(bData, lPos)
+            lPos = lPos + 2
+            iChannels = rxReadShort(bData, lPos)
+            lPos = lPos + 2
 
             If iChannels > 0 Then ReDim tmpChanGPIO(iChannels - 1)
 
-            icmd = rxReadShort(bData, bIndex1)
-            bIndex1 += 2
+            iNoteLength = rxReadShort(bData, lPos)
+            lPos += 2
 
             For i = 0 To iChannels - 1
-                lData = rxReadInteger(bData, bIndex1, True)
+                lData = rxReadInteger(bData, lPos, True)
                 tmpChanGPIO(i).lInChannel = lData
-                bIndex1 += 5
+                lPos += 5
 
-                lData = rxReadInteger(bData, bIndex1, True)
+                lData = rxReadInteger(bData, lPos, True)
                 tmpChanGPIO(i).lOutChannel = lData
-                bIndex1 += 5
+                lPos += 5
 
-                lData = rxReadInteger(bData, bIndex1, True)
+                lData = rxReadInteger(bData, lPos, True)
                 tmpChanGPIO(i).lSlave = lData
-                bIndex1 += 5
+                lPos += 5
 
-                tmpChanGPIO(i).iControl = rxReadShort(bData, bIndex1)
-                bIndex1 += 2
+                tmpChanGPIO(i).iControl = rxReadShort(bData, lPos)
+                lPos += 2
 
                 label = ""
-                label = rxReadString(bData, bIndex1, icmd, info)
+                label = rxReadString(bData, lPos, iNoteLength, info)
                 tmpChanGPIO(i).sNote = label
-                bIndex1 += icmd
+                lPos += iNoteLength
             Next
         Else
             iData = 0
             ' Get the gpio info from the rest of the message
-            iChannels = rxReadShort(bData, bIndex1)
-            bIndex1 = bIndex1 + 2
+            iChannels = rxReadShort(bData, lPos)
+            lPos = lPos + 2
 
             If iChannels > 0 Then ReDim lChanDataArray(iChannels - 1)
             If iChannels > 0 Then ReDim iDataArray(iChannels - 1)
 
             For i = 0 To iChannels - 1
-                lData = rxReadInteger(bData, bIndex1, True)
+                lData = rxReadInteger(bData, lPos, True)
                 lChanDataArray(i) = lData
-                bIndex1 = bIndex1 + 5
+                lPos = lPos + 5
 
-                iDataArray(i) = rxReadShort(bData, bIndex1)
-                bIndex1 = bIndex1 + 2
+                iDataArray(i) = rxReadShort(bData, lPos)
+                lPos = lPos + 2
             Next
         End If
 
@@ -2163,10 +2163,10 @@ CommandError:
             Else
                 tmpChan.FullNumber = lChanDataArray(i)
                 iChanIndex = tmpChan.ChannelBaseIndex
-                iTemp = tmpChan.Type
+                iChanType = tmpChan.Type
                 label = Format(tmpChan.System + 1, "000") & "." & Format(tmpChan.Channel + 1, "0000")
 
-                Select Case iTemp
+                Select Case iChanType
                     Case 8 ' Opto
                         gviOptoState(iChanIndex) = iDataArray(i)
                         label = "Opto " & label
@@ -2195,7 +2195,7 @@ CommandError:
 
                 If bSeq = 1 Then
                     DiskWork.DisplayActivity(label, gvsSwitcherLabel, True)
-                    ToLegacy.SendLegacyGPIOTally(iTemp, iChanIndex, iDataArray(i))
+                    ToLegacy.SendLegacyGPIOTally(iChanType, iChanIndex, iDataArray(i))
                 End If
             End If
 
@@ -2220,7 +2220,7 @@ CommandError:
         On Error GoTo CommandError
 
         Dim bData() As Byte
-        Dim bIndex1 As Integer
+        Dim lPos As Integer
         Dim iChannels As Short
         Dim i As Short
         Dim iSystem As Short
@@ -2247,23 +2247,23 @@ CommandError:
             Return
         End If
 
-        bIndex1 = 7
+        lPos = 7
 
         ' Get the console info from the rest of the message
-        iChannels = rxReadShort(bData, bIndex1)
-        bIndex1 = bIndex1 + 2
+        iChannels = rxReadShort(bData, lPos)
+        lPos = lPos + 2
 
         For i = iData To iData + iChannels - 1
 
-            tOutput.FullNumber = rxReadInteger(bData, bIndex1, True)
-            bIndex1 = bIndex1 + 5
+            tOutput.FullNumber = rxReadInteger(bData, lPos, True)
+            lPos = lPos + 5
 
-            tmpChan.FullNumber = rxReadInteger(bData, bIndex1, True)
-            bIndex1 = bIndex1 + 5
+            tmpChan.FullNumber = rxReadInteger(bData, lPos, True)
+            lPos = lPos + 5
 
-            iState = rxReadShort(bData, bIndex1)
+            iState = rxReadShort(bData, lPos)
 
-            bIndex1 = bIndex1 + 2
+            lPos = lPos + 2
 
             info = "Channel " & Format(tmpChan.Type, "000") & "." & Format(tmpChan.System + 1, "000") & "." & Format(tmpChan.Channel + 1, "0000")
             info = info & ", Console " & Format(tOutput.System + 1, "000") & "." & Format(tOutput.Channel + 1, "0000")
@@ -2403,7 +2403,7 @@ CommandError:
     Public Sub ProcessRIOInhibitMaps()
 
         Dim iStartIndex As Short
-        Dim tempX As New Channel
+        Dim tempTarget As New Channel
         Dim tempChan As New Channel
 
         On Error GoTo CommandError
@@ -2415,12 +2415,12 @@ CommandError:
         Dim iData As Short
         Dim label As String
         Dim info As String = "Inhibit Map"
-        Dim lFullChanNum, lFullChanNum2 As UInteger
+        Dim lFullChanNum, lTargetChanNum As UInteger
         Dim bIndex As UInteger
-        Dim bIndex1 As Short
+        Dim iBit As Short
         Dim bInhibits As Short
         Dim bSystemIndex, iType As Short
-        Dim tmpStringX As String
+        Dim sTarget As String
 
         bData = gvbDecodeBuffer
 
@@ -2507,11 +2507,11 @@ CommandError:
                 bIndex = bIndex + 5
                 info = Format(tempChan.Type, "000") & "." & Format(tempChan.System + 1, "000") & "." & Format(tempChan.Channel + 1, "0000")
 
-                lFullChanNum2 = rxReadInteger(bData, bIndex, True)
-                tempX.FullNumber = lFullChanNum2
-                iType = CType(tempX.ChannelBaseIndex, Short)
+                lTargetChanNum = rxReadInteger(bData, bIndex, True)
+                tempTarget.FullNumber = lTargetChanNum
+                iType = CType(tempTarget.ChannelBaseIndex, Short)
                 bIndex = bIndex + 5
-                tmpStringX = Format(tempX.Type, "000") & "." & Format(tempX.System + 1, "000") & "." & Format(tempX.Channel + 1, "0000")
+                sTarget = Format(tempTarget.Type, "000") & "." & Format(tempTarget.System + 1, "000") & "." & Format(tempTarget.Channel + 1, "0000")
 
 
                 iData = rxReadShort(bData, bIndex)
@@ -2525,8 +2525,8 @@ CommandError:
                 Else
                     bSystemIndex = tempChan.System
                     bInhibits = CType((tempChan.ChannelBaseIndex \ 8), Short)
-                    bIndex1 = CType((tempChan.ChannelBaseIndex Mod 8), Short)
-                    iScreen = CType(2 ^ bIndex1, Short)
+                    iBit = CType((tempChan.ChannelBaseIndex Mod 8), Short)
+                    iScreen = CType(2 ^ iBit, Short)
                     If iData = 0 Then
                         iScreen = Not iScreen
                     End If
@@ -2545,7 +2545,7 @@ CommandError:
                     End If
                 End If
 
-                info = info & " to " & tmpStringX
+                info = info & " to " & sTarget
                 If iData = 0 Then
                     info = "Clear Inhibit " & info
                 Else
@@ -2756,7 +2756,7 @@ CommandError:
     Public Sub ProcessRIOGains()
 
         Dim iData As Short
-        Dim iReset As Short
+        Dim iGainType As Short
         Dim openInfoRequestType As Short
         Dim lOutChan As UInteger
         Dim tmpChan As New Channel
@@ -2772,11 +2772,11 @@ CommandError:
         Dim iFlag As Integer
         Dim lLength As Integer
         Dim sLabel As String
-        Dim tempArray(,) As Short
-        Dim ipVal As Integer
+        Dim iGainTally(,) As Short
+        Dim iGainOptions As Integer
 
         Dim lInChan As UInteger
-        Dim iTempArrayData As Integer
+        Dim iGain As Integer
 
         bData = gvbDecodeBuffer
 
@@ -2795,16 +2795,16 @@ CommandError:
             iChannels = rxReadShort(bData, lLength)
             lLength = lLength + 2
 
-            iReset = rxReadShort(bData, lLength)
+            iGainType = rxReadShort(bData, lLength)
             lLength += 2
 
-            If iReset = 1 Then
+            If iGainType = 1 Then
                 info = "Input Trim Gain"
                 openInfoRequestType = 300
-            ElseIf iReset = 2 Then
+            ElseIf iGainType = 2 Then
                 info = "Output Trim Gain"
                 openInfoRequestType = 310
-            ElseIf iReset = 15 Then
+            ElseIf iGainType = 15 Then
                 info = "Mixer Output Level"
                 openInfoRequestType = 311
             Else
@@ -2841,15 +2841,15 @@ CommandError:
 
             For i = iData To iData + iChannels - 1
 
-                iTempArrayData = rxReadShort(bData, lLength)
+                iGain = rxReadShort(bData, lLength)
                 lLength = lLength + 2
 
-                If iReset = 1 Then
-                    gvaInChanInfo(i).iTrimGain = CType(iTempArrayData, Int16)
-                ElseIf iReset = 2 Then
-                    gvaOutChanInfo(i).iTrimGain = CType(iTempArrayData, Int16)
-                ElseIf iReset = 15 Then
-                    gvaOutChanInfo(i).iDSPOutputGain = CType(iTempArrayData, Int16)
+                If iGainType = 1 Then
+                    gvaInChanInfo(i).iTrimGain = CType(iGain, Int16)
+                ElseIf iGainType = 2 Then
+                    gvaOutChanInfo(i).iTrimGain = CType(iGain, Int16)
+                ElseIf iGainType = 15 Then
+                    gvaOutChanInfo(i).iDSPOutputGain = CType(iGain, Int16)
                 End If
 
             Next
@@ -2867,62 +2867,62 @@ CommandError:
 
         ElseIf iType = 1 Then
 
-            ReDim tempArray(iChannels, 1)  'index, stage
+            ReDim iGainTally(iChannels, 1)  'index, stage
             For i = 0 To iChannels - 1
 
-                ipVal = rxReadShort(bData, lLength)
+                iGainOptions = rxReadShort(bData, lLength)
                 lLength = lLength + 2
 
 
-                iReset = rxReadShort(bData, lLength)
+                iGainType = rxReadShort(bData, lLength)
                 lLength = lLength + 2
 
-                iTempArrayData = rxReadShort(bData, lLength)
+                iGain = rxReadShort(bData, lLength)
                 lLength = lLength + 2
 
                 lIndex = rxReadInteger(bData, lLength, True)
                 lLength = lLength + 5
 
-                If (ipVal And 1) = 1 Then
+                If (iGainOptions And 1) = 1 Then
                     lInChan = lIndex
                 Else
                     lOutChan = lIndex
                 End If
 
-                If (ipVal And 2) = 2 Then
+                If (iGainOptions And 2) = 2 Then
                     lIndex = rxReadInteger(bData, lLength, True)
                     lLength = lLength + 5
                 End If
 
-                If (ipVal And 4) = 4 Then
+                If (iGainOptions And 4) = 4 Then
                     iFlag = rxReadShort(bData, lLength)
                     lLength = lLength + 2
                 End If
 
 
-                tmpChan.FullNumber = If((ipVal And 1) = 1, lInChan, lOutChan)
+                tmpChan.FullNumber = If((iGainOptions And 1) = 1, lInChan, lOutChan)
 
                 iFlag = tmpChan.ChannelBaseIndex
 
-                If iReset = 1 Then
-                    gvaInChanInfo(iFlag).iTrimGain = CType(iTempArrayData, Int16)
-                    tempArray(i, 0) = CType(iFlag, Short)
-                    tempArray(i, 1) = 1
+                If iGainType = 1 Then
+                    gvaInChanInfo(iFlag).iTrimGain = CType(iGain, Int16)
+                    iGainTally(i, 0) = CType(iFlag, Short)
+                    iGainTally(i, 1) = 1
 
-                ElseIf iReset = 2 Then
-                    gvaOutChanInfo(iFlag).iTrimGain = CType(iTempArrayData, Int16)
-                    tempArray(i, 0) = CType(iFlag, Short)
-                    tempArray(i, 1) = 3
+                ElseIf iGainType = 2 Then
+                    gvaOutChanInfo(iFlag).iTrimGain = CType(iGain, Int16)
+                    iGainTally(i, 0) = CType(iFlag, Short)
+                    iGainTally(i, 1) = 3
 
-                ElseIf iReset = 15 Then
-                    gvaOutChanInfo(iFlag).iDSPOutputGain = CType(iTempArrayData, Int16)
-                    tempArray(i, 0) = CType(iFlag, Short)
-                    tempArray(i, 1) = 15
+                ElseIf iGainType = 15 Then
+                    gvaOutChanInfo(iFlag).iDSPOutputGain = CType(iGain, Int16)
+                    iGainTally(i, 0) = CType(iFlag, Short)
+                    iGainTally(i, 1) = 15
                 End If
             Next
 
             For j = 0 To iChannels - 1
-                ToLegacy.ForwardLegacyGain(tempArray(j, 0), tempArray(j, 1))
+                ToLegacy.ForwardLegacyGain(iGainTally(j, 0), iGainTally(j, 1))
             Next
 
         End If

@@ -31,7 +31,7 @@ sendTypeRequest_Error:
 End Sub
 Public Sub SendClientAlphas(ByVal iType As Short, ByVal iIndex As Short)
   Dim bByte As Byte
-  Dim bampSize As Byte
+  Dim bAlphaSize As Byte
   Dim iShort As Short
   Dim iNumAlphas As Short
   Dim iChan As Short
@@ -45,69 +45,69 @@ Public Sub SendClientAlphas(ByVal iType As Short, ByVal iIndex As Short)
     sMessage = "Source Alpha Table"
     vaAlphas = gvaSystemAlphas(gvaLocalSystem.iSystemNumber).InAlphas
     iNumAlphas = gvaSystems(gvaLocalSystem.iSystemNumber).iInputChannelCount
-    bampSize = 8
+    bAlphaSize = gcALPHASIZE
   ElseIf iType = &HF Then
     sMessage = "All Source Alpha Table"
     iNumAlphas = GetAllAllphas(vaAlphas, 15S)
-    bampSize = 8
+    bAlphaSize = gcALPHASIZE
   ElseIf iType = &H14 Then
     sMessage = "Destination Alpha Table"
     vaAlphas = gvaSystemAlphas(gvaLocalSystem.iSystemNumber).OutAlphas
     iNumAlphas = gvaSystems(gvaLocalSystem.iSystemNumber).iOutputChannelCount
-    bampSize = 8
+    bAlphaSize = gcALPHASIZE
   ElseIf iType = &H19 Then
     sMessage = "All Destination Alpha Table"
     iNumAlphas = GetAllAllphas(vaAlphas, 25S)
-    bampSize = 8
+    bAlphaSize = gcALPHASIZE
   ElseIf iType = &H1E Then
     sMessage = "Opto Alpha Table"
     vaAlphas = gvaSystemAlphas(gvaLocalSystem.iSystemNumber).OptoAlphas
     iNumAlphas = gvaSystems(gvaLocalSystem.iSystemNumber).iOptoCount
-    bampSize = 8
+    bAlphaSize = gcALPHASIZE
   ElseIf iType = &H23 Then
     sMessage = "All Opto Alpha Table"
     iNumAlphas = GetAllAllphas(vaAlphas, 35S)
-    bampSize = 8
+    bAlphaSize = gcALPHASIZE
   ElseIf iType = &H28 Then
     sMessage = "Relay Alpha Table"
     vaAlphas = gvaSystemAlphas(gvaLocalSystem.iSystemNumber).RelayAlphas
     iNumAlphas = gvaSystems(gvaLocalSystem.iSystemNumber).iRelayCount
-    bampSize = 8
+    bAlphaSize = gcALPHASIZE
   ElseIf iType = &H2D Then
     sMessage = "All Relay Alpha Table"
     iNumAlphas = GetAllAllphas(vaAlphas, 45S)
-    bampSize = 8
+    bAlphaSize = gcALPHASIZE
   ElseIf iType = &H32 Then
     sMessage = "Trigger Alpha Table"
     vaAlphas = gvaSystemAlphas(gvaLocalSystem.iSystemNumber).TriggerAlphas
     iNumAlphas = gvaSystems(gvaLocalSystem.iSystemNumber).iTriggerCount
-    bampSize = 8
+    bAlphaSize = gcALPHASIZE
   ElseIf iType = &H37 Then
     sMessage = "All Trigger Alpha Table"
     iNumAlphas = GetAllAllphas(vaAlphas, 55S)
-    bampSize = 8
+    bAlphaSize = gcALPHASIZE
   ElseIf iType = &H46 Then
     sMessage = "Location Alpha Table"
     vaAlphas = gvsLocationAlphas
     iNumAlphas = gvaSystems(gvaLocalSystem.iSystemNumber).iLocationCount
-    bampSize = 16
+    bAlphaSize = gcLOCATIONALPHASIZE
   ElseIf iType = &H50 Then
     sMessage = "Console Alpha Table"
     vaAlphas = gvaSystemAlphas(gvaLocalSystem.iSystemNumber).ConsoleAlphas
     iNumAlphas = gvaSystems(gvaLocalSystem.iSystemNumber).iConsoleAlphaCount
-    bampSize = 16
+    bAlphaSize = gcCONSOLEALPHASIZE
   ElseIf iType = &H51 Then
     sMessage = "All Console Alpha Table"
     iNumAlphas = GetAllAllphas(vaAlphas, 81S)
-    bampSize = 16
+    bAlphaSize = gcCONSOLEALPHASIZE
   ElseIf iType = &HB Then
     sMessage = "Local Source Alpha Table"
     iNumAlphas = GetAllAllphas(vaAlphas, 11S)
-    bampSize = 8
+    bAlphaSize = gcALPHASIZE
   ElseIf iType = &H15 Then
     sMessage = "Local Destination Alpha Table"
     iNumAlphas = GetAllAllphas(vaAlphas, 21S)
-    bampSize = 8
+    bAlphaSize = gcALPHASIZE
   Else
     sMessage = "Unknown Alpha Table (" & iType & ")"
     iNumAlphas = 444
@@ -120,13 +120,13 @@ Public Sub SendClientAlphas(ByVal iType As Short, ByVal iIndex As Short)
   txClientLoadShort(iIndex, &H3FFF)
   txClientLoadShort(iIndex, iType)
   txClientLoadShort(iIndex, iNumAlphas)
-  bByte = bampSize And &H7F
+  bByte = bAlphaSize And &H7F
   txClientLoadByte(iIndex, bByte)
   For iChan = 0 To iNumAlphas - 1
     lNumber = vaAlphas(iChan).FullNumber
     txClientLoadFullInteger(iIndex, lNumber, True)
     sString = vaAlphas(iChan).Label
-    txClientLoadString(iIndex, sString, bampSize)
+    txClientLoadString(iIndex, sString, bAlphaSize)
   Next iChan
   lNumber = Clients(iIndex).lTXCount + 6
   txClientLoadInteger(iIndex, lNumber)
@@ -375,7 +375,7 @@ End Sub
 Public Sub SendClientSystemDescription(ByVal iType As Short, ByVal iIndex As Short)
   Dim bByte As Byte
   Dim iDevice As Short
-  Dim iDeviceNumber As Short
+  Dim iDeviceCount As Short
   Dim iShort As Short
   Dim iLimit As Short
   Dim lLong As UInteger
@@ -419,11 +419,11 @@ Public Sub SendClientSystemDescription(ByVal iType As Short, ByVal iIndex As Sho
   txClientLoadShort(iIndex, iShort)
   iShort = gvaLocalSystem.iDeviceIDCount
   txClientLoadShort(iIndex, iShort)
-  iDeviceNumber = gvaLocalSystem.iDeviceCount
-  txClientLoadShort(iIndex, iDeviceNumber)
+  iDeviceCount = gvaLocalSystem.iDeviceCount
+  txClientLoadShort(iIndex, iDeviceCount)
   iLimit = 128
   txClientLoadShort(iIndex, iLimit)
-  For iDevice = 0 To iDeviceNumber - 1
+  For iDevice = 0 To iDeviceCount - 1
     bByte = IIf(gvaLocalSystem.Devices(iDevice).tValid, 1, 0)
     txClientLoadByte(iIndex, bByte)
     iShort = gvaLocalSystem.Devices(iDevice).iDevice
@@ -656,10 +656,10 @@ Public Sub SendClientConsoleConfiguration(ByVal iIndex As Short)
   Dim sString As String
   Dim iStartIndex As Short
   Dim iConsole As Short
-  Dim iDataLen As Short
+  Dim iConsoleCount As Short
   Dim iConsoleNumber As Short
   Dim iMeter As Short
-  Dim iMeterLimit As Short
+  Dim iAlphaSize As Short
   Dim sMessage As String
   On Error GoTo SendConsoleConfiguration_Error
   sMessage = "Console Configuration"
@@ -674,12 +674,12 @@ Public Sub SendClientConsoleConfiguration(ByVal iIndex As Short)
   txClientLoadShort(iIndex, iConsoleNumber)
   iStartIndex = 0
   txClientLoadShort(iIndex, iStartIndex)
-  iDataLen = 16
-  txClientLoadShort(iIndex, iDataLen)
-  iMeterLimit = 16
-  For iConsole = iStartIndex To iStartIndex + iDataLen - 1
+  iConsoleCount = gcMAXCONSOLES
+  txClientLoadShort(iIndex, iConsoleCount)
+  iAlphaSize = gcCONSOLEALPHASIZE
+  For iConsole = iStartIndex To iStartIndex + iConsoleCount - 1
     sString = gvaSystemAlphas(gvaLocalSystem.iSystemNumber).ConsoleAlphas(iConsole).Label
-    txClientLoadString(iIndex, sString, iMeterLimit)
+    txClientLoadString(iIndex, sString, iAlphaSize)
     iConsoleNumber = gvaConsoles(iConsole).iDimValue
     txClientLoadShort(iIndex, iConsoleNumber)
     lLong = gvaConsoles(iConsole).lLocation
@@ -816,7 +816,7 @@ SendCrosspointMap_Error:
 End Sub
 Public Sub SendClientGPIO(ByVal iType As Short, ByVal iIndex As Short)
   Dim bByte As Byte
-  Dim bTypeSize As Byte
+  Dim bChanType As Byte
   Dim iShort As Short
   Dim iIOLimit As Short
   Dim iChan As Short
@@ -836,32 +836,32 @@ Public Sub SendClientGPIO(ByVal iType As Short, ByVal iIndex As Short)
     sMessage = "Opto State"
     vaStateArray = gviOptoState
     iIOLimit = gvaLocalSystem.iLocalOptoCount
-    bTypeSize = 8
+    bChanType = gcOPTOTYPE
   ElseIf iType = 11 Then
     sMessage = "Relay State"
     vaStateArray = gviRelayState
     iIOLimit = gvaLocalSystem.iLocalRelayCount
-    bTypeSize = 9
+    bChanType = gcRELAYTYPE
   ElseIf iType = 12 Then
     sMessage = "Trigger State"
     vaStateArray = gviTriggerState
     iIOLimit = gvaLocalSystem.iLocalTriggerCount
-    bTypeSize = 10
+    bChanType = gcTRIGGERTYPE
   ElseIf iType = 15 Then
     sMessage = "Opto Configuration"
     vaConfigArray = gvaOptoConfig
     iIOLimit = gvaLocalSystem.iLocalOptoCount
-    bTypeSize = 8
+    bChanType = gcOPTOTYPE
   ElseIf iType = 16 Then
     sMessage = "Relay Configuration"
     vaConfigArray = gvaRelayConfig
     iIOLimit = gvaLocalSystem.iLocalRelayCount
-    bTypeSize = 9
+    bChanType = gcRELAYTYPE
   ElseIf iType = 17 Then
     sMessage = "Trigger Configuration"
     vaConfigArray = gvaTriggerConfig
     iIOLimit = gvaLocalSystem.iLocalTriggerCount
-    bTypeSize = 10
+    bChanType = gcTRIGGERTYPE
   Else
     sMessage = "GPIO "
     Exit Sub
@@ -884,7 +884,7 @@ Public Sub SendClientGPIO(ByVal iType As Short, ByVal iIndex As Short)
     If iType < 15 Then
       xChannel.System = gvaLocalSystem.iSystemNumber
       xChannel.Channel = iChan
-      xChannel.Type = bTypeSize
+      xChannel.Type = bChanType
       lLong = xChannel.FullNumber
       txClientLoadFullInteger(iIndex, lLong, True)
       iShort = vaStateArray(iChan)
@@ -1291,8 +1291,8 @@ Public Sub SendClientInhibitMap(ByVal iIndex As Short)
   Dim bByte As Byte
   Dim iNumOutputs As Short
   Dim iChan As Short
-  Dim iBig As Short
-  Dim iSmall As Short
+  Dim iSystemMapSize As Short
+  Dim iBigMapSize As Short
   Dim iShort As Short
   Dim iProgress As Short
   Dim iSystem As Short
@@ -1310,8 +1310,8 @@ Public Sub SendClientInhibitMap(ByVal iIndex As Short)
   iNumOutputs = gvaLocalSystem.iLocalOutputCount
 ' 1 Send Small systems
   iLoopIndex = &H32
-  iBig = &H38
-  iSmall = &H401
+  iSystemMapSize = &H38
+  iBigMapSize = &H401
   For iChan = 0 To iNumOutputs - 1 Step iLoopIndex
     Clients(iIndex).lTXCount = 0
     bByte = &HF1
@@ -1323,8 +1323,8 @@ Public Sub SendClientInhibitMap(ByVal iIndex As Short)
     iProgress = iChan
     iLimit = IIf((iProgress + iLoopIndex) > iNumOutputs, iNumOutputs - iProgress, iLoopIndex)
     txClientLoadShort(iIndex, iLimit)
-    txClientLoadShort(iIndex, iBig)
-    txClientLoadShort(iIndex, iSmall)
+    txClientLoadShort(iIndex, iSystemMapSize)
+    txClientLoadShort(iIndex, iBigMapSize)
 ' ok now load it
     For iPass = iProgress To iProgress + iLimit - 1
 ' Calculate channel number
@@ -1336,12 +1336,12 @@ Public Sub SendClientInhibitMap(ByVal iIndex As Short)
 '-----------------------------------------------
 ' Now load the in hibit stuff
       For iSystem = 0 To 31
-        For iInhibit = 0 To iBig - 1
+        For iInhibit = 0 To iSystemMapSize - 1
           iShort = gvaInhibitMaps(iPass).bSystemInhibits(iSystem).bInhibits(iInhibit)
           txClientLoadShort(iIndex, iShort)
         Next iInhibit
       Next iSystem
-      For iInhibit = 0 To iSmall - 1
+      For iInhibit = 0 To iBigMapSize - 1
         iShort = gvaInhibitMaps(iPass).bBigSytemInhibts(iInhibit)
         txClientLoadShort(iIndex, iShort)
       Next iInhibit

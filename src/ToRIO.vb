@@ -133,7 +133,7 @@ ErrHandler:
         Dim s2 As Short
         Dim l As UInteger
         Dim sName As String
-        Dim sError As String
+        Dim sLabel As String
         Dim bAlphaLen As Byte, iMax As Short
         Dim aAlphas As New List(Of uAlphas)
 
@@ -207,8 +207,8 @@ ErrHandler:
         ' Each entry is the label followed by its two-byte index. The single-label packet puts the
         ' number before the label. Entries past the stored labels go out blank.
         For s = 0 To iMax - 1
-            sError = If(s < aAlphas.Count, aAlphas(s).Label, "")
-            txLoadString(sError, bAlphaLen)
+            sLabel = If(s < aAlphas.Count, aAlphas(s).Label, "")
+            txLoadString(sLabel, bAlphaLen)
 
             ' Splits the entry index into two 7-bit bytes, low part first. For example, index 300
             ' goes out as 44 then 2. Both bytes keep the top bit clear for indexes below 16384.
@@ -256,7 +256,7 @@ ErrHandler:
         Dim s As Short
         Dim l As UInteger
         Dim sName As String
-        Dim sError As String, bAlphaLen As Byte
+        Dim sLabel As String, bAlphaLen As Byte
 
         If iType = 10 Then
             sName = "Source Alpha"
@@ -311,8 +311,8 @@ ErrHandler:
         l = aAlpha.FullNumber
         txLoadFullInteger(l)
 
-        sError = aAlpha.Label
-        txLoadString(sError, bAlphaLen)
+        sLabel = aAlpha.Label
+        txLoadString(sLabel, bAlphaLen)
 
 
         l = gvlTXCount + 6
@@ -422,7 +422,7 @@ ErrHandler:
         Dim s As Short
         Dim l As UInteger
         Dim sName As String
-        Dim sError As String = ""
+        Dim sNotes As String = ""
         Dim bValue As Byte
 
 
@@ -463,15 +463,15 @@ ErrHandler:
         txLoadShort(bValue)
 
         If iType = 0 Then
-            sError = gvaInChanInfo(iChannel).sChannelNotes
+            sNotes = gvaInChanInfo(iChannel).sChannelNotes
         ElseIf iType = 1 Then
-            sError = gvaOutChanInfo(iChannel).sChannelNotes
+            sNotes = gvaOutChanInfo(iChannel).sChannelNotes
         End If
 
         ' Notes are padded to exactly 128 characters. Notes longer than 128 make Space raise, so
         ' nothing is sent and the error is reported.
-        sError = sError & Space(bValue - Len(sError))  'pad label to desired length
-        txLoadString(sError, bValue)             'Load up the value of the label
+        sNotes = sNotes & Space(bValue - Len(sNotes))  'pad label to desired length
+        txLoadString(sNotes, bValue)             'Load up the value of the label
 
         'SOURCECHANNELS
         If iType = 0 Then
@@ -685,11 +685,11 @@ ErrHandler:
         On Error GoTo ErrHandler
 
         Dim b As Byte
-        Dim s As Short, s2 As Short, s3 As Short
+        Dim iConsole As Short, iMeter As Short, s As Short
         Dim l As UInteger
         Dim sName As String = "Console Configuration"
-        Dim sError As String
-        Dim bValue As Byte
+        Dim sLabel As String
+        Dim bAlphaLen As Byte
 
         gvlTXCount = 0
 
@@ -713,52 +713,52 @@ ErrHandler:
         txLoadShort(bCount)
 
         ' Console labels are sent at 16 characters each.
-        bValue = 16
+        bAlphaLen = gcCONSOLEALPHASIZE
         ' A count of 0 sends the header with no entries.
-        For s = bFirst To bFirst + bCount - 1
-            sError = gvaSystemAlphas(gvaLocalSystem.iSystemNumber).ConsoleAlphas(s).Label
-            txLoadString(sError, bValue)
-            s3 = gvaConsoles(s).iDimValue
-            txLoadShort(s3)
-            l = gvaConsoles(s).lLocation
+        For iConsole = bFirst To bFirst + bCount - 1
+            sLabel = gvaSystemAlphas(gvaLocalSystem.iSystemNumber).ConsoleAlphas(iConsole).Label
+            txLoadString(sLabel, bAlphaLen)
+            s = gvaConsoles(iConsole).iDimValue
+            txLoadShort(s)
+            l = gvaConsoles(iConsole).lLocation
             txLoadFullInteger(l)
-            l = gvaConsoles(s).lOptions
+            l = gvaConsoles(iConsole).lOptions
             txLoadFullInteger(l, False)
-            l = gvaConsoles(s).lMic
+            l = gvaConsoles(iConsole).lMic
             txLoadFullInteger(l)
-            l = gvaConsoles(s).lMonitorbus
+            l = gvaConsoles(iConsole).lMonitorbus
             txLoadFullInteger(l)
-            l = gvaConsoles(s).lTalkbackBus
+            l = gvaConsoles(iConsole).lTalkbackBus
             txLoadFullInteger(l)
-            l = gvaConsoles(s).lCueBus
+            l = gvaConsoles(iConsole).lCueBus
             txLoadFullInteger(l)
-            l = gvaConsoles(s).lCueMasterBus
+            l = gvaConsoles(iConsole).lCueMasterBus
             txLoadFullInteger(l)
-            l = gvaConsoles(s).lHeadphonesBus
+            l = gvaConsoles(iConsole).lHeadphonesBus
             txLoadFullInteger(l)
-            l = gvaConsoles(s).lHeadphonesMasterBus
+            l = gvaConsoles(iConsole).lHeadphonesMasterBus
             txLoadFullInteger(l)
-            l = gvaConsoles(s).lTimerStart
+            l = gvaConsoles(iConsole).lTimerStart
             txLoadFullInteger(l)
-            l = gvaConsoles(s).lTimerStop
+            l = gvaConsoles(iConsole).lTimerStop
             txLoadFullInteger(l)
-            l = gvaConsoles(s).lTimerReset
+            l = gvaConsoles(iConsole).lTimerReset
             txLoadFullInteger(l)
             ' Console entries vary in length: the meter count is followed by that many meter-bus
             ' numbers, so a reader must use the count to find the next console.
-            s3 = gvaConsoles(s).iMeterCount
-            txLoadShort(s3)
-            For s2 = 0 To s3 - 1
-                l = gvaConsoles(s).lMeterBus(s2)
+            s = gvaConsoles(iConsole).iMeterCount
+            txLoadShort(s)
+            For iMeter = 0 To s - 1
+                l = gvaConsoles(iConsole).lMeterBus(iMeter)
                 txLoadFullInteger(l)
             Next
-        Next s
+        Next iConsole
 
         l = gvlTXCount + 6
         txLoadInteger(l)
 
-        s3 = GetByteCheckSum(gvbTXBuffer, gvlTXCount, 0)        'Calculate byte check sum
-        txLoadShort(s3)
+        s = GetByteCheckSum(gvbTXBuffer, gvlTXCount, 0)        'Calculate byte check sum
+        txLoadShort(s)
 
         'tx_end_SendMultiCONSOLEDATA:
         b = &HFF
@@ -790,7 +790,7 @@ ErrHandler:
         Dim s As Short, s2 As Short, i As Byte, j As Byte
         Dim l As UInteger
         Dim sName As String = "Panel Configuration"
-        Dim sError As String
+        Dim sLabel As String
         Dim bValue As Byte
 
         gvlTXCount = 0
@@ -832,9 +832,9 @@ ErrHandler:
             b = gvaPorts(i).Address(j).bState
             txLoadByte(b)
 
-            sError = gvaPorts(i).Address(j).sPanelAlpha
+            sLabel = gvaPorts(i).Address(j).sPanelAlpha
 
-            txLoadString(sError, bValue)
+            txLoadString(sLabel, bValue)
 
             l = gvaPorts(i).Address(j).lInChan
             txLoadFullInteger(l)
