@@ -63,7 +63,7 @@ ByteError:
         Dim TuffString As String = "Invalid data in Message"
         Dim sErrorTitle As String = "Integer Conversion Error"
         Call ErrorMessage(TuffString, sErrorTitle)
-        BytesToInteger = &H3FFF
+        BytesToInteger = gcNOTDEFINED
     End Function
 
     ''' <summary>
@@ -610,13 +610,13 @@ txError:
     ''' Example: with iUserInputStart 1, iBusInputStart 65 and iNetworkInputStart above 70, input 70
     ''' gives Type 1, Channel 5.
     ''' </summary>
-    Function CalculateFullChannelNumber(ByVal iBaseChannel As Short, ByVal iType As Short, Optional ByVal iSystem As Short = &H3FFF) As Channel
+    Function CalculateFullChannelNumber(ByVal iBaseChannel As Short, ByVal iType As Short, Optional ByVal iSystem As Short = gcNOTDEFINED) As Channel
         'This function takes in the base channel and the channel type and returns a structure
         'with the equivalent in FirstNet format
         Dim cString As New Channel
 
         'if the system was not used then use the Local system
-        If iSystem = &H3FFF Then iSystem = gvaLocalSystem.iSystemNumber
+        If iSystem = gcNOTDEFINED Then iSystem = gvaLocalSystem.iSystemNumber
 
         ' iSystem must be 0 to 255, or CByte throws.
         cString.System = CByte(iSystem)
@@ -626,7 +626,7 @@ txError:
                 ' Below the first user channel, and past the end of the fx or fixed range, the
                 ' result is Type &HFF with Channel &H3FFF.
                 cString.Type = &HFF
-                cString.Channel = &H3FFF
+                cString.Channel = gcNOTDEFINED
             ElseIf iBaseChannel < gvaSystems(iSystem).iBusInputStart Then 'user input
                 cString.Type = 0
                 cString.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iUserInputStart)
@@ -641,12 +641,12 @@ txError:
                 cString.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iFxInputStart)
             Else
                 cString.Type = &HFF
-                cString.Channel = &H3FFF
+                cString.Channel = gcNOTDEFINED
             End If
         ElseIf iType = 20 Then 'user and bus/network output
             If iBaseChannel < gvaSystems(iSystem).iUserOutputStart Then 'broadcast
                 cString.Type = &HFF
-                cString.Channel = &H3FFF
+                cString.Channel = gcNOTDEFINED
             ElseIf iBaseChannel < gvaSystems(iSystem).iBusOutputStart Then 'user Output
                 cString.Type = 4
                 cString.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iUserOutputStart)
@@ -661,7 +661,7 @@ txError:
                 cString.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iFixedOutputStart)
             Else
                 cString.Type = &HFF
-                cString.Channel = &H3FFF
+                cString.Channel = gcNOTDEFINED
             End If
         End If
 

@@ -418,33 +418,33 @@ WriteIniFileError:
 
 						iNum = Val(TempString1)
 
-						gvlSwitcherIPPort = IIf(iNum > 0, iNum, 1250)
+						gvlSwitcherIPPort = IIf(iNum > 0, iNum, gcIPPORT_SWITCHER)
 
 					Case "TCP/IP Port"
 
 						iNum = Val(TempString1)
 
-						gvlClientIPPort = IIf(iNum > 0, iNum, 1250)
+						gvlClientIPPort = IIf(iNum > 0, iNum, gcIPPORT_GARRETRA)
 
 					Case "Legacy Port"
 
 						iNum = Val(TempString1)
 
-						gvlLegacyIPPort = IIf(iNum > 0, iNum, 1450)
+						gvlLegacyIPPort = IIf(iNum > 0, iNum, gcIPPORT_LEGACY)
 
 					Case "Packet Size"
 
 						iNum = Val(TempString1)
 
-						iNum = IIf(iNum <= 1024, 16383, iNum)
+						iNum = IIf(iNum <= 1024, gcIPPACKETSIZE, iNum)
 
-						gviMaxPacketSize = IIf(iNum >= 16383, 16383, iNum)
+						gviMaxPacketSize = IIf(iNum >= gcIPPACKETSIZE, gcIPPACKETSIZE, iNum)
 
 					Case "USI IP Port"
 
 						iNum = Val(TempString1)
 
-						gvlUSIIPPort = IIf(iNum >= 0, iNum, 1200)
+						gvlUSIIPPort = IIf(iNum >= 0, iNum, gcIPPORT_CONSOLE)
 
 					Case "Stay On Top"
 
@@ -554,13 +554,13 @@ WriteIniFileError:
 
 			gvsSwitcherIPAddr = "10.0.0.112"
 
-			gvlSwitcherIPPort = 1250
+			gvlSwitcherIPPort = gcIPPORT_SWITCHER
 
-			gvlClientIPPort = 1250
+			gvlClientIPPort = gcIPPORT_GARRETRA
 
-			gvlLegacyIPPort = 1450
+			gvlLegacyIPPort = gcIPPORT_LEGACY
 
-			gviMaxPacketSize = 16383
+			gviMaxPacketSize = gcIPPACKETSIZE
 
 			TL(0) = "Yes"
 
@@ -572,7 +572,7 @@ WriteIniFileError:
 
 			TL(3) = "Yes"
 
-			gvlMaxLog = 2000
+			gvlMaxLog = gcMaxFileSize
 
 			TL(4) = "Yes"
 
@@ -670,11 +670,11 @@ WriteIniFileError:
 
 		gvsPanelPassword = T
 
-		gviPasswordError = 3
+		gviPasswordError = gcPASSWORDERROR
 
-		gviPasswordTimeOut = 30
+		gviPasswordTimeOut = gcPASSWORDTIMEOUT
 
-		gviPollTimer = 200
+		gviPollTimer = gcPOLLTIMER
 
 		gvaLocalSystem.sIPAddress = gvsSwitcherIPAddr
 

@@ -141,7 +141,7 @@ Partial Public Class FrmMain
             For i = 0 To gviMaxClient - 1
                 If Clients(i).tConnected Then
                     Dim bBuffer(0) As Byte
-                    bBuffer(0) = &HF5
+                    bBuffer(0) = gcPOLL
                     SendtoSingleIP(bBuffer, CShort(i), 1)
                 End If
                 ' Misses are counted for any slot with tAllowTimeout set, whether or not
@@ -165,7 +165,7 @@ Partial Public Class FrmMain
             For i = 0 To gviMaxLegacyClient - 1
                 If LegacyClients(i).tConnected Then
                     Dim bBuffer(0) As Byte
-                    bBuffer(0) = &HF5
+                    bBuffer(0) = gcLEGACYPOLL
                     SendtoSingleLegacyIP(bBuffer, CShort(i), 1)
                 End If
                 If LegacyClients(i).tAllowTimeout Then
@@ -186,16 +186,16 @@ Partial Public Class FrmMain
                 ' Reconnects are tried only outside demo mode; the poll bytes below go out in
                 ' either mode.
                 If Not SocketForm.SwitcherSocket.IsConnected Then
-                    If Not SocketForm.SwitcherSocket.Connect(gvsSwitcherIPAddr, gvlSwitcherIPPort, 30) Then
+                    If Not SocketForm.SwitcherSocket.Connect(gvsSwitcherIPAddr, gvlSwitcherIPPort, TIMEOUT) Then
                         ' Display the last error message
                         MsgBox(SocketForm.SwitcherSocket.LastErrorString, MsgBoxStyle.Exclamation)
                     End If
                 End If
 
                 If Not SocketForm.USISendSocket.IsConnected Then
-                    ' The USI send connection uses the switcher address with a fixed port of 1350,
+                    ' The USI send connection uses the switcher address with the fixed port gcIPPORT_USI (1350),
                     ' not gvlSwitcherIPPort.
-                    If Not SocketForm.USISendSocket.Connect(gvsSwitcherIPAddr, 1350, 30) Then
+                    If Not SocketForm.USISendSocket.Connect(gvsSwitcherIPAddr, gcIPPORT_USI, TIMEOUT) Then
                         ' Display the last error message
                         MsgBox(SocketForm.USISendSocket.LastErrorString, MsgBoxStyle.Exclamation)
                     End If
@@ -203,7 +203,7 @@ Partial Public Class FrmMain
             End If
             ' Send Ethernet/IP Poll
             Dim bBuffer(0) As Byte
-            bBuffer(0) = &HF5
+            bBuffer(0) = gcPOLL
             SendtoSwitcher(bBuffer)
 
             ' Send USI Poll
@@ -525,7 +525,7 @@ mnuViewSwitcherInitLog_Click_err:
     Private Sub cmdGo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGo.Click
 
         ' Load hides cmdGo, so this runs only if the button is made visible again.
-        SendRIONumericInfoRequest(400, 4, 88)
+        SendRIONumericInfoRequest(gcMETERDATARQST, 4, 88)
 
     End Sub
 

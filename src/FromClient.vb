@@ -22,12 +22,12 @@ Module FromClient
 
             lPointer = lPointer + 1            'Increment Client buffer pointer
 
-            If lPointer > 750000 Then          'Check for buffer wrap 
+            If lPointer > gcRECEIVEBUFFERSIZE Then          'Check for buffer wrap 
                 lPointer = 0
             End If
 
             'Check for Decode overflow ************************************************
-            If Clients(iIndex).lDecodeCount = 750000 Then
+            If Clients(iIndex).lDecodeCount = gcDECODEBUFFERSIZE Then
                 GoTo Decode_Overrun
             End If
 
@@ -101,7 +101,7 @@ Module FromClient
                 'Message is longer then just a poll
                 '****************************************************************
                 If gvtModuleUpdate Then
-                    If (Not (Clients(iIndex).Type = 120)) Or ((Not (bMessage = 165)) And (Not (bMessage = 164))) Then
+                    If (Not (Clients(iIndex).Type = gcRCS)) Or ((Not (bMessage = 165)) And (Not (bMessage = 164))) Then
 
                         Clients(iIndex).MissedPolls = 0
                         Exit Sub
@@ -275,52 +275,52 @@ Decode_Overrun:
         Clients(iIndex).Type = iClient
 
         Select Case iClient
-            Case 120
+            Case gcRCS
                 sTypeLabel = "RCS Connection"
 
-            Case 115
+            Case gcUDPSERVER
                 sTypeLabel = "UDP Server Connection"
 
-            Case 132
+            Case gcANC8
                 sTypeLabel = "ANC-8 SoftPanel Connection"
 
-            Case 131
+            Case gcAXC8
                 sTypeLabel = "AXC-8 SoftPanel Connection"
 
-            Case 134
+            Case gcMINI
                 sTypeLabel = "Mini SoftPanel Connection"
 
-            Case 133
+            Case gcMULTI
                 sTypeLabel = "Multi SoftPanel Connection"
 
-            Case 136
+            Case gcIM
                 sTypeLabel = "IM SoftPanel Connection"
 
-            Case 125
+            Case gcAUTOMATION
                 sTypeLabel = "Automation Connection"
 
-            Case 150
+            Case gcUSICONSOLE
                 sTypeLabel = "Console Connection"
 
-            Case 135
+            Case gcINTERCOM
                 sTypeLabel = "Intercom SoftPanel Connection"
 
-            Case 138
+            Case gcFADER
                 sTypeLabel = "Output Level Control Connection"
 
-            Case 137
+            Case gcTURRET
                 sTypeLabel = "Turret SoftPanel Connection"
 
-            Case 140
+            Case gcMULTIEX
                 sTypeLabel = "MultiPanel EX Connection"
 
-            Case 145
+            Case gcADMINPANEL
                 sTypeLabel = "Admin Panel Connection"
 
-            Case 160
+            Case gcOUTPUTSTATUS
                 sTypeLabel = "Output Status Connection"
 
-            Case 170
+            Case gcMEMRECALL
                 sTypeLabel = "Memory Recall Connection"
 
             Case Else
@@ -335,25 +335,25 @@ Decode_Overrun:
         DisplayActivity(sTypeLabel, Clients(iIndex).sIPAddress, True)
 
 
-        If gvsPassword = "" And Clients(iIndex).Type = 120 Then
+        If gvsPassword = "" And Clients(iIndex).Type = gcRCS Then
             Clients(iIndex).tVerified = True
-        ElseIf gvsPanelPassword = "" And Clients(iIndex).Type >= 130 Then
+        ElseIf gvsPanelPassword = "" And Clients(iIndex).Type >= gcSOFTPANEL Then
             Clients(iIndex).tVerified = True
-        ElseIf Clients(iIndex).Type >= 130 Then
+        ElseIf Clients(iIndex).Type >= gcSOFTPANEL Then
             Clients(iIndex).tVerified = False    'Panel types must send their password
-        ElseIf Clients(iIndex).Type = 125 Then
+        ElseIf Clients(iIndex).Type = gcAUTOMATION Then
             Clients(iIndex).tVerified = True
-        ElseIf Clients(iIndex).Type = 150 Then
+        ElseIf Clients(iIndex).Type = gcUSICONSOLE Then
             Clients(iIndex).tVerified = True
-        ElseIf Clients(iIndex).Type = 170 Then
+        ElseIf Clients(iIndex).Type = gcMEMRECALL Then
             Clients(iIndex).tVerified = True
-        ElseIf Clients(iIndex).Type = 115 Then
+        ElseIf Clients(iIndex).Type = gcUDPSERVER Then
             Clients(iIndex).tVerified = True
-        ElseIf Clients(iIndex).Type = 140 Then
+        ElseIf Clients(iIndex).Type = gcMULTIEX Then
             Clients(iIndex).tVerified = True
-        ElseIf Clients(iIndex).Type = 160 Then
+        ElseIf Clients(iIndex).Type = gcOUTPUTSTATUS Then
             Clients(iIndex).tVerified = True
-        ElseIf Clients(iIndex).Type = 145 Then
+        ElseIf Clients(iIndex).Type = gcADMINPANEL Then
             Clients(iIndex).tVerified = True
         Else
             Clients(iIndex).tVerified = False    'Client didn't send password

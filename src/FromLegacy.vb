@@ -11,8 +11,8 @@ Module FromLegacy
         iLoop = LegacyClients(iIndex).lRxBufOut
         Do Until iLoop = LegacyClients(iIndex).lRxBufIn
             iLoop = iLoop + 1
-            If iLoop > 750000 Then iLoop = 0
-            If LegacyClients(iIndex).lDecodeCount = 750000 Then GoTo DecodeOverflow
+            If iLoop > gcRECEIVEBUFFERSIZE Then iLoop = 0
+            If LegacyClients(iIndex).lDecodeCount = gcDECODEBUFFERSIZE Then GoTo DecodeOverflow
             iChar = LegacyClients(iIndex).bReceiverBuffer(iLoop)
             LegacyClients(iIndex).lDecCount = LegacyClients(iIndex).lDecCount + 1
             If (iChar And 128) And (iChar <> 255) Then
@@ -52,7 +52,7 @@ Module FromLegacy
                 If LegacyClients(iIndex).bReceiverBuffer(iLoop) = 255 Then
                     'End of message byte
                     If gvtModuleUpdate Then
-                        If LegacyClients(iIndex).Type <> 120 Or (iCmd <> 165 And iCmd <> 164) Then LegacyClients(iIndex).MissedPolls = 0 : Exit Sub
+                        If LegacyClients(iIndex).Type <> gcRCS Or (iCmd <> 165 And iCmd <> 164) Then LegacyClients(iIndex).MissedPolls = 0 : Exit Sub
                     End If
 
                     If iCmd <> 129 Then
@@ -166,45 +166,45 @@ DecodeOverflow:
         LegacyClients(iIndex).Type = iType
 
         Select Case iType
-            Case 120
+            Case gcRCS
                 sTemp = "RCS Connection"
-            Case 115
+            Case gcUDPSERVER
                 sTemp = "UDP Server Connection"
-            Case 132
+            Case gcANC8
                 sTemp = "ANC-8 SoftPanel Connection"
-            Case 131
+            Case gcAXC8
                 sTemp = "AXC-8 SoftPanel Connection"
-            Case 134
+            Case gcMINI
                 sTemp = "Mini SoftPanel Connection"
-            Case 133
+            Case gcMULTI
                 sTemp = "Multi SoftPanel Connection"
-            Case 136
+            Case gcIM
                 sTemp = "IM SoftPanel Connection"
-            Case 125
+            Case gcAUTOMATION
                 sTemp = "Automation Connection"
-            Case 150
+            Case gcUSICONSOLE
                 sTemp = "Console Connection"
-            Case 135
+            Case gcINTERCOM
                 sTemp = "Intercom SoftPanel Connection"
-            Case 138
+            Case gcFADER
                 sTemp = "Output Level Control Connection"
-            Case 137
+            Case gcTURRET
                 sTemp = "Turret SoftPanel Connection"
 
                 gvaOpenInfoRequests.AddRequest(155)
 
                 SendRIONumericInfoRequest(155, 0, 0)
 
-            Case 140
+            Case gcMULTIEX
                 sTemp = "MultiPanel EX Connection"
 
-            Case 145
+            Case gcADMINPANEL
                 sTemp = "Admin Panel Connection"
 
-            Case 160
+            Case gcOUTPUTSTATUS
                 sTemp = "Output Status Connection"
 
-            Case 170
+            Case gcMEMRECALL
                 sTemp = "Memory Recall Connection"
 
             Case Else
@@ -214,25 +214,25 @@ DecodeOverflow:
         LegacyClients(iIndex).sTypeLabel = sTemp
         DisplayActivity(sTemp, LegacyClients(iIndex).sIPAddress, True)
 
-        If gvsPassword = "" And LegacyClients(iIndex).Type = 120 Then
+        If gvsPassword = "" And LegacyClients(iIndex).Type = gcRCS Then
             LegacyClients(iIndex).tVerified = True
-        ElseIf gvsPanelPassword = "" And LegacyClients(iIndex).Type >= 130 Then
+        ElseIf gvsPanelPassword = "" And LegacyClients(iIndex).Type >= gcSOFTPANEL Then
             LegacyClients(iIndex).tVerified = True
-        ElseIf LegacyClients(iIndex).Type >= 130 Then
+        ElseIf LegacyClients(iIndex).Type >= gcSOFTPANEL Then
             LegacyClients(iIndex).tVerified = False    'Panel types must send their password
-        ElseIf LegacyClients(iIndex).Type = 125 Then
+        ElseIf LegacyClients(iIndex).Type = gcAUTOMATION Then
             LegacyClients(iIndex).tVerified = True
-        ElseIf LegacyClients(iIndex).Type = 150 Then
+        ElseIf LegacyClients(iIndex).Type = gcUSICONSOLE Then
             LegacyClients(iIndex).tVerified = True
-        ElseIf LegacyClients(iIndex).Type = 170 Then
+        ElseIf LegacyClients(iIndex).Type = gcMEMRECALL Then
             LegacyClients(iIndex).tVerified = True
-        ElseIf LegacyClients(iIndex).Type = 115 Then
+        ElseIf LegacyClients(iIndex).Type = gcUDPSERVER Then
             LegacyClients(iIndex).tVerified = True
-        ElseIf LegacyClients(iIndex).Type = 140 Then
+        ElseIf LegacyClients(iIndex).Type = gcMULTIEX Then
             LegacyClients(iIndex).tVerified = True
-        ElseIf LegacyClients(iIndex).Type = 160 Then
+        ElseIf LegacyClients(iIndex).Type = gcOUTPUTSTATUS Then
             LegacyClients(iIndex).tVerified = True
-        ElseIf LegacyClients(iIndex).Type = 145 Then
+        ElseIf LegacyClients(iIndex).Type = gcADMINPANEL Then
             LegacyClients(iIndex).tVerified = True
         Else
             LegacyClients(iIndex).tVerified = False
@@ -298,7 +298,7 @@ ErrorHandler:
         ErrorMessage(sError, "Legacy Message Error")
     End Sub
 
-    Public Sub ServiceLegacyInfoRequest(ByVal iIndex As Short, Optional ByVal iRequest As Short = 16383)
+    Public Sub ServiceLegacyInfoRequest(ByVal iIndex As Short, Optional ByVal iRequest As Short = gcNOTDEFINED)
         Dim iCount As Short
         Dim iMax As Short
         Dim sError As String
@@ -308,10 +308,10 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        If iRequest = 16383 Then
+        If iRequest = gcNOTDEFINED Then
             For iCount = 1 To LegacyClients(iIndex).OpenInfoRequests.bMax
                 iRequest = LegacyClients(iIndex).OpenInfoRequests.iRequests(iCount)
-                If iRequest <> 16383 Then
+                If iRequest <> gcNOTDEFINED Then
                     Exit For
                 End If
             Next
@@ -350,7 +350,7 @@ ErrorHandler:
                 DisplayActivity(sTitle, LegacyClients(iIndex).sIPAddress, True)
 
             Case 7
-                SendLegacyCrosspointMap(iIndex, 16383)
+                SendLegacyCrosspointMap(iIndex, gcNOTDEFINED)
                 sTitle = "Crosspoint Map Request"
                 DisplayActivity(sTitle, LegacyClients(iIndex).sIPAddress, True)
 
@@ -509,12 +509,12 @@ ErrorHandler:
         uChange.iOutput = rxReadShort(bReceiveBuf, iBuf)
         iBuf = iBuf + 2
 
-        If iCmdType And 512 Then
+        If iCmdType And gcWITHGAIN Then
             uChange.iGain = rxReadShort(bReceiveBuf, iBuf)
             iBuf = iBuf + 2
         End If
 
-        If iCmdType And 2048 Then
+        If iCmdType And gcWITHMULTIGAIN Then
             uChange.iDeviceID = rxReadShort(bReceiveBuf, iBuf)
             iBuf = iBuf + 2
             uChange.iAuxID = rxReadShort(bReceiveBuf, iBuf)
@@ -534,29 +534,29 @@ ErrorHandler:
         sDest = Format(cDest.System + 1, "000") & "." & Format(cDest.Type, "000") & "." & Format(cDest.Channel + 1, "0000")
 
         Select Case iCmdType And &H1FF
-            Case 4
+            Case gcREPLACE
                 sTitle = "Take - In:" & sSource & "-->Out:" & sDest
-            Case 36
+            Case gcSUMON
                 sTitle = "Sum On - In:" & sSource & "-->Out:" & sDest
-            Case 32
+            Case gcSUMOFF
                 sTitle = "Sum Off - In:" & sSource & "-->Out:" & sDest
-            Case 0
+            Case gcOFF
                 sTitle = "Turn Off:" & sDest
-            Case 5
+            Case gcPTAKE
                 sTitle = "Priority Take - In:" & sSource & "-->Out:" & sDest
-            Case 37
+            Case gcPSUMON
                 sTitle = "Priority Sum On - In:" & sSource & "-->Out:" & sDest
-            Case 33
+            Case gcPSUMOFF
                 sTitle = "Priority Sum Off - In:" & sSource & "-->Out:" & sDest
-            Case 72 'Relay On Command - Ack Message
+            Case gcMOMENTARY 'Relay On Command - Ack Message
                 sTitle = "Momentary Relay:" & sDest
-            Case 68 'Relay On Command - Ack Message
+            Case gcLATCH 'Relay On Command - Ack Message
                 sTitle = "Latch Relay:" & sDest
-            Case 64 'Relay Off Command - Ack Message
+            Case gcRELEASE 'Relay Off Command - Ack Message
                 sTitle = "Release Relay:" & sDest
-            Case 100 'Trigger Active Command - Ack Message
+            Case gcOPTO_ON 'Trigger Active Command - Ack Message
                 sTitle = "Trigger Active:" & sSource
-            Case 96 'Trigger InActive Command - Ack Message
+            Case gcOPTO_OFF 'Trigger InActive Command - Ack Message
                 sTitle = "Trigger Inactive:" & sSource
         End Select
 
@@ -624,14 +624,14 @@ ErrorHandler:
         Next iLoop
 
 
-        If LegacyClients(iIndex).Type = 120 Then
+        If LegacyClients(iIndex).Type = gcRCS Then
             If sTemp = gvsPassword Then
                 LegacyClients(iIndex).tVerified = True
                 DisplayActivity("Correct Password", LegacyClients(iIndex).sIPAddress, True)
             Else
                 tBadPassword = True
             End If
-        ElseIf LegacyClients(iIndex).Type = 140 Then
+        ElseIf LegacyClients(iIndex).Type = gcMULTIEX Then
             If sTemp = gvsMultiEXPassword Then
                 LegacyClients(iIndex).tVerified = True
                 DisplayActivity("Correct Password", LegacyClients(iIndex).sIPAddress, True)
@@ -642,14 +642,14 @@ ErrorHandler:
 
                 SendPasswordResponse(False, iIndex)
             End If
-        ElseIf LegacyClients(iIndex).Type = 145 And LegacyClients(iIndex).tVerified Then
+        ElseIf LegacyClients(iIndex).Type = gcADMINPANEL And LegacyClients(iIndex).tVerified Then
             'This is the change password command in MultiPanel EX
             If iRequest = 5 Then
                 gvsMultiEXPassword = sTemp
                 WriteMultiPaneEXDatFile()
             End If
             Exit Sub
-        ElseIf LegacyClients(iIndex).Type >= 130 Then
+        ElseIf LegacyClients(iIndex).Type >= gcSOFTPANEL Then
             If sTemp = gvsPanelPassword Then
                 LegacyClients(iIndex).tVerified = True
                 DisplayActivity("Correct Password", LegacyClients(iIndex).sIPAddress, True)
@@ -788,7 +788,7 @@ ErrorHandler:
                 iBuf = iBuf + 2
                 iMode = bReceiveBuf(iBuf)
                 iBuf = iBuf + 1
-                iGain = 16383
+                iGain = gcNOTDEFINED
             End If
             SendLegacyXpointModToSwitcher(iType, iDestination, iGain, iMode)
         Next

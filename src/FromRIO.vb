@@ -15,10 +15,10 @@ Module FromRIO
 
         Do Until k = gvlSwitcherRxBufIn
             k = k + 1
-            If k > 750000 Then k = 0
+            If k > gcRECEIVEBUFFERSIZE Then k = 0
 
             ' Check for buffer overflow.
-            If gvlSwitcherDecodeCount = 750000 Then GoTo DecodeBufferError
+            If gvlSwitcherDecodeCount = gcDECODEBUFFERSIZE Then GoTo DecodeBufferError
 
             cData = gvbSwitcherBuffer(k)
 
@@ -216,14 +216,14 @@ DecodeBufferError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & sLabel & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(iRequestType, 0, 16383)
+            SendRIONumericInfoRequest(iRequestType, 0, gcNOTDEFINED)
             Return
         End If
 
         ' Verify message length is correct
         If gvlSwitcherDecodeCount - 1 <> rxReadInteger(bData, gvlSwitcherDecodeCount - 7, False) Then
             DiskWork.LogError("RIO Message Length Error " & sLabel)
-            SendRIONumericInfoRequest(iRequestType, 0, 16383)
+            SendRIONumericInfoRequest(iRequestType, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -231,8 +231,8 @@ DecodeBufferError:
         Dim i1 As Short
         For i1 = 0 To gviMaxClient - 1
             With Clients(i1)
-                If .tNeedSysData = True Or .OpenInfoRequests.FindRequest(iRequestType) = True Or .Type >= 130 Then
-                    If gviConnected(1) = 1 Then
+                If .tNeedSysData = True Or .OpenInfoRequests.FindRequest(iRequestType) = True Or .Type >= gcSOFTPANEL Then
+                    If gviConnected(gcCLIENT) = 1 Then
                         .ForwardSwitcherDecodeBuffer()
                         .OpenInfoRequests.RemoveRequest(iRequestType)
                     End If
@@ -248,8 +248,8 @@ DecodeBufferError:
         iLabelLength = bData(9)
         lLength = 10
 
-        iType = 16383
-        iSystemNumber = 16383
+        iType = gcNOTDEFINED
+        iSystemNumber = gcNOTDEFINED
         iChannelCount = 0
         lChannelCount = 0
 
@@ -397,7 +397,7 @@ DecodeBufferError:
 
         For i1 = 0 To gviMaxLegacyClient - 1
             With LegacyClients(i1)
-                If .Type >= 130 Then
+                If .Type >= gcSOFTPANEL Then
                     .OpenInfoRequests.AddRequest(iSeq)
                 End If
             End With
@@ -469,7 +469,7 @@ CommandError:
 
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
-            SendRIONumericInfoRequest(iType, 0, 16383)
+            SendRIONumericInfoRequest(iType, 0, gcNOTDEFINED)
             DiskWork.LogError("RIO Check Sum Error " & sLabel & "(" & gvlSwitcherDecodeCount & ")")
 
             Return
@@ -485,8 +485,8 @@ CommandError:
         Dim tSetRestoreFlag As Boolean
         For i = 0 To gviMaxClient - 1
             With Clients(i)
-                If .tNeedSysData = True Or .OpenInfoRequests.FindRequest(iType) = True Or .Type = 138 Or .Type = 140 Then
-                    If gviConnected(1) = 1 Then
+                If .tNeedSysData = True Or .OpenInfoRequests.FindRequest(iType) = True Or .Type = gcFADER Or .Type = gcMULTIEX Then
+                    If gviConnected(gcCLIENT) = 1 Then
                         If .tSystemRestore = False Then
                             .ForwardSwitcherDecodeBuffer()
                             .OpenInfoRequests.RemoveRequest(iType)
@@ -577,7 +577,7 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(iOpenInfoReqType, 0, 16383)
+            SendRIONumericInfoRequest(iOpenInfoReqType, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -860,7 +860,7 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(230, 0, 16383)
+            SendRIONumericInfoRequest(230, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -991,7 +991,7 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(190, 0, 16383)
+            SendRIONumericInfoRequest(190, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -1183,7 +1183,7 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(150, 0, 16383)
+            SendRIONumericInfoRequest(150, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -1260,7 +1260,7 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(225, 0, 16383)
+            SendRIONumericInfoRequest(225, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -1340,7 +1340,7 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(140, 0, 16383)
+            SendRIONumericInfoRequest(140, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -1356,26 +1356,26 @@ CommandError:
         gviSwitcherType = gvaLocalSystem.iType
 
         ' System types: 0 = NVISION, 2 = NVISION II (8100)
-        If gviSwitcherType = 0 Then
-            gviUserInputStart = 0
-            gviMixBusInputStart = 224
-            gviNetworkInputStart = 316
-            gviDSPFXInputStart = 380
-            gviUserOutputStart = 0
-            gviMixBusOutputStart = 224
-            gviNetworkOutputStart = 316
-            gviFixedOutputStart = 380
-            gviDSPFXOutputStart = 404
-        ElseIf gviSwitcherType = 2 Then
-            gviUserInputStart = 0
-            gviMixBusInputStart = 16
-            gviNetworkInputStart = 62
-            gviDSPFXInputStart = 126
-            gviUserOutputStart = 0
-            gviMixBusOutputStart = 0
-            gviNetworkOutputStart = 46
-            gviFixedOutputStart = 110
-            gviDSPFXOutputStart = 142
+        If gviSwitcherType = gcRIOBRAVO Then
+            gviUserInputStart = gcUSERINPUTSTART_RB
+            gviMixBusInputStart = gcMIXBUSINPUTSTART_RB
+            gviNetworkInputStart = gcNETWORKINPUTSTART_RB
+            gviDSPFXInputStart = gcDSPFXINPUTSTART_RB
+            gviUserOutputStart = gcUSEROUTPUTSTART_RB
+            gviMixBusOutputStart = gcMIXBUSOUTPUTSTART_RB
+            gviNetworkOutputStart = gcNETWORKOUTPUTSTART_RB
+            gviFixedOutputStart = gcFIXEDOUTPUTSTART_RB
+            gviDSPFXOutputStart = gcDSPFXOUTPUTSTART_RB
+        ElseIf gviSwitcherType = gcNUCLEUS Then
+            gviUserInputStart = gcUSERINPUTSTART_NUCL
+            gviMixBusInputStart = gcMIXBUSINPUTSTART_NUCL
+            gviNetworkInputStart = gcNETWORKINPUTSTART_NUCL
+            gviDSPFXInputStart = gcDSPFXINPUTSTART_NUCL
+            gviUserOutputStart = gcUSEROUTPUTSTART_NUCL
+            gviMixBusOutputStart = gcMIXBUSOUTPUTSTART_NUCL
+            gviNetworkOutputStart = gcNETWORKOUTPUTSTART_NUCL
+            gviFixedOutputStart = gcFIXEDOUTPUTSTART_NUCL
+            gviDSPFXOutputStart = gcDSPFXOUTPUTSTART_NUCL
         End If
 
         iLength = rxReadShort(bData, 9)
@@ -1512,7 +1512,7 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(openInfoReq, 0, 16383)
+            SendRIONumericInfoRequest(openInfoReq, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -1744,9 +1744,9 @@ CommandError:
 
             gvaLastError.sDate = Format(Now(), "MMM dd yyyy")
 
-            If iMsgType >= 13000 And iMsgType < 14000 Then
+            If iMsgType >= gcSYSTEMINITMSG And iMsgType < gcSYSTEMINFOMSG Then
                 DiskWork.LogInitMessage(iMsgType, gvaLastError.sMessage)
-            ElseIf iMsgType >= 14000 And iMsgType < 15000 Then
+            ElseIf iMsgType >= gcSYSTEMINFOMSG And iMsgType < gcSYSTEMERRORMSG Then
                 DiskWork.LogSystemMessage(iMsgType, gvaLastError.sMessage)
             Else
                 If gvtLogSwitcherError = True Then DiskWork.LogSwitcherError(iMsgType, gvaLastError.sMessage)
@@ -1794,7 +1794,7 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(1, 0, 16383)
+            SendRIONumericInfoRequest(1, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -2167,7 +2167,7 @@ CommandError:
                 label = Format(tmpChan.System + 1, "000") & "." & Format(tmpChan.Channel + 1, "0000")
 
                 Select Case iChanType
-                    Case 8 ' Opto
+                    Case gcOPTOTYPE ' Opto
                         gviOptoState(iChanIndex) = iDataArray(i)
                         label = "Opto " & label
                         If iDataArray(i) = 1 Then
@@ -2175,7 +2175,7 @@ CommandError:
                         ElseIf iDataArray(i) = 0 Then
                             label = label & " - Off"
                         End If
-                    Case 9 ' Relay
+                    Case gcRELAYTYPE ' Relay
                         gviRelayState(iChanIndex) = iDataArray(i)
                         label = "Relay " & label
                         If iDataArray(i) = 1 Then
@@ -2183,7 +2183,7 @@ CommandError:
                         ElseIf iDataArray(i) = 0 Then
                             label = label & " - Release"
                         End If
-                    Case 10 ' Trigger
+                    Case gcTRIGGERTYPE ' Trigger
                         gviTriggerState(iChanIndex) = iDataArray(i)
                         label = "Trigger " & label
                         If iDataArray(i) = 1 Then
@@ -2237,7 +2237,7 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(210, 0, 16383)
+            SendRIONumericInfoRequest(210, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -2314,7 +2314,7 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(210, 0, 16383)
+            SendRIONumericInfoRequest(210, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -2432,7 +2432,7 @@ CommandError:
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             info = "Inhibit Map"
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(8, 0, 16383)
+            SendRIONumericInfoRequest(8, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -2442,7 +2442,7 @@ CommandError:
             DiskWork.LogError("RIO Message Length Error " & info)
 
             ' Request a complete inhibit update.
-            SendRIONumericInfoRequest(8, 0, 16383)
+            SendRIONumericInfoRequest(8, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -2517,7 +2517,7 @@ CommandError:
                 iData = rxReadShort(bData, bIndex)
                 bIndex = bIndex + 2
 
-                If tempChan.Type = 14 Then
+                If tempChan.Type = gcSILENCETYPE Then
                     info = "Silence"
 
                     gvaInhibitMaps(iType).bOffInhibit = CType(iData, Byte)
@@ -2600,14 +2600,14 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(iType, 0, 16383)
+            SendRIONumericInfoRequest(iType, 0, gcNOTDEFINED)
             Return
         End If
 
         ' Verify message length is correct
         If gvlSwitcherDecodeCount - 1 <> rxReadInteger(bData, gvlSwitcherDecodeCount - 7, False) Then
             DiskWork.LogError("RIO Message Length Error " & info)
-            SendRIONumericInfoRequest(iType, 0, 16383)
+            SendRIONumericInfoRequest(iType, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -2693,14 +2693,14 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(350, 0, 16383)
+            SendRIONumericInfoRequest(350, 0, gcNOTDEFINED)
             Return
         End If
 
         ' Verify message length is correct
         If gvlSwitcherDecodeCount - 1 <> rxReadInteger(bData, gvlSwitcherDecodeCount - 7, False) Then
             DiskWork.LogError("RIO Message Length Error " & info)
-            SendRIONumericInfoRequest(350, 0, 16383)
+            SendRIONumericInfoRequest(350, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -2823,14 +2823,14 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(openInfoRequestType, 0, 16383)
+            SendRIONumericInfoRequest(openInfoRequestType, 0, gcNOTDEFINED)
             Return
         End If
 
         ' Verify message length is correct
         If gvlSwitcherDecodeCount - 1 <> rxReadInteger(bData, gvlSwitcherDecodeCount - 7, False) Then
             DiskWork.LogError("RIO Message Length Error " & info)
-            SendRIONumericInfoRequest(openInfoRequestType, 0, 16383)
+            SendRIONumericInfoRequest(openInfoRequestType, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -2960,14 +2960,14 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(iType, 0, 16383)
+            SendRIONumericInfoRequest(iType, 0, gcNOTDEFINED)
             Return
         End If
 
         ' Verify message length is correct
         If gvlSwitcherDecodeCount - 1 <> rxReadInteger(bData, gvlSwitcherDecodeCount - 7, False) Then
             DiskWork.LogError("RIO Message Length Error " & info)
-            SendRIONumericInfoRequest(iType, 0, 16383)
+            SendRIONumericInfoRequest(iType, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -3093,14 +3093,14 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(iSeqNum, 0, 16383)
+            SendRIONumericInfoRequest(iSeqNum, 0, gcNOTDEFINED)
             Return
         End If
 
         ' Verify message length is correct
         If gvlSwitcherDecodeCount - 1 <> rxReadInteger(bData, gvlSwitcherDecodeCount - 7, False) Then
             DiskWork.LogError("RIO Message Length Error " & info)
-            SendRIONumericInfoRequest(iSeqNum, 0, 16383)
+            SendRIONumericInfoRequest(iSeqNum, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -3157,14 +3157,14 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(iSeq, 0, 16383)
+            SendRIONumericInfoRequest(iSeq, 0, gcNOTDEFINED)
             Return
         End If
 
         ' Verify message length is correct
         If gvlSwitcherDecodeCount - 1 <> rxReadInteger(bData, gvlSwitcherDecodeCount - 7, False) Then
             DiskWork.LogError("RIO Message Length Error " & info)
-            SendRIONumericInfoRequest(iSeq, 0, 16383)
+            SendRIONumericInfoRequest(iSeq, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -3386,14 +3386,14 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(iSeq, 0, 16383)
+            SendRIONumericInfoRequest(iSeq, 0, gcNOTDEFINED)
             Return
         End If
 
         ' Verify message length is correct
         If gvlSwitcherDecodeCount - 1 <> rxReadInteger(bData, gvlSwitcherDecodeCount - 7, False) Then
             DiskWork.LogError("RIO Message Length Error " & info)
-            SendRIONumericInfoRequest(iSeq, 0, 16383)
+            SendRIONumericInfoRequest(iSeq, 0, gcNOTDEFINED)
             Return
         End If
 
@@ -3479,14 +3479,14 @@ CommandError:
         ' Verify checksum
         If GetByteCheckSum(bData, gvlSwitcherDecodeCount, 3) <> rxReadShort(bData, gvlSwitcherDecodeCount - 3) Then
             DiskWork.LogError("RIO Check Sum Error " & info & "(" & gvlSwitcherDecodeCount & ")")
-            SendRIONumericInfoRequest(iSeq, 0, 16383)
+            SendRIONumericInfoRequest(iSeq, 0, gcNOTDEFINED)
             Return
         End If
 
         ' Verify message length is correct
         If gvlSwitcherDecodeCount - 1 <> rxReadInteger(bData, gvlSwitcherDecodeCount - 7, False) Then
             DiskWork.LogError("RIO Message Length Error " & info)
-            SendRIONumericInfoRequest(iSeq, 0, 16383)
+            SendRIONumericInfoRequest(iSeq, 0, gcNOTDEFINED)
             Return
         End If
 

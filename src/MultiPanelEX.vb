@@ -880,7 +880,7 @@ ErrPanelPsw:
 
         For iCount = 0 To gviMaxLegacyClient - 1
             With LegacyClients(iCount)
-                If (.Type = 145 Or .Type = 140) Then
+                If (.Type = gcADMINPANEL Or .Type = gcMULTIEX) Then
                     .OpenInfoRequests.AddRequest(iCheckByte)  'add the panel display list request
                 End If
             End With
@@ -1014,7 +1014,7 @@ prderror:
 
         For iGroupCount = 0 To gviMaxLegacyClient - 1
             With LegacyClients(iGroupCount)
-                If (.Type = 145 Or .Type = 140) Then
+                If (.Type = gcADMINPANEL Or .Type = gcMULTIEX) Then
                     .OpenInfoRequests.AddRequest(&H3A)  'add the panel group request
                 End If
             End With

@@ -12,7 +12,7 @@ Module SocketForm
     Private Sub SwitcherSocket_OnDisconnect(sender As Object, e As EventArgs) Handles SwitcherSocket.OnDisconnect
         SwitcherSocket.Disconnect()
         gvtSwitcherConnection = False
-        gviAllowedMisses = 40
+        gviAllowedMisses = gcALLOWEDMISSES
         gvtStartup = True
         gviStartupStep = 0
         gvtLostConnect = True

@@ -59,7 +59,7 @@ ErrorHandler:
         ' These flags are set only after Disconnect returns; an error in Disconnect goes straight
         ' to the handler and leaves them as they were.
         gvtLostConnect = True 'So I don't get an error on disconnect
-        gviAllowedMisses = 40 'Stops too many retransmissions
+        gviAllowedMisses = gcALLOWEDMISSES 'Stops too many retransmissions
         'Display current activity
         gvtStartup = True
         ' With gvtStartup set, the startup steps run again from step 0.

@@ -13,8 +13,8 @@ Module ToClient
   Clients(iIndex).lTXCount = 0
   bByte = &H81
   txClientLoadByte(iIndex, bByte)
-  txClientLoadShort(iIndex, &H3FFF)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   iShort = &H64
   txClientLoadShort(iIndex, iShort)
   lLong = Clients(iIndex).lTXCount + 6
@@ -117,7 +117,7 @@ Public Sub SendClientAlphas(ByVal iType As Short, ByVal iIndex As Short)
   bByte = &HFC
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   txClientLoadShort(iIndex, iType)
   txClientLoadShort(iIndex, iNumAlphas)
   bByte = bAlphaSize And &H7F
@@ -187,7 +187,7 @@ Public Sub SendClientLinks(ByVal iType As Short, ByVal iIndex As Short)
   bByte = &HF8
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   txClientLoadShort(iIndex, iType)
   txClientLoadShort(iIndex, iNumAlphas)
 ' Now lets load the data
@@ -254,7 +254,7 @@ Public Sub SendClientChannelConfig(ByVal iType As Short, ByVal iIndex As Short)
   bByte = &HD3
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   txClientLoadShort(iIndex, iType)
   txClientLoadShort(iIndex, iShort)
   txClientLoadShort(iIndex, iNumAlphas)
@@ -466,7 +466,7 @@ Public Sub SendClientPanelConfiguration(ByVal iIndex As Short)
   bByte = &HE2
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   iShort = 0
   txClientLoadShort(iIndex, iShort)
   iPort = 0
@@ -571,7 +571,7 @@ Public Sub SendClientPanelStatus(ByVal iIndex As Short)
   bByte = &HE1
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   iShort = 0
   txClientLoadShort(iIndex, iShort)
   bByte = 32
@@ -616,7 +616,7 @@ Public Sub SendClientSlotConfig(ByVal iIndex As Short)
   bByte = &HE0
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   iShort = 1
   txClientLoadShort(iIndex, iShort)
   bByte = 0
@@ -668,7 +668,7 @@ Public Sub SendClientConsoleConfiguration(ByVal iIndex As Short)
   bByte = &HDA
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
 ' Get data ready
   iConsoleNumber = 0
   txClientLoadShort(iIndex, iConsoleNumber)
@@ -744,7 +744,7 @@ Public Sub SendClientCrosspointMap(ByVal iIndex As Short)
   bByte = &HFE
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   iShort = 0
   txClientLoadShort(iIndex, iShort)
 ' Figure out how many channel we have
@@ -870,7 +870,7 @@ Public Sub SendClientGPIO(ByVal iType As Short, ByVal iIndex As Short)
   bByte = &HFD
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   txClientLoadShort(iIndex, iType)
   If iType < 15 Then
     txClientLoadShort(iIndex, iIOLimit)
@@ -930,7 +930,7 @@ Public Sub SendClientButtons(ByVal iIndex As Short)
   bByte = &HFB
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   iShort = 0
   txClientLoadShort(iIndex, iShort)
   txClientLoadShort(iIndex, 0) 'This is just a place holder because the index usually is used in a subsequent group of data.
@@ -1007,7 +1007,7 @@ Public Sub SendClientDisplayLists(ByVal iType As Short, ByVal iIndex As Short)
   bByte = &HF0
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   txClientLoadShort(iIndex, iType)
   iItem = 0
   txClientLoadShort(iIndex, iItem)
@@ -1067,7 +1067,7 @@ Public Sub SendClientLocationMutes(ByVal iIndex As Short)
   bByte = &HE4
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   txClientLoadShort(iIndex, 0)
   iNumOutputs = gvaSystems(gvaLocalSystem.iSystemNumber).iOutputChannelCount
   txClientLoadShort(iIndex, iNumOutputs)
@@ -1109,7 +1109,7 @@ Public Sub SendClientDeviceIDInfo(ByVal iIndex As Short)
   bByte = &HD0
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   txClientLoadShort(iIndex, 0)
   iDevice = 0
   txClientLoadShort(iIndex, iDevice)
@@ -1185,7 +1185,7 @@ Public Sub SendClientNetworkInfo(ByVal iType As Short, ByVal iIndex As Short)
   bByte = &HDE
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   txClientLoadShort(iIndex, iType)
   If iType = 0 Then
     sString = gvaLocalSystem.sMacAddress
@@ -1317,7 +1317,7 @@ Public Sub SendClientInhibitMap(ByVal iIndex As Short)
     bByte = &HF1
     txClientLoadByte(iIndex, bByte)
     txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-    txClientLoadShort(iIndex, &H3FFF)
+    txClientLoadShort(iIndex, gcNOTDEFINED)
     iShort = 0
     txClientLoadShort(iIndex, iShort)
     iProgress = iChan
@@ -1380,7 +1380,7 @@ Public Sub SendClientMixMinusInfo(ByVal iIndex As Short)
   bByte = &HE9
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   txClientLoadShort(iIndex, 0)
 ' Figure out how many channel we have
   iNumOutputs = gvaSystems(gvaLocalSystem.iSystemNumber).iBusOutputCount
@@ -1464,7 +1464,7 @@ Public Sub SendClientGains(ByVal iType As Short, ByVal iIndex As Short)
   bByte = &HE3
   txClientLoadByte(iIndex, bByte)
   txClientLoadShort(iIndex, gvaLocalSystem.iSystemNumber)
-  txClientLoadShort(iIndex, &H3FFF)
+  txClientLoadShort(iIndex, gcNOTDEFINED)
   txClientLoadShort(iIndex, 2) 'Info Mode
   txClientLoadShort(iIndex, 0) 'Start
   txClientLoadShort(iIndex, iLimit)

@@ -188,7 +188,7 @@ ErrorHandler:
     ''' Sends output mixes to one client. Leaving iFirst at &amp;H3FFF means all outputs from 0; any
     ''' other value sends just that one output.
     ''' </summary>
-    Public Sub SendLegacyCrosspointMap(ByVal iIndex As Short, Optional ByVal iFirst As Short = &H3FFF)
+    Public Sub SendLegacyCrosspointMap(ByVal iIndex As Short, Optional ByVal iFirst As Short = gcNOTDEFINED)
         On Error GoTo ErrorHandler
 
         Dim x As Byte
@@ -208,7 +208,7 @@ ErrorHandler:
 
         ' &H3FFF is a marker for "all outputs", not an output number. Passing it is the only way
         ' to get the full table.
-        If iFirst = &H3FFF Then      'output inputs
+        If iFirst = gcNOTDEFINED Then      'output inputs
             iFirst = 0
             iCount = GetChannelCounts(CShort(15))
         Else
@@ -525,7 +525,7 @@ ErrorHandler:
         txLegacyLoadShort(iIndex, iConfigCount)
         For i = 0 To iConfigCount - 1
             ' &H3FFF is the value that the input channel config code below treats as "no channel".
-            iConfigValue = &H3FFF
+            iConfigValue = gcNOTDEFINED
             txLegacyLoadShort(iIndex, iConfigValue)
         Next
         x = GetLegacyCheckSum(LegacyClients(iIndex).bTxBuffer, LegacyClients(iIndex).lTXCount)
@@ -723,9 +723,9 @@ ErrorHandler:
         ' off.
         For i = 0 To iCount - 1
             txLegacyLoadShort(iIndex, 0)        'Lowest priority
-            txLegacyLoadShort(iIndex, &H3FFF)        'No Blinking
-            txLegacyLoadShort(iIndex, &H3FFF)        'No Interrupt
-            txLegacyLoadShort(iIndex, &H3FFF)        'No Interrupt Off
+            txLegacyLoadShort(iIndex, gcNOTDEFINED)        'No Blinking
+            txLegacyLoadShort(iIndex, gcNOTDEFINED)        'No Interrupt
+            txLegacyLoadShort(iIndex, gcNOTDEFINED)        'No Interrupt Off
         Next i
 
         x = GetLegacyCheckSum(LegacyClients(iIndex).bTxBuffer, LegacyClients(iIndex).lTXCount)
@@ -1106,7 +1106,7 @@ ErrorHandler:
 
             ' When the mix-minus output gives &H3FFF (no channel), the IFB channel is sent in its
             ' place.
-            If iSource = &H3FFF Then    'Try an IFB
+            If iSource = gcNOTDEFINED Then    'Try an IFB
                 iSource = GetLegacyChannelNumber(gvaInChanInfo(i).lIFBChan)
             End If
             txLegacyLoadShort(iIndex, iSource)

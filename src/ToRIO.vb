@@ -29,7 +29,7 @@ Module ToRIO
         txLoadShort(gvaLocalSystem.iSystemNumber)
 
         'iDeviceType/Number
-        txLoadShort(&H3FFF)
+        txLoadShort(gcNOTDEFINED)
 
         'iSpare and iSpare2
         s = 0
@@ -98,7 +98,7 @@ ErrHandler:
 
         txLoadByte(&HE7)
         txLoadShort(gvaLocalSystem.iSystemNumber)
-        txLoadShort(&H3FFF)
+        txLoadShort(gcNOTDEFINED)
         txLoadShort(0)
         txLoadShort(1)
         'iTableType carries the command
@@ -192,7 +192,7 @@ ErrHandler:
         txLoadShort(gvaLocalSystem.iSystemNumber)
 
         'iDeviceType/Number
-        txLoadShort(&H3FFF)
+        txLoadShort(gcNOTDEFINED)
 
         'iTableType
         txLoadShort(iType)
@@ -294,7 +294,7 @@ ErrHandler:
         txLoadShort(gvaLocalSystem.iSystemNumber)
 
         'iDeviceType/Number
-        txLoadShort(&H3FFF)
+        txLoadShort(gcNOTDEFINED)
 
         'iTableType
         txLoadShort(iType)
@@ -375,7 +375,7 @@ ErrHandler:
         txLoadShort(gvaLocalSystem.iSystemNumber)
 
         'iDeviceType/Number
-        txLoadShort(&H3FFF)
+        txLoadShort(gcNOTDEFINED)
 
         'iTableType
         txLoadShort(iType)
@@ -446,7 +446,7 @@ ErrHandler:
         txLoadShort(gvaLocalSystem.iSystemNumber)
 
         'iDeviceType/Number
-        txLoadShort(&H3FFF)
+        txLoadShort(gcNOTDEFINED)
 
         'iTableType
         txLoadShort(iType)
@@ -701,7 +701,7 @@ ErrHandler:
         txLoadShort(gvaLocalSystem.iSystemNumber)
 
         'iDeviceType/Number
-        txLoadShort(&H3FFF)
+        txLoadShort(gcNOTDEFINED)
 
         'iTableType
         txLoadShort(iType)
@@ -803,7 +803,7 @@ ErrHandler:
         txLoadShort(gvaLocalSystem.iSystemNumber)
 
         'iDeviceType/Number
-        txLoadShort(&H3FFF)
+        txLoadShort(gcNOTDEFINED)
 
         'iTableType
         txLoadShort(iType)
@@ -982,7 +982,7 @@ ErrHandler:
         b = &HFE
         txLoadByte(b)
         txLoadShort(gvaLocalSystem.iSystemNumber)    'iSystem and iMuxNumber
-        txLoadShort(&H3FFF)                        'iDeviceType/Number
+        txLoadShort(gcNOTDEFINED)                        'iDeviceType/Number
         txLoadShort(0)                             'SPARE
         txLoadShort(1)                             'spare and spare
 
@@ -995,7 +995,7 @@ ErrHandler:
             ' number. The output index that follows is used without this check.
             l = gvaLegacyInData(aCrosspointData.iInput).lFullChannel
         Else
-            l = &H3FFF
+            l = gcNOTDEFINED
         End If
         txLoadFullInteger(l)
 
@@ -1026,7 +1026,7 @@ ErrHandler:
             ' The aux ID, trim, fader, aux and pan values read from aCrosspointData are
             ' overwritten before sending. The packet always carries &H3FFF for the aux ID and
             ' BIT10 for the other four.
-            s = &H3FFF
+            s = gcNOTDEFINED
             txLoadShort(s)                       'iDeviceAuxID
 
             s = aCrosspointData.iTrim    'iDeviceTrim
@@ -1100,7 +1100,7 @@ ErrHandler:
         b = &HFD
         txLoadByte(b)
         txLoadShort(gvaLocalSystem.iSystemNumber)  'iSystem and iMuxNumber
-        txLoadShort(&H3FFF)                       'iDeviceType/Number
+        txLoadShort(gcNOTDEFINED)                       'iDeviceType/Number
         txLoadShort(0)                            'Spare
         txLoadShort(1)                            'Spare and spare
         txLoadFullInteger(l)                      'iAlpha
@@ -1213,7 +1213,7 @@ ErrHandler:
         b = &HE3
         txLoadByte(b)
         txLoadShort(gvaLocalSystem.iSystemNumber)  'iSystem and iMuxNumber
-        txLoadShort(&H3FFF)               '                  iDeviceType/Number
+        txLoadShort(gcNOTDEFINED)               '                  iDeviceType/Number
         txLoadShort(0)                    '                  spare
         txLoadShort(1)                    '                  spare and spare
         txLoadShort(s2)
@@ -1266,7 +1266,7 @@ ErrHandler:
         b = &HD2
         txLoadByte(b)
         txLoadShort(gvaLocalSystem.iSystemNumber)    'iSystem and iMuxNumber
-        txLoadShort(&H3FFF)                          'iDeviceType/Number
+        txLoadShort(gcNOTDEFINED)                          'iDeviceType/Number
         txLoadShort(0)                               'SPARE
         txLoadShort(1)                                    'spare and spare
         txLoadShort(iType)

@@ -4,10 +4,10 @@ Module Variables
     ''' Switcher receive and decode buffers hold 750001 bytes each, since the declared bound is the
     ''' last index. The USI pair below holds 50001 bytes each.
     ''' </summary>
-    Public gvbSwitcherBuffer(750000) As Byte
-    Public gvbDecodeBuffer(750000) As Byte
-    Public gvbUSISwitcherBuffer(50000) As Byte
-    Public gvbUSIDecodeBuffer(50000) As Byte
+    Public gvbSwitcherBuffer(gcRECEIVEBUFFERSIZE) As Byte
+    Public gvbDecodeBuffer(gcDECODEBUFFERSIZE) As Byte
+    Public gvbUSISwitcherBuffer(gcUSIRECEIVEBUFFERSIZE) As Byte
+    Public gvbUSIDecodeBuffer(gcUSIDECODEBUFFERSIZE) As Byte
 
     Public gvbTXBuffer() As Byte
     Public gvlTXCount As Integer
@@ -177,7 +177,7 @@ Module Variables
             tSystemRestore = False
             OpenInfoRequests.Init()
             ' Gives 500001 zeroed bytes.
-            ReDim bTxBuffer(500000)
+            ReDim bTxBuffer(gcTRANSMITBUFFERSIZE)
 
 
         End Sub
@@ -189,9 +189,9 @@ Module Variables
             tNeedSysData = False
             tSystemRestore = False
             tConnected = False
-            Type = 16383
-            iIndex = 16383
-            iClientID = 16383
+            Type = gcNOTDEFINED
+            iIndex = gcNOTDEFINED
+            iClientID = gcNOTDEFINED
             OpenInfoRequests.ClearRequest()
 
         End Sub
@@ -321,8 +321,8 @@ Bad_1:
         Sub Disconnect()
 
             tConnected = False
-            iIndex = 16383
-            iClientID = 16383
+            iIndex = gcNOTDEFINED
+            iClientID = gcNOTDEFINED
 
         End Sub
 
@@ -390,7 +390,7 @@ Bad_1:
             tSysDataRqst = False
             tSystemRestore = False
             OpenInfoRequests.Init()
-            ReDim bTxBuffer(300000)
+            ReDim bTxBuffer(gcLEGACYTRANSMITBUFFERSIZE)
         End Sub
         Sub Disconnect()
 
@@ -398,9 +398,9 @@ Bad_1:
             tNeedSysData = False
             tSystemRestore = False
             tConnected = False
-            Type = 16383
-            iIndex = 16383
-            iClientID = 16383
+            Type = gcNOTDEFINED
+            iIndex = gcNOTDEFINED
+            iClientID = gcNOTDEFINED
             OpenInfoRequests.ClearRequest()
         End Sub
 
@@ -514,7 +514,7 @@ Bad_1:
                 ' A freed slot at or below bMax is reused before the array grows, so freeing a
                 ' code and adding another does not lengthen the list.
                 For i = 1 To bMax
-                    If iRequests(i) = 16383 Then
+                    If iRequests(i) = gcNOTDEFINED Then
                         iRequests(i) = iRequest
                         bCount += 1
                         tFound = True
@@ -554,7 +554,7 @@ Bad_1:
             For i = 1 To bMax
                 If iRequests(i) = iRequest Then
 
-                    iRequests(i) = 16383
+                    iRequests(i) = gcNOTDEFINED
                     ' tChange is raised only when a code was actually freed and the count was
                     ' above zero.
                     If bCount > 0 Then
@@ -571,7 +571,7 @@ Bad_1:
             If bCount = 0 Then
                 ReDim iRequests(0)
                 bMax = 0
-                iRequests(0) = 16383
+                iRequests(0) = gcNOTDEFINED
             End If
 
         End Sub
@@ -599,7 +599,7 @@ Bad_1:
 
             ReDim iRequests(0)
             bMax = 0
-            iRequests(0) = 16383
+            iRequests(0) = gcNOTDEFINED
             bCount = 0
             Return True
         End Function
@@ -1859,8 +1859,8 @@ Bad_1:
         gviStartupStep = 0
 
 
-        gviAllowedMisses = 40
-        gviAllowedClientMisses = 40
+        gviAllowedMisses = gcALLOWEDMISSES
+        gviAllowedClientMisses = gcALLOWEDCLIENTMISSES
 
         gvtEnabled = True
 
@@ -2949,7 +2949,7 @@ Bad_List:
         On Error GoTo Bad_Chan_Number
         cchan.FullNumber = lChannel
         type = cchan.Type
-        start = 16383
+        start = gcNOTDEFINED
 
 
         ' Type bytes 0 to 3 search the legacy input list, and 4 to 7 the output list.

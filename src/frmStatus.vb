@@ -112,7 +112,7 @@ DisplayError:
 
             For iCount = 0 To 45
                 If chkRequest.chkRequest(iCount).CheckState = System.Windows.Forms.CheckState.Checked Then
-                    ToRIO.SendRIONumericInfoRequest(gvaInfoRequestValues(iCount).iValue, 0, 16383)
+                    ToRIO.SendRIONumericInfoRequest(gvaInfoRequestValues(iCount).iValue, 0, gcNOTDEFINED)
                 End If
                 chkRequest.chkRequest(iCount).Enabled = False
             Next
