@@ -20,9 +20,9 @@ Module ByteManipulation
         Return iChecksum
 
 ByteError:
-        Dim sTuffString As String = "Error Calculating Checksum"
+        Dim sErrorMsg As String = "Error Calculating Checksum"
         Dim sErrorTitle As String = "Byte Error"
-        Call ErrorMessage(sTuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
     End Function
 
     ''' <summary>
@@ -43,9 +43,9 @@ ByteError:
         Return iChecksum
 
 ByteError:
-        Dim sTuffString As String = "Error Calculating Legacy Checksum"
+        Dim sErrorMsg As String = "Error Calculating Legacy Checksum"
         Dim sErrorTitle As String = "Byte Error"
-        Call ErrorMessage(sTuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
     End Function
 
     ''' <summary>
@@ -60,9 +60,9 @@ ByteError:
         Exit Function
 
 ByteError:
-        Dim TuffString As String = "Invalid data in Message"
+        Dim sErrorMsg As String = "Invalid data in Message"
         Dim sErrorTitle As String = "Integer Conversion Error"
-        Call ErrorMessage(TuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
         BytesToInteger = gcNOTDEFINED
     End Function
 
@@ -93,9 +93,9 @@ ByteError:
         Exit Sub
 
 txError:
-        Dim TuffString As String = "Invalid Loading byte"
+        Dim sErrorMsg As String = "Invalid Loading byte"
         Dim sErrorTitle As String = "tx Error"
-        Call ErrorMessage(TuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
     End Sub
     ''' <summary>
     ''' Appends two 7-bit groups, low group first, so values 0 to 16383 round-trip through
@@ -121,9 +121,9 @@ txError:
         Exit Sub
 
 txError:
-        Dim TuffString As String = "Invalid Loading Short"
+        Dim sErrorMsg As String = "Invalid Loading Short"
         Dim sErrorTitle As String = "tx Error"
-        Call ErrorMessage(TuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
     End Sub
     ''' <summary>
     ''' Appends four 7-bit groups, low group first, so only bits 0-27 are kept and every byte sent
@@ -154,9 +154,9 @@ txError:
         Exit Sub
 
 txError:
-        Dim TuffString As String = "Invalid Loading Integer"
+        Dim sErrorMsg As String = "Invalid Loading Integer"
         Dim sErrorTitle As String = "tx Error"
-        Call ErrorMessage(TuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
     End Sub
     ''' <summary>
     ''' Without tFull the top 4 bits are dropped. With tFull a fifth byte holds bits 28-31, a value
@@ -199,9 +199,9 @@ txError:
         Exit Sub
 
 txError:
-        Dim TuffString As String = "Invalid Loading Full Integer"
+        Dim sErrorMsg As String = "Invalid Loading Full Integer"
         Dim sErrorTitle As String = "tx Error"
-        Call ErrorMessage(TuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
     End Sub
     ''' <summary>
     ''' Pads sString with spaces to exactly iSize characters. sString must not be longer than iSize,
@@ -310,9 +310,9 @@ txError:
         Exit Sub
 
 txError:
-        Dim TuffString As String = "Invalid Loading Short"
+        Dim sErrorMsg As String = "Invalid Loading Short"
         Dim sErrorTitle As String = "tx Error"
-        Call ErrorMessage(TuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
     End Sub
     Sub txClientLoadInteger(ByVal iIndex As Short, ByVal lData As Integer)
         'Convert the integer into 4 bytes and enter into Buffer
@@ -335,9 +335,9 @@ txError:
         Clients(iIndex).lTXCount = Clients(iIndex).lTXCount + 1
         Exit Sub
 txError:
-        Dim TuffString As String = "Invalid Loading Integer"
+        Dim sErrorMsg As String = "Invalid Loading Integer"
         Dim sErrorTitle As String = "tx Error"
-        Call ErrorMessage(TuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
     End Sub
     Sub txClientLoadFullInteger(ByVal iIndex As Short, ByVal lData As UInt32, ByVal tFull As Boolean)
         'this sub takes in an incoming unsigned integer and loads it into the tx buffer
@@ -370,9 +370,9 @@ txError:
         Exit Sub
 
 txError:
-        Dim TuffString As String = "Invalid Loading Full Integer"
+        Dim sErrorMsg As String = "Invalid Loading Full Integer"
         Dim sErrorTitle As String = "tx Error"
-        Call ErrorMessage(TuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
     End Sub
     ''' <summary>
     ''' Writes iSize bytes with no resize and no handler, so sString must fit in iSize and the
@@ -422,9 +422,9 @@ txError:
         Exit Sub
 
 txError:
-        Dim TuffString As String = "Invalid Loading Short"
+        Dim sErrorMsg As String = "Invalid Loading Short"
         Dim sErrorTitle As String = "tx Error"
-        Call ErrorMessage(TuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
     End Sub
     Sub txAllLegacyLoadInteger(ByVal lData As Integer)
         'this sub takes in an integer and converts it to bytes, then loads the string
@@ -450,9 +450,9 @@ txError:
         Exit Sub
 
 txError:
-        Dim TuffString As String = "Invalid Loading Integer"
+        Dim sErrorMsg As String = "Invalid Loading Integer"
         Dim sErrorTitle As String = "tx Error"
-        Call ErrorMessage(TuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
     End Sub
     ''' <summary>
     ''' sString must not exceed iSize, because the buffer grows by only iSize and Space throws on a
@@ -501,9 +501,9 @@ txError:
         Exit Sub
 
 txError:
-        Dim TuffString As String = "Invalid Loading Short"
+        Dim sErrorMsg As String = "Invalid Loading Short"
         Dim sErrorTitle As String = "tx Error"
-        Call ErrorMessage(TuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
     End Sub
     Sub txLegacyLoadInteger(ByVal iIndex As Short, ByVal lData As Integer)
         'Convert the integer into 4 bytes and enter into Buffer
@@ -526,9 +526,9 @@ txError:
         LegacyClients(iIndex).lTXCount = LegacyClients(iIndex).lTXCount + 1
         Exit Sub
 txError:
-        Dim TuffString As String = "Invalid Loading Integer"
+        Dim sErrorMsg As String = "Invalid Loading Integer"
         Dim sErrorTitle As String = "tx Error"
-        Call ErrorMessage(TuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
     End Sub
     ''' <summary>
     ''' Writes iSize bytes into a buffer that is never resized here, and there is no handler, so
@@ -576,9 +576,9 @@ txError:
         Exit Sub
 
 txError:
-        Dim TuffString As String = "Invalid Loading byte"
+        Dim sErrorMsg As String = "Invalid Loading byte"
         Dim sErrorTitle As String = "tx Error"
-        Call ErrorMessage(TuffString, sErrorTitle)
+        Call ErrorMessage(sErrorMsg, sErrorTitle)
     End Sub
     ''' <summary>
     ''' sString must not exceed iSize, because the buffer grows by only iSize and Space throws on a
@@ -613,60 +613,60 @@ txError:
     Function CalculateFullChannelNumber(ByVal iBaseChannel As Short, ByVal iType As Short, Optional ByVal iSystem As Short = gcNOTDEFINED) As Channel
         'This function takes in the base channel and the channel type and returns a structure
         'with the equivalent in FirstNet format
-        Dim cString As New Channel
+        Dim cChannel As New Channel
 
         'if the system was not used then use the Local system
         If iSystem = gcNOTDEFINED Then iSystem = gvaLocalSystem.iSystemNumber
 
         ' iSystem must be 0 to 255, or CByte throws.
-        cString.System = CByte(iSystem)
+        cChannel.System = CByte(iSystem)
 
-        If iType = 10 Then 'user and bus/network input
+        If iType = gcINPUT Then 'user and bus/network input
             If iBaseChannel < gvaSystems(iSystem).iUserInputStart Then 'broadcast
                 ' Below the first user channel, and past the end of the fx or fixed range, the
                 ' result is Type &HFF with Channel &H3FFF.
-                cString.Type = &HFF
-                cString.Channel = gcNOTDEFINED
+                cChannel.Type = gcINVALIDCHANNELTYPE
+                cChannel.Channel = gcNOTDEFINED
             ElseIf iBaseChannel < gvaSystems(iSystem).iBusInputStart Then 'user input
-                cString.Type = 0
-                cString.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iUserInputStart)
+                cChannel.Type = gcUSERINPUTTYPE
+                cChannel.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iUserInputStart)
             ElseIf iBaseChannel < gvaSystems(iSystem).iNetworkInputStart Then 'bus input
-                cString.Type = 1
-                cString.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iBusInputStart)
+                cChannel.Type = gcMIXBUSINPUTTYPE
+                cChannel.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iBusInputStart)
             ElseIf iBaseChannel < gvaSystems(iSystem).iFxInputStart Then 'network input
-                cString.Type = 2
-                cString.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iNetworkInputStart)
+                cChannel.Type = gcNETWORKINPUTTYPE
+                cChannel.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iNetworkInputStart)
             ElseIf iBaseChannel < gvaSystems(iSystem).iFxInputStart + gvaSystems(iSystem).iFxInputCount Then 'fx input
-                cString.Type = 3
-                cString.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iFxInputStart)
+                cChannel.Type = gcDSPFXINPUTTYPE
+                cChannel.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iFxInputStart)
             Else
-                cString.Type = &HFF
-                cString.Channel = gcNOTDEFINED
+                cChannel.Type = gcINVALIDCHANNELTYPE
+                cChannel.Channel = gcNOTDEFINED
             End If
-        ElseIf iType = 20 Then 'user and bus/network output
+        ElseIf iType = gcOUTPUT Then 'user and bus/network output
             If iBaseChannel < gvaSystems(iSystem).iUserOutputStart Then 'broadcast
-                cString.Type = &HFF
-                cString.Channel = gcNOTDEFINED
+                cChannel.Type = gcINVALIDCHANNELTYPE
+                cChannel.Channel = gcNOTDEFINED
             ElseIf iBaseChannel < gvaSystems(iSystem).iBusOutputStart Then 'user Output
-                cString.Type = 4
-                cString.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iUserOutputStart)
+                cChannel.Type = gcUSEROUTPUTTYPE
+                cChannel.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iUserOutputStart)
             ElseIf iBaseChannel < gvaSystems(iSystem).iNetworkOutputStart Then 'bus Output
-                cString.Type = 5
-                cString.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iBusOutputStart)
+                cChannel.Type = gcMIXBUSOUTPUTTYPE
+                cChannel.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iBusOutputStart)
             ElseIf iBaseChannel < gvaSystems(iSystem).iFixedOutputStart Then 'network Output
-                cString.Type = 6
-                cString.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iNetworkOutputStart)
+                cChannel.Type = gcNETWORKOUTPUTTYPE
+                cChannel.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iNetworkOutputStart)
             ElseIf iBaseChannel < gvaSystems(iSystem).iFixedOutputStart + gvaSystems(iSystem).iFixedOutputCount Then 'fixed Output
-                cString.Type = 7
-                cString.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iFixedOutputStart)
+                cChannel.Type = gcFIXEDOUTPUTTYPE
+                cChannel.Channel = CUShort(iBaseChannel - gvaSystems(iSystem).iFixedOutputStart)
             Else
-                cString.Type = &HFF
-                cString.Channel = gcNOTDEFINED
+                cChannel.Type = gcINVALIDCHANNELTYPE
+                cChannel.Channel = gcNOTDEFINED
             End If
         End If
 
         ' For any iType other than 10 or 20, only System is set.
-        CalculateFullChannelNumber = cString
+        CalculateFullChannelNumber = cChannel
     End Function
     ''' <summary>
     ''' Pads to at least four digits, then keeps the rightmost iLength characters. Example: 7 with

@@ -550,7 +550,7 @@ Module Constants
     Public Const gcMETERING As Integer = 243
     Public Const gcINHIBITMAP As Integer = 241
     Public Const gcDISPLAYLIST As Integer = 240
-    Public Const gcCONSELCONTROL As Integer = 239
+    Public Const gcCONSOLECONTROL As Integer = 239
     Public Const gcICOMCHANNEL As Integer = 238
     Public Const gcMIXMINUSCTRL As Integer = 233
     Public Const gcSYSINFOREQUEST As Integer = 231
@@ -566,7 +566,7 @@ Module Constants
     Public Const gcAUTOEVENTS As Integer = 216
     Public Const gcCONSOLESNAPSHOTS As Integer = 215
     Public Const gcCHANLABELOVERRIDE As Integer = 213
-    Public Const gcCHANELINFO As Integer = 211
+    Public Const gcCHANNELINFO As Integer = 211
     Public Const gcXPTMOD As Integer = 210
     Public Const gcSUPERTAKETALLY As Integer = 209
     Public Const gcDEVICEIDINFO As Integer = 208

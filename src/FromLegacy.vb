@@ -646,7 +646,7 @@ ErrorHandler:
             'This is the change password command in MultiPanel EX
             If iRequest = 5 Then
                 gvsMultiEXPassword = sTemp
-                WriteMultiPaneEXDatFile()
+                WriteMultiPanelEXDatFile()
             End If
             Exit Sub
         ElseIf LegacyClients(iIndex).Type >= gcSOFTPANEL Then
@@ -776,14 +776,14 @@ ErrorHandler:
 
         For iChanLoop = 0 To iNumChan - 1
             'get some data
-            If iType = 5 Then
+            If iType = gcSOURCECHANGE Then
                 iDestination = rxReadShort(bReceiveBuf, iBuf)
                 iBuf = iBuf + 2
                 iGain = rxReadShort(bReceiveBuf, iBuf)
                 iBuf = iBuf + 2
                 iMode = bReceiveBuf(iBuf)
                 iBuf = iBuf + 1
-            ElseIf iType = 6 Then
+            ElseIf iType = gcSOURCEMODE Then
                 iDestination = rxReadShort(bReceiveBuf, iBuf)
                 iBuf = iBuf + 2
                 iMode = bReceiveBuf(iBuf)

@@ -377,7 +377,7 @@ DecodeBufferError:
                 BuildLegacyData(50)
 
             ElseIf iSeq = 70 Then
-                gvsLocationAlphas = aSystemTempAlphas(gvaLocalSystem.iSystemNumber).Alphas
+                gvaLocationAlphas = aSystemTempAlphas(gvaLocalSystem.iSystemNumber).Alphas
             ElseIf iSeq = 80 Or iSeq = 80 + 1 Then
                 For i1 = 0 To MaxSystems
                     gvaSystemAlphas(i1).ConsoleAlphas = aSystemTempAlphas(i1).Alphas
@@ -2482,7 +2482,7 @@ CommandError:
                 Next
                 For l As Integer = 0 To bInhibits - 1
                     iScreen = rxReadShort(bData, bIndex)
-                    gvaInhibitMaps(iType).bBigSytemInhibts(l) = CType(iScreen, Byte)
+                    gvaInhibitMaps(iType).bBigSystemInhibits(l) = CType(iScreen, Byte)
                     bIndex = bIndex + 2
                 Next
 
@@ -2532,9 +2532,9 @@ CommandError:
                     End If
                     If gvaSystems(bSystemIndex).iType = 1 Then
                         If iData = 0 Then
-                            gvaInhibitMaps(iType).bBigSytemInhibts(bInhibits) = CType((gvaInhibitMaps(iType).bBigSytemInhibts(bInhibits) And iScreen), Byte)
+                            gvaInhibitMaps(iType).bBigSystemInhibits(bInhibits) = CType((gvaInhibitMaps(iType).bBigSystemInhibits(bInhibits) And iScreen), Byte)
                         Else
-                            gvaInhibitMaps(iType).bBigSytemInhibts(bInhibits) = CType((gvaInhibitMaps(iType).bBigSytemInhibts(bInhibits) Or iScreen), Byte)
+                            gvaInhibitMaps(iType).bBigSystemInhibits(bInhibits) = CType((gvaInhibitMaps(iType).bBigSystemInhibits(bInhibits) Or iScreen), Byte)
                         End If
                     Else
                         If iData = 0 Then
@@ -3277,7 +3277,7 @@ CommandError:
                 lLength += 5
 
                 lData = rxReadInteger(bData, lLength, True)
-                gvaSystemAutoEvents(i).aActions(j).lChan_DeciceID = lData
+                gvaSystemAutoEvents(i).aActions(j).lChan_DeviceID = lData
                 lLength += 5
 
                 lData = rxReadInteger(bData, lLength, True)

@@ -1,5 +1,5 @@
 Module MultiPanelEx
-    Public Sub WriteMultiPaneEXDatFile()
+    Public Sub WriteMultiPanelEXDatFile()
         Dim iEXHeader As Short
         Dim iDispLists As Short
         Dim iDlistSize As Short
@@ -205,7 +205,7 @@ Wrerror:
         FileClose()
 
     End Sub
-    Public Sub ReadMultiPaneEXDatFile()
+    Public Sub ReadMultiPanelEXDatFile()
         Dim iEXHeader As Short
         Dim iDispLists As Short
         Dim iDlistSize As Short
@@ -463,36 +463,36 @@ rderror:
     Public Sub SendLegacyPanelDisplayLists(ByVal iIndex As Short, ByRef iType As Short)
         Dim iGroupIn As Short
         Dim iCount As Short
-        Dim iCount2 As Short
+        Dim iItemCount As Short
         Dim iIDListCount As Short
         Dim iIDListItem As Short
         Dim bTemp As Byte
-        Dim tStructure() As uPanelList
+        Dim aLists() As uPanelList
         Dim iResponse As Short
         Dim sText As String
-        Dim iList_Count As Short
+        Dim iListCount As Short
         Dim sLabel As String
 
         On Error GoTo txerror
 
         LegacyClients(iIndex).lTXCount = 0
-        ReDim tStructure(0)
+        ReDim aLists(0)
 
         If iType = 11 Then          'Change to correct structure
-            tStructure = gvaSPInDispList
-            iList_Count = gviSPInDispListCount
+            aLists = gvaSPInDispList
+            iListCount = gviSPInDispListCount
             iResponse = 60
         ElseIf iType = 21 Then
-            tStructure = gvaSPOutDispList
-            iList_Count = gviSPOutDispListCount
+            aLists = gvaSPOutDispList
+            iListCount = gviSPOutDispListCount
             iResponse = 61
         ElseIf iType = 31 Then
-            tStructure = gvaSPOptoDispList
-            iList_Count = gviSPOptoDispListCount
+            aLists = gvaSPOptoDispList
+            iListCount = gviSPOptoDispListCount
             iResponse = 62
         ElseIf iType = 41 Then
-            tStructure = gvaSPRelayDispList
-            iList_Count = gviSPRelayDispListCount
+            aLists = gvaSPRelayDispList
+            iListCount = gviSPRelayDispListCount
             iResponse = 63
         End If
 
@@ -501,22 +501,22 @@ rderror:
         txLegacyLoadByte(iIndex, bTemp)
         bTemp = iType                   'type of display list
         txLegacyLoadByte(iIndex, bTemp)
-        txLegacyLoadShort(iIndex, iList_Count)         ' Number of lists
+        txLegacyLoadShort(iIndex, iListCount)         ' Number of lists
         txLegacyLoadShort(iIndex, 0)
         bTemp = 16                               ' Size of Label
         txLegacyLoadByte(iIndex, bTemp)
 
         'send each display as a byte and then the Alpha
-        For iCount = 0 To iList_Count - 1
+        For iCount = 0 To iListCount - 1
 
             sLabel = ""
-            iCount2 = tStructure(iCount).Count
-            txLegacyLoadShort(iIndex, iCount2)
-            For iIDListItem = 0 To iCount2 - 1
-                iIDListCount = tStructure(iCount).List(iIDListItem)
+            iItemCount = aLists(iCount).Count
+            txLegacyLoadShort(iIndex, iItemCount)
+            For iIDListItem = 0 To iItemCount - 1
+                iIDListCount = aLists(iCount).List(iIDListItem)
                 txLegacyLoadShort(iIndex, iIDListCount)
             Next
-            sLabel = tStructure(iCount).Label
+            sLabel = aLists(iCount).Label
             If Len(sLabel) > 16 Then
                 sLabel = Microsoft.VisualBasic.Left(sLabel, 16)
             End If
@@ -544,14 +544,14 @@ txerror:
     Public Sub SendLegacyPanelGroupData(ByVal iIndex As Short)
         Dim iGroupIn As Short
         Dim iCount As Short
-        Dim iCount2 As Short
+        Dim iItemCount As Short
         Dim iIDListCount As Short
         Dim iIDListItem As Short
         Dim bTemp As Byte
-        Dim tStructure As uPanelList
+        Dim aLists As uPanelList
         Dim iResponse As Short
         Dim sText As String
-        Dim iList_Count As Short
+        Dim iListCount As Short
         Dim sLabel As String
 
         On Error GoTo txerror
@@ -580,10 +580,10 @@ txerror:
 
             sLabel = sLabel & Space(16 - Len(sLabel))
             txLegacyLoadString(iIndex, sLabel, 16)
-            iCount2 = gvaSPUserGroupData(iCount).iCount
-            txLegacyLoadShort(iIndex, iCount2)  ' number of list items
+            iItemCount = gvaSPUserGroupData(iCount).iCount
+            txLegacyLoadShort(iIndex, iItemCount)  ' number of list items
 
-            For iIDListItem = 0 To iCount2 - 1
+            For iIDListItem = 0 To iItemCount - 1
                 iIDListCount = gvaSPUserGroupData(iCount).iItem(iIDListItem)
                 txLegacyLoadShort(iIndex, iIDListCount)
                 iIDListCount = gvaSPUserGroupData(iCount).iType(iIDListItem)
@@ -613,13 +613,13 @@ txerror:
         Dim iTemplateVer As Short       ' not used in legacy at the moment
         Dim bTemp As Byte
         Dim iCount As Short
-        Dim iCount2 As Short
+        Dim iItemCount As Short
         Dim iIDListCount As Short
         Dim iIDListItem As Short
-        Dim tStructure As uPanelList
+        Dim aLists As uPanelList
         Dim iResponse As Short
         Dim sText As String
-        Dim iList_Count As Short
+        Dim iListCount As Short
         Dim iButCount As Short
         Dim sLabel As String
         Dim bAlphaSize As Byte
@@ -647,7 +647,7 @@ txerror:
         For iCount = 0 To gviSPTemplateCount - 1
             sLabel = gvsSPTemplateAlphas(iCount)  ' Get the Templae title string
 
-            iCount2 = gvaSPButtons(iCount).Count  ' Number of buttons on the panel
+            iItemCount = gvaSPButtons(iCount).Count  ' Number of buttons on the panel
 
             'send template title
             If Len(sLabel) > 16 Then           ' make sure that is only 16 charaters
@@ -660,9 +660,9 @@ txerror:
             iIDListCount = gvaSPButtons(iCount).Options     'A general option flag
             txLegacyLoadShort(iIndex, iIDListCount)
 
-            txLegacyLoadShort(iIndex, iCount2)  ' number of buttons or dup template count
+            txLegacyLoadShort(iIndex, iItemCount)  ' number of buttons or dup template count
 
-            For iIDListItem = 0 To iCount2 - 1
+            For iIDListItem = 0 To iItemCount - 1
 
                 iIDListCount = gvaSPButtons(iCount).Buttons(iIDListItem).Type
                 txLegacyLoadShort(iIndex, iIDListCount)
@@ -727,7 +727,7 @@ PassworderrorTX:
     End Sub
     Public Sub SendPasswordtoAdminPanel(ByRef iIndex As Short)
         Dim bTemp As Byte
-        Dim bTemp1 As String
+        Dim sPassword As String
         Dim bPswLength As Byte
 
         On Error GoTo ErrPanelPsw
@@ -741,8 +741,8 @@ PassworderrorTX:
         bTemp = 5
         txLegacyLoadByte(iIndex, bTemp)
         txLegacyLoadByte(iIndex, bPswLength)
-        bTemp1 = gvsMultiEXPassword
-        txLegacyLoadString(iIndex, bTemp1, bPswLength)
+        sPassword = gvsMultiEXPassword
+        txLegacyLoadString(iIndex, sPassword, bPswLength)
         bTemp = GetLegacyCheckSum(LegacyClients(iIndex).bTxBuffer, LegacyClients(iIndex).lTXCount, 0)
         txLegacyLoadByte(iIndex, bTemp)
         bTemp = &HFF
@@ -756,12 +756,12 @@ ErrPanelPsw:
     Public Sub ProcessLegacyPanelDisplayLists(ByVal iIndex As Short)
         Dim bTemp As Byte
         Dim bByte() As Byte
-        Dim bStr As String
+        Dim sChar As String
         Dim iMsgLen As Short
-        Dim tStructure() As uPanelList
+        Dim aLists() As uPanelList
         Dim iGroupCount As Short
         Dim iItemCount As Short
-        Dim iIndex1 As Integer
+        Dim lPos As Integer
         Dim iItem As Short
         Dim iLastChar As Short
         Dim iItemSize As Short
@@ -786,7 +786,7 @@ ErrPanelPsw:
             Exit Sub   ' exit sub with Nak
         End If
 
-        ReDim tStructure(0)
+        ReDim aLists(0)
 
         sText = ""
 
@@ -809,33 +809,33 @@ ErrPanelPsw:
         iGroupCount = rxReadShort(bByte, 2)
         iItemCount = rxReadShort(bByte, 4)
         iItemSize = bByte(6)
-        If iGroupCount > 0 Then ReDim tStructure(iGroupCount - 1)
-        iIndex1 = 7
+        If iGroupCount > 0 Then ReDim aLists(iGroupCount - 1)
+        lPos = 7
         iResponse = 9 + (iGroupCount * 2)
 
         For iCount = 0 To iGroupCount - 1
 
             ' Get Data length
-            iItem = rxReadShort(bByte, iIndex1)
-            iIndex1 = iIndex1 + 2
+            iItem = rxReadShort(bByte, lPos)
+            lPos = lPos + 2
             iResponse = iResponse + (iItem * 2) + iItemSize
 
             ' get item count
-            tStructure(iCount).Count = iItem
+            aLists(iCount).Count = iItem
             iLastChar = IIf(iItem > 0, iItem - 1, iItem)
-            ReDim tStructure(iCount).List(iLastChar)
+            ReDim aLists(iCount).List(iLastChar)
 
             For iListItem = 0 To iItem - 1
                 ' get item
-                iLastChar = rxReadShort(bByte, iIndex1)
-                tStructure(iCount).List(iListItem) = iLastChar
-                iIndex1 = iIndex1 + 2
+                iLastChar = rxReadShort(bByte, lPos)
+                aLists(iCount).List(iListItem) = iLastChar
+                lPos = lPos + 2
             Next
 
             sDisplayData = ""
 
             For iListItem = 0 To iItemSize - 1
-                sData = Chr(bByte(iListItem + iIndex1))
+                sData = Chr(bByte(iListItem + lPos))
                 bTemp = Asc(sData)
                 If (bTemp = 0) Then      ' null terminator
                     sData = ""
@@ -845,8 +845,8 @@ ErrPanelPsw:
             Next
 
             ' get name
-            tStructure(iCount).Label = sDisplayData
-            iIndex1 = iIndex1 + iItemSize
+            aLists(iCount).Label = sDisplayData
+            lPos = lPos + iItemSize
 
 
         Next
@@ -858,23 +858,23 @@ ErrPanelPsw:
         End If
 
         If iType = 11 Then          'save the data
-            gvaSPInDispList = tStructure
+            gvaSPInDispList = aLists
             gviSPInDispListCount = iGroupCount
         ElseIf iType = 21 Then
-            gvaSPOutDispList = tStructure
+            gvaSPOutDispList = aLists
             gviSPOutDispListCount = iGroupCount
         ElseIf iType = 31 Then
-            gvaSPOptoDispList = tStructure
+            gvaSPOptoDispList = aLists
             gviSPOptoDispListCount = iGroupCount
         ElseIf iType = 41 Then
-            gvaSPRelayDispList = tStructure
+            gvaSPRelayDispList = aLists
             gviSPRelayDispListCount = iGroupCount
         End If
 
         ' display activity
 
         DisplayActivity(sText, LegacyClients(iIndex).sIPAddress, True)
-        WriteMultiPaneEXDatFile()
+        WriteMultiPanelEXDatFile()
 
         ' update the more recent panel with the current data
 
@@ -897,12 +897,12 @@ prderror:
     Public Sub ProcessLegacyPanelGroupData(ByVal iIndex As Integer)
         Dim bTemp As Byte
         Dim bByte() As Byte
-        Dim bStr As String
+        Dim sChar As String
         Dim iMsgLen As Short
-        Dim tStructure() As uPanelList
+        Dim aLists() As uPanelList
         Dim iGroupCount As Short
         Dim iItemCount As Short
-        Dim iIndex1 As Integer
+        Dim lPos As Integer
         Dim iItem As Short
         Dim iLastChar As Short
         Dim iItemSize As Short
@@ -926,7 +926,7 @@ prderror:
             LogError("Legacy Check Sum Error " & sText & "(" & iMsgLen & ")") ' log the error
             Exit Sub   ' exit sub with Nak
         End If
-        ReDim tStructure(0)
+        ReDim aLists(0)
 
         iType = bByte(1)
 
@@ -935,12 +935,12 @@ prderror:
         iItemSize = bByte(6)
 
         ' walk the message and check its length before any data is stored
-        iIndex1 = 7
+        lPos = 7
         iResponse = 9 + (iGroupCount * (2 + iItemSize))
         For iCount = 0 To iGroupCount - 1
-            iIndex1 = iIndex1 + iItemSize
-            iItem = rxReadShort(bByte, iIndex1)
-            iIndex1 = iIndex1 + 2 + (iItem * 4)
+            lPos = lPos + iItemSize
+            iItem = rxReadShort(bByte, lPos)
+            lPos = lPos + 2 + (iItem * 4)
             iResponse = iResponse + (iItem * (4))
         Next
         If LegacyClients(iIndex).lDecodeCount <> iResponse Then
@@ -954,7 +954,7 @@ prderror:
             ReDim gvsSPUserAlphas(iGroupCount - 1)
             ReDim gviSPUserSort(iGroupCount - 1)
         End If
-        iIndex1 = 7
+        lPos = 7
         iResponse = 9 + (iGroupCount * (2 + iItemSize))
 
         For iCount = 0 To iGroupCount - 1
@@ -962,22 +962,22 @@ prderror:
             'Get the string for the user name or group name
             sData = ""  'initialize it
             For iItemCount = 0 To iItemSize - 1
-                bStr = Chr(bByte(iItemCount + iIndex1))
-                iItem = Asc(bStr)
+                sChar = Chr(bByte(iItemCount + lPos))
+                iItem = Asc(sChar)
                 If (iItem = 0) Then      ' null terminator
-                    bStr = ""
+                    sChar = ""
                     Exit For
                 End If
-                sData = sData & bStr
+                sData = sData & sChar
             Next
             gvsSPUserAlphas(iCount) = sData
             gviSPUserSort(iCount) = iCount
-            iIndex1 = iIndex1 + iItemSize
+            lPos = lPos + iItemSize
 
             ' Get Item count
-            iItem = rxReadShort(bByte, iIndex1)
+            iItem = rxReadShort(bByte, lPos)
             gvaSPUserGroupData(iCount).iCount = iItem
-            iIndex1 = iIndex1 + 2
+            lPos = lPos + 2
 
             ' get Data length
             iResponse = iResponse + (iItem * (4))
@@ -988,12 +988,12 @@ prderror:
             End If
 
             For iOffset = 0 To iItem - 1
-                iLastChar = rxReadShort(bByte, iIndex1)      ' ID in group
+                iLastChar = rxReadShort(bByte, lPos)      ' ID in group
                 gvaSPUserGroupData(iCount).iItem(iOffset) = iLastChar
-                iIndex1 = iIndex1 + 2
-                iLastChar = rxReadShort(bByte, iIndex1)      ' type
+                lPos = lPos + 2
+                iLastChar = rxReadShort(bByte, lPos)      ' type
                 gvaSPUserGroupData(iCount).iType(iOffset) = iLastChar
-                iIndex1 = iIndex1 + 2
+                lPos = lPos + 2
             Next
 
         Next
@@ -1007,7 +1007,7 @@ prderror:
         ' display activity
 
         DisplayActivity(sText, LegacyClients(iIndex).sIPAddress, True)
-        WriteMultiPaneEXDatFile()
+        WriteMultiPanelEXDatFile()
 
 
         ' update the more recent panel with the current data

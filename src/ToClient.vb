@@ -48,7 +48,7 @@ Public Sub SendClientAlphas(ByVal iType As Short, ByVal iIndex As Short)
     bAlphaSize = gcALPHASIZE
   ElseIf iType = &HF Then
     sMessage = "All Source Alpha Table"
-    iNumAlphas = GetAllAllphas(vaAlphas, 15S)
+    iNumAlphas = GetAllAlphas(vaAlphas, 15S)
     bAlphaSize = gcALPHASIZE
   ElseIf iType = &H14 Then
     sMessage = "Destination Alpha Table"
@@ -57,7 +57,7 @@ Public Sub SendClientAlphas(ByVal iType As Short, ByVal iIndex As Short)
     bAlphaSize = gcALPHASIZE
   ElseIf iType = &H19 Then
     sMessage = "All Destination Alpha Table"
-    iNumAlphas = GetAllAllphas(vaAlphas, 25S)
+    iNumAlphas = GetAllAlphas(vaAlphas, 25S)
     bAlphaSize = gcALPHASIZE
   ElseIf iType = &H1E Then
     sMessage = "Opto Alpha Table"
@@ -66,7 +66,7 @@ Public Sub SendClientAlphas(ByVal iType As Short, ByVal iIndex As Short)
     bAlphaSize = gcALPHASIZE
   ElseIf iType = &H23 Then
     sMessage = "All Opto Alpha Table"
-    iNumAlphas = GetAllAllphas(vaAlphas, 35S)
+    iNumAlphas = GetAllAlphas(vaAlphas, 35S)
     bAlphaSize = gcALPHASIZE
   ElseIf iType = &H28 Then
     sMessage = "Relay Alpha Table"
@@ -75,7 +75,7 @@ Public Sub SendClientAlphas(ByVal iType As Short, ByVal iIndex As Short)
     bAlphaSize = gcALPHASIZE
   ElseIf iType = &H2D Then
     sMessage = "All Relay Alpha Table"
-    iNumAlphas = GetAllAllphas(vaAlphas, 45S)
+    iNumAlphas = GetAllAlphas(vaAlphas, 45S)
     bAlphaSize = gcALPHASIZE
   ElseIf iType = &H32 Then
     sMessage = "Trigger Alpha Table"
@@ -84,11 +84,11 @@ Public Sub SendClientAlphas(ByVal iType As Short, ByVal iIndex As Short)
     bAlphaSize = gcALPHASIZE
   ElseIf iType = &H37 Then
     sMessage = "All Trigger Alpha Table"
-    iNumAlphas = GetAllAllphas(vaAlphas, 55S)
+    iNumAlphas = GetAllAlphas(vaAlphas, 55S)
     bAlphaSize = gcALPHASIZE
   ElseIf iType = &H46 Then
     sMessage = "Location Alpha Table"
-    vaAlphas = gvsLocationAlphas
+    vaAlphas = gvaLocationAlphas
     iNumAlphas = gvaSystems(gvaLocalSystem.iSystemNumber).iLocationCount
     bAlphaSize = gcLOCATIONALPHASIZE
   ElseIf iType = &H50 Then
@@ -98,15 +98,15 @@ Public Sub SendClientAlphas(ByVal iType As Short, ByVal iIndex As Short)
     bAlphaSize = gcCONSOLEALPHASIZE
   ElseIf iType = &H51 Then
     sMessage = "All Console Alpha Table"
-    iNumAlphas = GetAllAllphas(vaAlphas, 81S)
+    iNumAlphas = GetAllAlphas(vaAlphas, 81S)
     bAlphaSize = gcCONSOLEALPHASIZE
   ElseIf iType = &HB Then
     sMessage = "Local Source Alpha Table"
-    iNumAlphas = GetAllAllphas(vaAlphas, 11S)
+    iNumAlphas = GetAllAlphas(vaAlphas, 11S)
     bAlphaSize = gcALPHASIZE
   ElseIf iType = &H15 Then
     sMessage = "Local Destination Alpha Table"
-    iNumAlphas = GetAllAllphas(vaAlphas, 21S)
+    iNumAlphas = GetAllAlphas(vaAlphas, 21S)
     bAlphaSize = gcALPHASIZE
   Else
     sMessage = "Unknown Alpha Table (" & iType & ")"
@@ -1072,7 +1072,7 @@ Public Sub SendClientLocationMutes(ByVal iIndex As Short)
   iNumOutputs = gvaSystems(gvaLocalSystem.iSystemNumber).iOutputChannelCount
   txClientLoadShort(iIndex, iNumOutputs)
   For iChan = 0 To iNumOutputs - 1
-    xChannel = CalculateFullChannelNumber(iChan, 20, gvaLocalSystem.iSystemNumber)
+    xChannel = CalculateFullChannelNumber(iChan, gcOUTPUT, gvaLocalSystem.iSystemNumber)
     lLong = xChannel.FullNumber
     txClientLoadFullInteger(iIndex, lLong, True)
     iMuteLimit = gvaOutChanInfo(iChan).Mutes.bMuteCount
@@ -1328,7 +1328,7 @@ Public Sub SendClientInhibitMap(ByVal iIndex As Short)
 ' ok now load it
     For iPass = iProgress To iProgress + iLimit - 1
 ' Calculate channel number
-      xChannel = CalculateFullChannelNumber(iPass, 20, gvaLocalSystem.iSystemNumber)
+      xChannel = CalculateFullChannelNumber(iPass, gcOUTPUT, gvaLocalSystem.iSystemNumber)
       lLong = xChannel.FullNumber
       txClientLoadFullInteger(iIndex, lLong, True)
       bByte = gvaInhibitMaps(iPass).bOffInhibit
@@ -1342,7 +1342,7 @@ Public Sub SendClientInhibitMap(ByVal iIndex As Short)
         Next iInhibit
       Next iSystem
       For iInhibit = 0 To iBigMapSize - 1
-        iShort = gvaInhibitMaps(iPass).bBigSytemInhibts(iInhibit)
+        iShort = gvaInhibitMaps(iPass).bBigSystemInhibits(iInhibit)
         txClientLoadShort(iIndex, iShort)
       Next iInhibit
     Next iPass
@@ -1388,7 +1388,7 @@ Public Sub SendClientMixMinusInfo(ByVal iIndex As Short)
   iProgress = gvaSystems(gvaLocalSystem.iSystemNumber).iBusOutputStart
   For iPass = iProgress To iProgress + iNumOutputs - 1
 ' Calculate channel number
-    xChannel = CalculateFullChannelNumber(iPass, 20, gvaLocalSystem.iSystemNumber)
+    xChannel = CalculateFullChannelNumber(iPass, gcOUTPUT, gvaLocalSystem.iSystemNumber)
     lLong = xChannel.FullNumber
     txClientLoadFullInteger(iIndex, lLong, True)
 ' Load mix minus info

@@ -160,7 +160,7 @@ ErrorHandler:
             ElseIf iType = 70 Then
                 sLabel = gvaLegacyConsoleData(i).sAlphas
             ElseIf iType = 60 Then  'Location Label
-                sLabel = gvsLocationAlphas(i).Label
+                sLabel = gvaLocationAlphas(i).Label
             ElseIf iType = 35 Then
                 sLabel = gvaLegacyTriggerData(i).sAlphas
             End If
@@ -198,7 +198,7 @@ ErrorHandler:
         Dim iLevelCount As Short
         Dim iPLevel As Short
         Dim iSource As Short
-        Dim uWord As Channel = New Channel
+        Dim cChannel As Channel = New Channel
 
         '&HF6 (246)   Sends the Output input mix table as a long list
         '0xf6 0x4a 0x00 0x0c 0x00 0x00 0xf6 0x4a 0x00 0x02 0x00 0x00
@@ -245,9 +245,9 @@ ErrorHandler:
                     txLegacyLoadShort(iIndex, iSource)
                     iSource = gvaCrosspoint.Out(i).Crosspoint(iPLevel, n).iGain
                     txLegacyLoadShort(iIndex, iSource)
-                    uWord.FullNumber = gvaCrosspoint.Out(i).Crosspoint(iPLevel, n).lDeviceID
+                    cChannel.FullNumber = gvaCrosspoint.Out(i).Crosspoint(iPLevel, n).lDeviceID
                     ' Only the BitIndex part of the device ID is sent, not the full number.
-                    iSource = uWord.Channel
+                    iSource = cChannel.Channel
 
                     txLegacyLoadShort(iIndex, iSource)
 
@@ -285,7 +285,7 @@ ErrorHandler:
         Dim iLevelCount As Short
         Dim iPLevel As Short
         Dim iSource As Short
-        Dim uWord As Channel = New Channel
+        Dim cChannel As Channel = New Channel
 
         '&HF6 (246)   Sends the Output input mix table as a long list
         '0xf6 0x4a 0x00 0x0c 0x00 0x00 0xf6 0x4a 0x00 0x02 0x00 0x00
@@ -321,8 +321,8 @@ ErrorHandler:
                     ' crosspoint holds.
                     iSource = &H400
                     txAllLegacyLoadShort(iSource)
-                    uWord.FullNumber = gvaCrosspoint.Out(i).Crosspoint(iPLevel, n).lDeviceID
-                    iSource = uWord.Channel
+                    cChannel.FullNumber = gvaCrosspoint.Out(i).Crosspoint(iPLevel, n).lDeviceID
+                    iSource = cChannel.Channel
 
                     txAllLegacyLoadShort(iSource)
 
@@ -959,7 +959,7 @@ ErrorHandler:
         Dim i As Short
         Dim iCount As Short
         Dim iValue As Short
-        Dim uWord As New Channel
+        Dim cChannel As New Channel
 
         LegacyClients(iIndex).lTXCount = 0
 
@@ -1022,7 +1022,7 @@ ErrorHandler:
         Dim i As Short
         Dim iCount As Short
         Dim iSource As Short
-        Dim uWord As New Channel
+        Dim cChannel As New Channel
 
         gvlAllLegacyTXCount = 0
 
@@ -1072,7 +1072,7 @@ ErrorHandler:
         Dim i As Short
         Dim iCount As Short
         Dim iSource As Short
-        Dim uWord As New Channel
+        Dim cChannel As New Channel
 
         LegacyClients(iIndex).lTXCount = 0
 
@@ -1111,34 +1111,34 @@ ErrorHandler:
             End If
             txLegacyLoadShort(iIndex, iSource)
 
-            uWord.FullNumber = gvaInChanInfo(i).lAssocOptoOn
+            cChannel.FullNumber = gvaInChanInfo(i).lAssocOptoOn
             ' GPIO associations are sent as ChannelBaseIndex, where crosspoint devices use
             ' BitIndex.
-            iSource = uWord.ChannelBaseIndex
+            iSource = cChannel.ChannelBaseIndex
             txLegacyLoadShort(iIndex, iSource)      'Opto On
 
-            uWord.FullNumber = gvaInChanInfo(i).lAssocOptoOff
-            iSource = uWord.ChannelBaseIndex
+            cChannel.FullNumber = gvaInChanInfo(i).lAssocOptoOff
+            iSource = cChannel.ChannelBaseIndex
             txLegacyLoadShort(iIndex, iSource)      'Opto Off
 
-            uWord.FullNumber = gvaInChanInfo(i).lAssocOptoCough
-            iSource = uWord.ChannelBaseIndex
+            cChannel.FullNumber = gvaInChanInfo(i).lAssocOptoCough
+            iSource = cChannel.ChannelBaseIndex
             txLegacyLoadShort(iIndex, iSource)      'Opto Cough
 
-            uWord.FullNumber = gvaInChanInfo(i).lAssocOptoCueOn
-            iSource = uWord.ChannelBaseIndex
+            cChannel.FullNumber = gvaInChanInfo(i).lAssocOptoCueOn
+            iSource = cChannel.ChannelBaseIndex
             txLegacyLoadShort(iIndex, iSource)      'Opto Cue on Sets
 
-            uWord.FullNumber = gvaInChanInfo(i).lAssocOptoOffLED
-            iSource = uWord.ChannelBaseIndex
+            cChannel.FullNumber = gvaInChanInfo(i).lAssocOptoOffLED
+            iSource = cChannel.ChannelBaseIndex
             txLegacyLoadShort(iIndex, iSource)      'Opto Cue off Sets
 
-            uWord.FullNumber = gvaInChanInfo(i).lAssocRelayOn
-            iSource = uWord.ChannelBaseIndex
+            cChannel.FullNumber = gvaInChanInfo(i).lAssocRelayOn
+            iSource = cChannel.ChannelBaseIndex
             txLegacyLoadShort(iIndex, iSource)      'Relay On
 
-            uWord.FullNumber = gvaInChanInfo(i).lAssocRelayOff
-            iSource = uWord.ChannelBaseIndex
+            cChannel.FullNumber = gvaInChanInfo(i).lAssocRelayOff
+            iSource = cChannel.ChannelBaseIndex
             txLegacyLoadShort(iIndex, iSource)      'Relay Off
 
             txLegacyLoadByte(iIndex, 0)

@@ -163,19 +163,19 @@ ErrHandler:
             sName = "Location Alpha Table"
             iMax = 32
             bAlphaLen = 8
-            aAlphas = gvsLocationAlphas
+            aAlphas = gvaLocationAlphas
         ElseIf iType = 80 Then
             sName = "Console Alpha Table"
         ElseIf iType = 11 Then    'Remapped
             sName = "Local Source Alpha Table"
             iMax = 444
             bAlphaLen = 8
-            GetAllAllphas(aAlphas, 11S)
+            GetAllAlphas(aAlphas, 11S)
         ElseIf iType = 21 Then    'Remapped
             sName = "Local Destination Alpha Table"
             iMax = 468
             bAlphaLen = 8
-            GetAllAllphas(aAlphas, 21S)
+            GetAllAlphas(aAlphas, 21S)
         Else
             sName = "Unknown Alpha Table (" & iType & ")"
             iMax = 444      'Not valid -- just set to something for now!

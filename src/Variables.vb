@@ -82,7 +82,7 @@ Module Variables
     Public gviSPOptoDispListCount, gviSPRelayDispListCount As Short
     Public gvbInLinks() As Byte
     Public gvbOutLinks() As Byte
-    Public gvsLocationAlphas As New List(Of uAlphas)
+    Public gvaLocationAlphas As New List(Of uAlphas)
     ''' <summary>
     ''' One entry per system number, 0 to 31. InitVariables adds one gvaSystemAlphas entry for each,
     ''' so the two collections share an index.
@@ -217,7 +217,7 @@ Module Variables
 
 
             Dim i As Integer
-            Dim bUSIBuffer() As Byte
+            Dim bSendBuffer() As Byte
 
             ' PURPOSE: Sends an IP  Message
 
@@ -225,17 +225,17 @@ Module Variables
 
             ' The copy is sized before the connection check. With gvlSwitcherDecodeCount at 0 the
             ' bound is -1, which gives an empty array and an empty send.
-            ReDim bUSIBuffer(gvlSwitcherDecodeCount - 1)
+            ReDim bSendBuffer(gvlSwitcherDecodeCount - 1)
             If tConnected = False Then Exit Sub
 
             ' Copies out of the shared gvbDecodeBuffer so the send gets exactly the decoded
             ' message length, not the whole buffer.
             For i = 0 To gvlSwitcherDecodeCount - 1
-                bUSIBuffer(i) = gvbDecodeBuffer(i)
+                bSendBuffer(i) = gvbDecodeBuffer(i)
             Next
 
 
-            Call TCPCommunications.SendtoSingleIP(bUSIBuffer, iIndex, gvlSwitcherDecodeCount)
+            Call TCPCommunications.SendtoSingleIP(bSendBuffer, iIndex, gvlSwitcherDecodeCount)
             Exit Sub
 
 Bad_1:
@@ -250,7 +250,7 @@ Bad_1:
 
 
             Dim i As Short
-            Dim bUSIBuffer() As Byte
+            Dim bSendBuffer() As Byte
 
             ' PURPOSE: forwards IP message to the switcher
 
@@ -258,15 +258,15 @@ Bad_1:
 
             ' iLength is the byte count to forward and must not exceed the length of bBuffer. A
             ' length of 0 forwards an empty message.
-            ReDim bUSIBuffer(iLength - 1)
+            ReDim bSendBuffer(iLength - 1)
             If tConnected = False Then Exit Sub
 
             For i = 0 To iLength - 1
-                bUSIBuffer(i) = bBuffer(i)
+                bSendBuffer(i) = bBuffer(i)
             Next
 
             ' This routine sends to the switcher, not back to a client.
-            Call TCPCommunications.SendtoSwitcher(bUSIBuffer)
+            Call TCPCommunications.SendtoSwitcher(bSendBuffer)
             Exit Sub
 
 Bad_1:
@@ -420,17 +420,17 @@ Bad_1:
         Sub ForwardSwitcherDecodeBuffer()
 
             Dim i As Integer
-            Dim bUSIBuffer() As Byte
+            Dim bSendBuffer() As Byte
 
             ' PURPOSE: Sends an IP  Message
 
             On Error GoTo Bad_1
 
-            ReDim bUSIBuffer(gvlSwitcherDecodeCount - 1)
+            ReDim bSendBuffer(gvlSwitcherDecodeCount - 1)
             If tConnected = False Then Exit Sub
 
             For i = 0 To gvlSwitcherDecodeCount - 1
-                bUSIBuffer(i) = gvbDecodeBuffer(i)
+                bSendBuffer(i) = gvbDecodeBuffer(i)
             Next
 
             Exit Sub
@@ -445,15 +445,15 @@ Bad_1:
 
 
             Dim i As Integer
-            Dim bUSIBuffer() As Byte
+            Dim bSendBuffer() As Byte
 
             On Error GoTo Bad_1
 
-            ReDim bUSIBuffer(iLength - 1)
+            ReDim bSendBuffer(iLength - 1)
             If tConnected = False Then Exit Sub
 
             For i = 0 To iLength - 1
-                bUSIBuffer(i) = bBuffer(i)
+                bSendBuffer(i) = bBuffer(i)
             Next
 
             Exit Sub
@@ -630,7 +630,7 @@ Bad_1:
         Public lAdminPort As Integer
         Public lUSIPort As Integer
         Public lEnhancedUSIPort As Integer
-        Public lRemotSystemPort As Integer
+        Public lRemoteSystemPort As Integer
         Public lAutoDiscoveryPort As Integer
         Public lCommandPort1 As Integer
         Public lCommandPort2 As Integer
@@ -664,7 +664,7 @@ Bad_1:
     Public Structure uSystemInfo
         Public iSystemNumber As Short
         Public iType As UInt16
-        Public sIPAddrress As String
+        Public sIPAddress As String
         Public sVersion As String
         Public iOptions As Short
         Public iInputChannelCount As Short
@@ -719,7 +719,7 @@ Bad_1:
         Public Alphas As New List(Of uAlphas)
     End Class
     ''' <summary>
-    ''' Alpha lists for one system. BuildLegacyData and GetAllAllphas read as many entries as the
+    ''' Alpha lists for one system. BuildLegacyData and GetAllAlphas read as many entries as the
     ''' counts in the matching gvaSystems entry.
     ''' </summary>
     Public Class uSystemAlphas
@@ -911,7 +911,7 @@ Bad_1:
     Public Structure uInhibitMaps
 
         Public bSystemInhibits() As uSystemInibitMap
-        Public bBigSytemInhibts() As Byte
+        Public bBigSystemInhibits() As Byte
         Public bOffInhibit As Byte
 
         ''' <summary>
@@ -920,7 +920,7 @@ Bad_1:
         Public Sub init()
             Dim i As Short
             ReDim bSystemInhibits(31)
-            ReDim bBigSytemInhibts(1024)
+            ReDim bBigSystemInhibits(1024)
 
             For i = 0 To 31
                 bSystemInhibits(i).init()
@@ -1468,7 +1468,7 @@ Bad_1:
         ' union
         Public lChan_Main As UInt32 ' source, gpio, etc.
         Public lChan_Aux As UInt32
-        Public lChan_DeciceID As UInt32
+        Public lChan_DeviceID As UInt32
         Public lChan_Console As UInt32
 
         Public iGain_Type As Short
@@ -2001,7 +2001,7 @@ Bad_1:
         ' Stays True until step 2 of SystemStartup clears it.
         gvtLostConnect = True
 
-        ReadMultiPaneEXDatFile()
+        ReadMultiPanelEXDatFile()
 
         If gvtDemoMode = True Then
 
@@ -2590,7 +2590,7 @@ Bad_Init_Vars:
     ''' system in index order. Codes 11 and 21 take only the local system. Any other code adds
     ''' nothing and returns 0.
     ''' </summary>
-    Public Function GetAllAllphas(ByVal aAlphas As Object, ByVal iType As Object) As Short
+    Public Function GetAllAlphas(ByVal aAlphas As Object, ByVal iType As Object) As Short
 
         On Error GoTo Bad_List
         Dim i As Short

@@ -189,7 +189,7 @@ Public Class LegacyTests
         Finally
             If saved Is Nothing Then File.Delete(path) Else File.WriteAllBytes(path, saved)
             P.Ui(Sub()
-                     FenleTra.MultiPanelEx.ReadMultiPaneEXDatFile()
+                     FenleTra.MultiPanelEx.ReadMultiPanelEXDatFile()
                      gviSPUserSort = sort
                  End Sub)
         End Try
@@ -209,7 +209,7 @@ Public Class LegacyTests
                     Assert.True(P.WaitHistory("Legacy Panel Group Data"))
                 End Using
                 Dim read = P.Ui(Function()
-                                    FenleTra.MultiPanelEx.ReadMultiPaneEXDatFile()
+                                    FenleTra.MultiPanelEx.ReadMultiPanelEXDatFile()
                                     Return gvaSPInDispList(0).Label.Trim() & String.Join(",", gvaSPInDispList(0).List) & "|" &
                                         gvsSPUserAlphas(0).Trim() & gvaSPUserGroupData(0).iItem(0) & "," & gvaSPUserGroupData(0).iType(0)
                                 End Function)
@@ -228,8 +228,8 @@ Public Class LegacyTests
                          gvaSPButtons(0).Buttons(0).Initialize()
                          gvaSPButtons(0).Buttons(0).Item(1) = 9
                          gvaSPButtons(0).Buttons(0).Name = "Btn1"
-                         FenleTra.MultiPanelEx.WriteMultiPaneEXDatFile()
-                         FenleTra.MultiPanelEx.ReadMultiPaneEXDatFile()
+                         FenleTra.MultiPanelEx.WriteMultiPanelEXDatFile()
+                         FenleTra.MultiPanelEx.ReadMultiPanelEXDatFile()
                      End Sub)
                 Using c = LoggedIn(140)
                     ' Request 59 (button data): bit 3 of byte 9, in the long form that carries bytes 7 to 10.
