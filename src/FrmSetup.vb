@@ -13,7 +13,7 @@ Public Class FrmSetup
     ''' </summary>
     Private Sub cmdOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOk.Click
 
-        'Save Setup Data to config.ini and exit
+        'Save Setup Data to GARRETRAServer.ini and exit
         'Test if required fields are present (IP Address and IP Ports)
 
         Dim sIPAddress As String
@@ -232,7 +232,7 @@ Public Class FrmSetup
     ''' </summary>
     Private Sub FrmSetup_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
 
-        'Make sure that the always on top form setting from the config.ini file is restored to the main window (if assigned)
+        'Make sure that the always on top form setting from the GARRETRAServer.ini file is restored to the main window (if assigned)
         FrmMain.AlwaysOnTop(FrmMain, gvtStayOnTop)
         ' The form is disposed on close, so each opening needs a new instance. Handlers added in
         ' Load are therefore attached only once per instance.
